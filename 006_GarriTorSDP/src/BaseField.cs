@@ -1,0 +1,34 @@
+using System.CodeDom.Compiler;
+using System.Runtime.InteropServices;
+
+namespace GarriTor.SDP
+{
+	/// <summary>
+	/// A single line whose text after the type letter is given to Parse; ToString writes the line
+	/// back.
+	/// </summary>
+	public abstract class BaseField
+	{
+		private FieldTypes fieldType_;
+
+		public FieldTypes FieldType
+		{
+			get
+			{
+				return fieldType_;
+			}
+			set
+			{
+				fieldType_ = value;
+			}
+		}
+
+		[return: MarshalAs(UnmanagedType.U1)]
+		public abstract bool Parse(string stringToParse);
+
+		public override string ToString()
+		{
+			return "";
+		}
+	}
+}

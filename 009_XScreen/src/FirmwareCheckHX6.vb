@@ -1,0 +1,44 @@
+Imports XScreen.Core
+Imports VelroTo.Common
+
+Public Class FirmwareCheckHX6
+    Implements IFirmwareCheck
+
+    Public Function FirmwareFailedMessage() As String Implements IFirmwareCheck.FirmwareFailedMessage
+        Return My.Resources.XScreenFirmwareCheckFailMessageHX6
+    End Function
+
+    Public Function FirmwarePort() As Integer Implements IFirmwareCheck.FirmwarePort
+        Return 24
+    End Function
+
+    Public Function FirmwareWaitFor() As String Implements IFirmwareCheck.FirmwareWaitFor
+        Return "Hx6"
+    End Function
+
+    ''' <summary>
+    ''' Only the first line starting with Hx6 decides. For example, "Hx6: V1.7.2,x" gives V1.7.2,
+    ''' then 1.7, which is at least 1.6 and passes. No matching line or a parse error returns False.
+    ''' </summary>
+    Public Function CheckFirmwareVersion(ByVal versionstring As String) As Boolean Implements IFirmwareCheck.CheckFirmwareVersion
+        Try
+            For Each v In versionstring.Split(vbCrLf.ToCharArray)
+                If v.StartsWith(FirmwareWaitFor) Then
+                    ' The five skipped characters are the prefix and the two after it.
+                    Dim parts = v.Substring(5, v.Length - 5).Split(","c)(0).Split("."c)
+                    Dim d = Decimal.Parse(String.Format("{0}.{1}", parts(0).Replace("V", String.Empty), parts(1)), System.Globalization.CultureInfo.InvariantCulture)
+                    Return Convert.ToDouble(d) >= 1.6
+                End If
+            Next
+        Catch ex As Exception
+            Log.General.WriteError("Failed to parse version string ({0}) to get firmware version - {1}", versionstring, ex.Message)
+        End Try
+        Return False
+    End Function
+
+    Public ReadOnly Property FirmwareCheckRequired() As Boolean Implements IFirmwareCheck.FirmwareCheckRequired
+        Get
+            Return True
+        End Get
+    End Property
+End Class

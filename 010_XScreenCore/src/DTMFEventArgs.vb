@@ -1,0 +1,17 @@
+Imports System
+<System.Serializable()> _
+Public Class DTMFEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly linenumber As Integer
+    Public ReadOnly deviceGUID As Guid
+    Public ReadOnly key As Char
+
+    Public Sub New(ByVal lineGUID As Integer, ByVal deviceGUID As Guid, ByVal key As Char)
+        MyBase.New()
+        Me.linenumber = lineGUID
+        Me.deviceGUID = deviceGUID
+        Me.key = key
+    End Sub
+
+End Class

@@ -1,0 +1,13 @@
+Imports System
+<System.Serializable()> _
+Public Class FaderStateChangedEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly Closed As Boolean
+
+    Public Sub New(ByVal closed As Boolean)
+        MyBase.New()
+        Me.Closed = closed
+    End Sub
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Chat name and countdown interval boxes set no maximum length.
+''' </summary>
+Public Class SettingsChat
+
+End Class
