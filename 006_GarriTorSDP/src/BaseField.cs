@@ -11,6 +11,12 @@ namespace GarriTor.SDP
 	{
 		private FieldTypes fieldType_;
 
+		// Each field class is named SDP plus its FieldTypes name (SDPMedia is Media, ...).
+		protected BaseField()
+		{
+			fieldType_ = (FieldTypes)System.Enum.Parse(typeof(FieldTypes), GetType().Name.Substring(3));
+		}
+
 		public FieldTypes FieldType
 		{
 			get

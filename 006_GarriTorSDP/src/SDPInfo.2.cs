@@ -15,6 +15,11 @@ namespace GarriTor.SDP
     private string transport_;
     private readonly List<string> fmtList;
     private readonly List<BaseField> subList;
+    public SDPMedia()
+    {
+      fmtList = new List<string>();
+      subList = new List<BaseField>();
+    }
     #region Methods
     /// <summary>
     /// The first three space-separated tokens fill media, port and transport. Every token after

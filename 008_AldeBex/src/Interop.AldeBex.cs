@@ -15,7 +15,7 @@ namespace AldeBex
     [ComImport]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ComSourceInterfaces("AldeBex._IAPEvents\0\0")]
-    public class APClass : IAP, AP, _IAPEvents_Event
+    public partial class APClass : IAP, AP, _IAPEvents_Event
     {
 /// <summary>
 /// The DispId values on this class must match those on IAP one for one, because late-bound callers
