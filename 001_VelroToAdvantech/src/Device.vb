@@ -67,14 +67,14 @@ Public Class Device
         ' channels give 4 ports, 12 channels give 2 and 20 channels give 2.
         TotalOutputChannels = features.usMaxDOChl / 8
         _inputs = New List(Of Boolean)
-        For i As Integer = 1 To features.usMaxDOChl
+        For i As Integer = 1 To features.usMaxDIChl
             _inputs.Add(False)
         Next
 
 
         TotalInputChannels = features.usMaxDIChl / 8
         _outputs = New List(Of Boolean)
-        For i As Integer = 1 To features.usMaxDIChl
+        For i As Integer = 1 To features.usMaxDOChl
             _outputs.Add(False)
         Next
 

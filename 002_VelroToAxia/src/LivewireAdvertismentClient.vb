@@ -73,7 +73,7 @@ Public Class LivewireAdvertismentClient
 
                     Log.WriteVerbose("Received from {0}: {1} - {2}", remoteEp, rudpPacket.ToString, msg.ToString)
 
-                    Select Case msg.MessageId
+                    Select Case msg.Key
                         Case "NEST"
                             Dim advt As Object = Nothing
 
@@ -136,7 +136,7 @@ Public Class LivewireAdvertismentClient
     Private Sub _ProcessFullAdvertisment(ByVal cMsg As CMsgPacket)
         Dim configChanged As Boolean
 
-        Dim cMsgTerm = cMsg.Messages.Item("TERM")
+        Dim cMsgTerm = cMsg.Data.Item("TERM")
         Dim advertisementVersion = CType(cMsgTerm.Values.Item("ADVV"), UInt32)
         Dim primaryHardwareId = CType(cMsgTerm.Values.Item("HWID"), UInt16)
         Dim sourceCount = CType(cMsgTerm.Values.Item("NUMS"), UInt16)
@@ -168,23 +168,23 @@ Public Class LivewireAdvertismentClient
 
             If terminalNameChanged Then Log.WriteVerbose("Terminal new/changed - {0} ({1} sources)", terminal.ToString, sourceCount)
 
-            For Each kvp In cMsg.Messages
+            For Each kvp In cMsg.Data
                 If kvp.Key.StartsWith("S") Then
                     If IsNumeric(kvp.Key.Substring(1)) Then
                         ' Source entries of one full advertisement can arrive spread over
                         ' several packets and are buffered in terminal._Sources. A non-empty
                         ' buffer whose last entry is more than 10 s old is treated as stale
                         ' and dropped before the new entry is added.
-                        If terminal._Sources.Count > 0 AndAlso Now - terminal._SourcesFirstReceived > TimeSpan.FromSeconds(10) Then
-                            Log.WriteWarning("Discarding old source advertisments - (received: {0:HH:mm:ss.fff}", terminal._SourcesFirstReceived)
-                            terminal._Sources.Clear()
+                        If terminal.MessagePackets.Count > 0 AndAlso Now - terminal.MessageTime > TimeSpan.FromSeconds(10) Then
+                            Log.WriteWarning("Discarding old source advertisments - (received: {0:HH:mm:ss.fff}", terminal.MessageTime)
+                            terminal.MessagePackets.Clear()
                         End If
 
                         ' This is reset for every source entry, so the 10 s window counts from
                         ' the most recent entry, not from the first one.
-                        terminal._SourcesFirstReceived = Now
+                        terminal.MessageTime = Now
 
-                        terminal._Sources.Add(kvp.Key, kvp.Value)
+                        terminal.MessagePackets.Add(kvp.Key, kvp.Value)
                     End If
                 Else
                     'Unknown key - should be "TERM" handled already
@@ -193,10 +193,10 @@ Public Class LivewireAdvertismentClient
 
             ' The buffered set is applied only once its size equals the NUMS count from TERM.
             ' Until then, sources already known stay as they are.
-            If terminal.SourceCount = terminal._Sources.Count Then
+            If terminal.SourceCount = terminal.MessagePackets.Count Then
 
                 Try
-                    For Each kvp In terminal._Sources
+                    For Each kvp In terminal.MessagePackets
                         Dim oSource = kvp.Value
 
                         Dim firstSourceAddress = CType(oSource.Values.Item("PSNM"), Byte())
@@ -244,7 +244,7 @@ Public Class LivewireAdvertismentClient
                     ' Any known source missing from the complete set just received is dropped,
                     ' so the list mirrors the latest full advertisement.
                     For Each sourceKey In sources
-                        If Not terminal._Sources.ContainsKey(sourceKey) Then
+                        If Not terminal.MessagePackets.ContainsKey(sourceKey) Then
                             Log.WriteVerbose("Removing source {0}@{1}", sourceKey, terminal.TerminalName)
 
                             terminal.Sources.Remove(sourceKey)
@@ -254,7 +254,7 @@ Public Class LivewireAdvertismentClient
                 Finally
                     ' The buffer is emptied even when applying it throws, so the next
                     ' advertisement always starts from an empty set.
-                    terminal._Sources.Clear()
+                    terminal.MessagePackets.Clear()
                 End Try
             End If
         End SyncLock
@@ -265,7 +265,7 @@ Public Class LivewireAdvertismentClient
     End Sub
 
     Private Sub _ProcessShortAdvertisment(ByVal cMsg As CMsgPacket)
-        Dim cMsgTerm = cMsg.Messages.Item("TERM")
+        Dim cMsgTerm = cMsg.Data.Item("TERM")
         Dim primaryHardwareId = CType(cMsgTerm.Values.Item("HWID"), UInt16)
         Dim terminal As LivewireTerminal = Nothing
 
@@ -300,14 +300,14 @@ Public Class LivewireAdvertismentClient
     Private Sub _ProcessLongStatus(ByVal cMsg As CMsgPacket)
         Dim configChanged As Boolean
 
-        Dim cMsgTerm = cMsg.Messages.Item("TERM")
+        Dim cMsgTerm = cMsg.Data.Item("TERM")
         Dim primaryHardwareId = CType(cMsgTerm.Values.Item("HWID"), UInt16)
         Dim terminal As LivewireTerminal = Nothing
 
         SyncLock _TerminalsLock
             If _Terminals.TryGetValue(primaryHardwareId, terminal) Then
 
-                For Each kvp In cMsg.Messages
+                For Each kvp In cMsg.Data
                     If kvp.Key.StartsWith("S") Then
                         If IsNumeric(kvp.Key.Substring(1)) Then
                             Dim cMsgSource = kvp.Value
@@ -489,15 +489,15 @@ Public Class LivewireAdvertismentClient
                 Dim fader = oSource.BusyFaderAddress
 
                 If fader Is Nothing Then
-                    sb.AppendFormat("{0} - {1}@{2} - Allocated: -", oSource.PrimarySourceId, oSource.SourceName, oSource.TerminalProperty.TerminalName)
+                    sb.AppendFormat("{0} - {1}@{2} - Allocated: -", oSource.PrimarySourceId, oSource.SourceName, oSource.Terminal.TerminalName)
                 Else
                     Dim terminalName = ResolveTerminalName(fader.Address)
 
                     If terminalName IsNot Nothing Then
                         ' The fader port is logged plus one, so port 0 appears as 1.
-                        sb.AppendFormat("{0} - {1}@{2} - Allocated: {3}@{4}", oSource.PrimarySourceId, oSource.SourceName, oSource.TerminalProperty.TerminalName, fader.Port + 1, terminalName)
+                        sb.AppendFormat("{0} - {1}@{2} - Allocated: {3}@{4}", oSource.PrimarySourceId, oSource.SourceName, oSource.Terminal.TerminalName, fader.Port + 1, terminalName)
                     Else
-                        sb.AppendFormat("{0} - {1}@{2} - Allocated: {3}@{4}", oSource.PrimarySourceId, oSource.SourceName, oSource.TerminalProperty.TerminalName, fader.Port + 1, fader.Address)
+                        sb.AppendFormat("{0} - {1}@{2} - Allocated: {3}@{4}", oSource.PrimarySourceId, oSource.SourceName, oSource.Terminal.TerminalName, fader.Port + 1, fader.Address)
                     End If
                 End If
             Next

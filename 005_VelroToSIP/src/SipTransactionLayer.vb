@@ -162,6 +162,7 @@ Friend Class SIPTransactionLayer
     End Function
 
     Public Sub Close()
+        _Timer.Stop()
         SyncLock _transactionsLock
             For Each transaction In _transactions
                 ' Transactions are aborted but left in the list.
@@ -559,17 +560,15 @@ Friend Class SIPTransactionLayer
 
             'If keep alives have been configured, send one every so often
             If _UdpKeepAliveEp IsNot Nothing Then
-                ' The counter grows by the timer interval in milliseconds (3000) but is compared
-                ' with _UdpRegistrySEcond (30). The first tick goes from 0 to 3000 without
-                ' sending, and the next sends, so a keep-alive goes out every second tick, about
-                ' every 6 s.
+                ' The counter grows by the timer interval in seconds and is compared with
+                ' _UdpRegistrySEcond (30), so a keep-alive goes out about every 30 s.
                 If _UDPNATKeepAliveCounter > _UdpRegistrySEcond Then
                     ' The counter is reset before sending, so a send that throws still waits the
                     ' full period before trying again.
                     _UDPNATKeepAliveCounter = 0
                     SendUDPNAT()
                 End If
-                _UDPNATKeepAliveCounter += _Timer.Interval
+                _UDPNATKeepAliveCounter += _Timer.Interval / 1000
             End If
 
             ' Iterating a copy lets RemoveTransaction take entries out of the list during the
