@@ -118,6 +118,18 @@ Namespace MediaSuite
             End Set
         End Property
 
+        ''' <summary>Plays a DTMF digit (its two tones, 100 ms) into this position's audio.</summary>
+        Public Sub SendDTMF(digit As Char)
+            Dim index As Integer = "123A456B789C*0#D".IndexOf(Char.ToUpper(digit))
+            If index < 0 Then Return
+            Dim low As Double = {697, 770, 852, 941}(index \ 4), high As Double = {1209, 1336, 1477, 1633}(index Mod 4)
+            Dim samples(4799) As Short
+            For i As Integer = 0 To samples.Length - 1
+                samples(i) = CShort(8000 * (Math.Sin(2 * Math.PI * low * i / 48000) + Math.Sin(2 * Math.PI * high * i / 48000)))
+            Next
+            HandleSamples(samples, 1, 48000)
+        End Sub
+
         Public Overrides Sub Dispose()
             If _WavePlayer IsNot Nothing Then _WavePlayer.Dispose()
             MyBase.Dispose()
