@@ -118,7 +118,7 @@ namespace VxServerStandIn
             var p = new Dictionary<string, string>();
             foreach (Match a in Regex.Matches(rest, "(\\w+)\\s*=\\s*(?:\"([^\"]*)\"|([^,\\s]*))"))
                 p[a.Groups[1].Value] = a.Groups[2].Success ? a.Groups[2].Value : a.Groups[3].Value;
-            string err = "ack " + (obj == "" ? verb : target.StartsWith("config") ? "config" : obj) + " $status=ERR";
+            string err = "ack " + (obj == "" ? verb : obj) + " $status=ERR";
 
             lock (Model)
             try
@@ -128,7 +128,7 @@ namespace VxServerStandIn
                 if (target == "cc")
                     return System(c, verb, rest, p) ?? err;
                 if (target.StartsWith("config"))
-                    return Config(verb, obj, index) ?? err;
+                    return Config(verb, obj, index) ?? "ack config $status=ERR";
                 if (verb == "select" && target == "studio")
                 {
                     Studio found = Model.Studios.FirstOrDefault(s => p.ContainsKey("id") && s.Id.ToString() == p["id"]);
