@@ -45,7 +45,7 @@ namespace CSharp.Tests
             using (var talent = new VxStudio(server.Address, "user", "pw", 1, "Talent", TimeSpan.FromSeconds(3)))
             {
                 Assert.True(screener.Connect() && talent.Connect());
-                Assert.Equal("Studio A", talent.CurrentStudioName);
+                Assert.True(SpinWait.SpinUntil(() => talent.CurrentStudioName == "Studio A", 3000));
                 Assert.Equal("Drive", screener.GetShows()[2]);
                 screener.SetShow(2);
                 Assert.True(SpinWait.SpinUntil(() => talent.CurrentShowID == 2, 3000));
