@@ -72,6 +72,9 @@ namespace VelroTo.VX
             ESTABLISHED,
             TERMINATED,
             NONE,
+            // Names 009 uses (VB ignores case, so Idle, Dialing, Accepting, Established, Terminated, None need none).
+            RingingIn = RINGING_IN, RingingOut = RINGING_OUT, Incoming = RINGING_IN, LinkingInProgressAlternate = RINGING_OUT,
+            SwitchToLiveIfbHybrid = DIALING, SwitchToLiveMasterHybrid = ACCEPTING, SwitchToLive = ESTABLISHED, CallLinked = ESTABLISHED,
         }
 
         /// <summary>
@@ -94,6 +97,15 @@ namespace VelroTo.VX
             USED_EW,
             ON_AIR_BUSY,
             NONE,
+            // Names 009 uses (VB ignores case, so Idle, Seized, Busy, None need none). CallProviderVx's own names go by
+            // what it does in each: a call first seen ringing is received (LineScreening); CallOnHold and LineLocked put
+            // the call on its hybrid's device; LineTalking and CommentTalk on the handset or the vSet that seized it;
+            // CommentOnAir marks it screened (ready); EnteringAddressBookNumber holds it on no device.
+            RingingIn = RINGING_IN, OnAir = ON_AIR, OnHandset = ON_HANDSET, OnHold = ON_HOLD, OnHoldReady = ON_HOLD_READY,
+            OnAirLocked = ON_AIR_LOCKED, SeizedEw = SEIZED_EW, OnHandsetEw = ON_HANDSET_EW, UsedEw = USED_EW, Complete = NONE,
+            LineIdle = IDLE, CallDropped = BUSY, LineUnavailable = USED_EW, LineScreening = RINGING_IN, CallOnHold = ON_AIR,
+            LineLocked = ON_AIR_LOCKED, LineTalking = ON_HANDSET, CommentTalk = SEIZED, EnteringAddressBookNumber = ON_HOLD,
+            CommentOnAir = ON_HOLD_READY, LineOnAir = ON_AIR_BUSY, CallOnHoldToSeizingManager = SEIZED_EW,
         }
     }
 }

@@ -8,6 +8,11 @@ Public MustInherit Class CallProvider
         NotSet
         Talent
         Producer
+        ModeProducer = Producer
+        FreeAccess
+        Locking
+        ManualAnswerNoScreenAware
+        ManualAnswerScreenAware
     End Enum
     Enum DeviceOperationMode
         NotSet

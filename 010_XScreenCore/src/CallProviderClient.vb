@@ -478,7 +478,7 @@ Public MustInherit Class CallProviderClient
         MyBase.Dispose(disposing)
     End Sub
 
-    Public Overrides Sub DirectoryEntryChanged(ByVal e As VelroTo.Common.DirectoryEntryEventArgs)
+    Public Overrides Sub DirectoryEntryChanged(ByVal e As DirectoryEntryEventArgs)
         SendAsyncCommand(New CtoSEvents(CtoSEvents.MethodType.DirectoryEntryChanged, e))
     End Sub
 

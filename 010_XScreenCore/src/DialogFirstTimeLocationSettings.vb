@@ -107,13 +107,13 @@ Public Class DialogFirstTimeLocationSettings
         ' Reset so the waiting loop keeps polling until this run succeeds.
         _Done = False
         Dim WebService As New WebClient
-        Dim address As String = "http://automation.whatismyip.com/n09230945.asp"
+        Dim address As String = IniFile.GetIniSetting(Globals.SettingsInifile, "regional", "ipLookupUrl", "http://automation.whatismyip.com/n09230945.asp")
         Dim encoding As New UTF8Encoding()
         Try
             Log.General.WriteLine("Looking up external facing IP address from {0}", address)
             Dim myip As String = encoding.GetString(WebService.DownloadData(address))
             If myip.Trim() <> String.Empty Then
-                address = String.Format("http://api.ipinfodb.com/v2/ip_query.php?key=YOUR_IPINFODB_API_KEY&ip={0}&timezone", myip.Trim())
+                address = String.Format(IniFile.GetIniSetting(Globals.SettingsInifile, "regional", "geoLookupUrl", "http://api.ipinfodb.com/v2/ip_query.php?key=YOUR_IPINFODB_API_KEY&ip={0}&timezone"), myip.Trim())
                 ' Only the part before '?' is logged, so the query string with the key stays out
                 ' of the log.
                 Log.General.WriteLine("Looking up geographical information for IP address {0} from {1}", myip.Trim(), address.Split("?"c)(0))

@@ -62,7 +62,7 @@ Public MustInherit Class FormDevices
                         If audioDevice IsNot Nothing Then audioDevice.OutputDebugAudio = Globals.OutputDebugAudio
                     End If
                 Catch exp As Exception
-                    Log.General.WriteError("AddDevice - {0}", exp.ToString)
+                    VelroTo.Common.Log.General.WriteError("AddDevice - {0}", exp.ToString)
                     audioDevice = Nothing
                     ' If creating the audio device fails, the error is shown and the device is not
                     ' added at all.

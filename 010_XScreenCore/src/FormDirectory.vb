@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Data.sqlclient
+Imports SortOrder = System.Windows.Forms.SortOrder
 Imports XScreen.Core.Data
 
 Public Class FormDirectory

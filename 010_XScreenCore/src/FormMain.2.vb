@@ -34,7 +34,7 @@ Partial Public MustInherit Class FormMain
     Private _BuddyMainConnectionOk As Boolean = False
     Private _RemoteInterfaces As New List(Of RemoteInterface)
     Private _RestartOnVisibluStopped As Boolean = True
-    Private _nextClicked As Boolean = False
+    Protected _nextClicked As Boolean = False
 
     Protected WithEvents _CallProvider As CallProvider
 
@@ -48,6 +48,7 @@ Partial Public MustInherit Class FormMain
 
     Public Sub New()
         InitializeComponent()
+        DockPanelMain.Theme = New WeifenLuo.WinFormsUI.Docking.VS2005Theme()
         ' The window stays out of the taskbar while it is hidden during start-up. ShowForm turns
         ' this back on once the window is actually shown.
         Me.ShowInTaskbar = False

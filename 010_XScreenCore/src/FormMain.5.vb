@@ -75,7 +75,7 @@ Partial Public MustInherit Class FormMain
 
 	Private Sub _DirectoryDock_DialSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles _DirectoryDock.DialSelected
 		If _DirectoryDock.SelectedEntry IsNot Nothing Then
-			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_DirectoryDock.SelectedEntry.Number, AudioControl.DefaultCodec)
+			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_DirectoryDock.SelectedEntry.Number, Globals.AudioControl.DefaultCodec)
 		End If
 	End Sub
 
@@ -87,7 +87,7 @@ Partial Public MustInherit Class FormMain
 
 	Private Sub _CallDetailsDock_Dial(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CallDetailsDock.Dial
 		If _CallDetailsDock.CurrentCall IsNot Nothing AndAlso Not String.IsNullOrEmpty(_CallDetailsDock.CurrentCall.Number) Then
-			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_CallDetailsDock.CurrentCall.Number, AudioControl.DefaultCodec)
+			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_CallDetailsDock.CurrentCall.Number, Globals.AudioControl.DefaultCodec)
 		End If
 	End Sub
 
@@ -321,9 +321,9 @@ Partial Public MustInherit Class FormMain
                    _Server.CallProvider.ClearProviders()
                    _DevicesDock.RemoveDevices()
 
-                   AudioControl.Dispose()
-                   AudioControl = Globals.InitAudioControl(Me.Handle, IsBuddy, Devices)
-                   AudioControl.ShowDiagnostics(Me, SettingsInifile, Devices, MOHs, AddressOf Globals.GetDeviceParameters, AddressOf Globals.GetMohParameters)
+                   Globals.AudioControl.Dispose()
+                   Globals.AudioControl = Globals.InitAudioControl(Me.Handle, IsBuddy, Devices)
+                   Globals.AudioControl.ShowDiagnostics(Me, SettingsInifile, Devices, MOHs, AddressOf Globals.GetDeviceParameters, AddressOf Globals.GetMohParameters)
 
                    ' Restart after diagnostics, and also after a failure, so devices and
                    ' providers are rebuilt from the updated settings.
@@ -346,10 +346,10 @@ Partial Public MustInherit Class FormMain
                Dim localConnection As String = IniFile.GetIniSetting(SettingsInifile, SettingsKey, "localConnection", "")
                Dim localAddress As Net.IPAddress = Nothing
                If Not String.IsNullOrEmpty(localConnection) Then
-                   localAddress = Helper.LookupLocalIp4(localConnection)
+                   localAddress = VelroTo.Net.Helper.LookupLocalIp4(localConnection)
                End If
                If localAddress Is Nothing Then
-                   Dim adapterInfo As Dictionary(Of String, Net.IPAddress) = Helper.GetAvailableNetworkAdapters()
+                   Dim adapterInfo As Dictionary(Of String, Net.IPAddress) = VelroTo.Net.Helper.GetAvailableNetworkAdapters()
                    If adapterInfo.Count = 1 Then
                        For Each ip As Net.IPAddress In adapterInfo.Values
                            SetLocalIP(ip)

@@ -101,7 +101,7 @@ Partial Public MustInherit Class FormMain
 
     Protected MustOverride Function CreateFormDevices() As FormDevices
 
-    Protected MustOverride Function GetLicenseId() As VelroTo.Common.ILicenseId
+    Protected MustOverride Function GetLicenseId() As ILicenseId
 
     Protected MustOverride Sub CloseCallsOnLocalDevices()
 

@@ -216,6 +216,12 @@ Public Class VirtualLine
         held
         held_screened
         active_locked
+        Unknown = idle
+        Ready = held_screened
+        OnHold = held
+        InUse = active
+        Locked = active_locked
+        ActiveLocked = active_locked
     End Enum
     Public Property State() As LineState
         Get

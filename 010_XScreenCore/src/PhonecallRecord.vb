@@ -4,7 +4,7 @@
 ''' LookupLocation does.
 ''' </summary>
 <Serializable(), System.ComponentModel.DefaultProperty("Point")> _
-Public Class PhonecallRecord
+Partial Public Class PhonecallRecord
 
 #Region " Events "
 

@@ -16,4 +16,5 @@ Public Enum SettingsPageType
     Web
     Image
     XScreen
+    XScreenSettings = XScreen
 End Enum

@@ -5,6 +5,10 @@ Public Class SoloToolstrip
 
     Private Const WM_MOUSEACTIVATE As Integer = &H21
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         ' Takes focus on the click that activates the window, then lets ToolStrip handle the
         ' message normally.

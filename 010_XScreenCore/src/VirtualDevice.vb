@@ -21,6 +21,13 @@ Public Class VirtualDevice
         Headset
         Hybrid
 
+        BuddyNx
+        BuddyVx
+        ClientDevice
+        TalentOrDirector
+        VirtualHandset
+        Phone
+        VSet
     End Enum
 
     Public DeviceType As DeviceTypes = DeviceTypes.None
@@ -486,7 +493,7 @@ Public Class VirtualDevice
         RaiseEvent DeviceConnectionStateChanged(Me, New DeviceConnectionStateChangedEventArgs(Me, connectionState))
     End Sub
 
-    Public Sub AddSession(ByVal line As VirtualLine, ByVal setEstablished As Boolean, ByVal localAudioEndpoint As IPEndPoint)
+    Public Sub AddSession(ByVal line As VirtualLine, ByVal setEstablished As Boolean, Optional ByVal localAudioEndpoint As IPEndPoint = Nothing)
 
         Try
 

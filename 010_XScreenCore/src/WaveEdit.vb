@@ -28,7 +28,7 @@ Public Class WaveEdit
 
         Windows.Forms.Cursor.Current = Cursors.WaitCursor
         If String.IsNullOrEmpty(ExternalEditor) Then
-            If (AudioControl.Type = AudioControl.AudioControlType.MediaSuite) Then
+            If (Globals.AudioControl.Type = AudioControl.AudioControlType.MediaSuite) Then
                 WaveEdit.EditWavMediaSuite(fileName, deleteAtEnd)
             End If
         Else
@@ -47,7 +47,7 @@ Public Class WaveEdit
             Dim dlg As Windows.Forms.Form
             Try
                 Log.General.WriteLine("Editing file '{0}'", tempFn)
-                Dim ac As AudioControlMediaSuite = CType(AudioControl, AudioControlMediaSuite)
+                Dim ac As AudioControlMediaSuite = CType(Globals.AudioControl, AudioControlMediaSuite)
                 Dim playbackDevice As String
 
                 Log.General.WriteLine("Global playback device - " + EditorPlaybackDevice)

@@ -182,6 +182,8 @@ End Class
         added
         modified
         removed
+        Remove = removed
+        Disconnected = modified
     End Enum
 
     Public Enum PropertyType
@@ -199,6 +201,8 @@ End Class
         Age
         ScreenedButtonEnabled
         AgeCategory
+        AllowScreening
+        Hold
     End Enum
 
     Private _DbCallGuid As Guid

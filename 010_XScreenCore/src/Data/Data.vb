@@ -57,7 +57,7 @@ Public Class [Call]
     ''' This turns one property change into a single-column update. Each conversion throws if
     ''' propertyValue cannot be converted to the target type.
     ''' </summary>
-    Public Shared Sub UpdateCallProperty(ByVal dbCallGuid As Guid, ByVal propertyName As XScreen.Core.Data.CallLogEventArgs.PropertyType, ByVal propertyValue As Object)
+    Public Shared Sub UpdateCallProperty(ByVal dbCallGuid As Guid, ByVal propertyName As XScreen.Core.CallLogEventArgs.PropertyType, ByVal propertyValue As Object)
         Select Case propertyName
             Case CallLogEventArgs.PropertyType.Name
                 UpdateName(dbCallGuid, CStr(propertyValue))

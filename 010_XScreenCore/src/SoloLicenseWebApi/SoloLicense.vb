@@ -64,7 +64,7 @@ Namespace SoloLicenseWebApi
             MyBase.New
             ' This is the default endpoint. Callers aiming at another server assign Url
             ' afterwards, which runs the credential check in the Url setter.
-            Me.Url = "http://licensing.example/api/sololicense.asmx"
+            Me.Url = VelroTo.Common.Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "licensing", "url", "http://licensing.example/api/sololicense.asmx")
             ' A localhost endpoint on port 1024 or above gets the process's default credentials
             ' automatically. The flag stays false so that a later move to a remote URL can
             ' withdraw them. With the URL assigned above, the Else branch runs instead.

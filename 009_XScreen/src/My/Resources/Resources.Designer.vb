@@ -46,6 +46,24 @@ Namespace My.Resources
             End Set
         End Property
         
+        Public ReadOnly Property ModeFullControl() As String
+            Get
+                Return ResourceManager.GetString("ModeFullControl", resourceCulture)
+            End Get
+        End Property
+        
+        Public ReadOnly Property ModeProducer() As String
+            Get
+                Return ResourceManager.GetString("ModeProducer", resourceCulture)
+            End Get
+        End Property
+        
+        Public ReadOnly Property ModeScreener() As String
+            Get
+                Return ResourceManager.GetString("ModeScreener", resourceCulture)
+            End Get
+        End Property
+        
         Public ReadOnly Property XScreenCallProvConnFailMessage() As String
             Get
                 Return ResourceManager.GetString("XScreenCallProvConnFailMessage", resourceCulture)
