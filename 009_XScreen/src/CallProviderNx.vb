@@ -244,7 +244,7 @@ Public Class CallProviderNx
 
     End Sub
 
-    Private Sub LockCall(ByVal line As VirtualLine, ByVal device As VirtualDevice)
+    Private Overloads Sub LockCall(ByVal line As VirtualLine, ByVal device As VirtualDevice)
 
         ' A handset in free access mode takes no lock. In locking mode the director line
         ' button is posted instead.

@@ -10,6 +10,7 @@ Imports XScreen.Core.VirtualDevice
 Imports XScreen.Core.VirtualLine
 Imports XScreen.Core.CallLogEventArgs
 Imports VelroTo.Common
+Imports Guid = System.Guid
 
 ''' <summary>
 ''' Call provider for VX/iQ studios. Maps VX lines to VirtualLines and hybrids, the master handset
@@ -280,7 +281,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
         End If
 
         If _VoipPhones IsNot Nothing Then
-            For Each audioDevice In _VoipPhones.Values
+            For Each audioDevice As BuddyVoipPhone In _VoipPhones.Values
                 audioDevice.VxHandset.Dispose()
                 audioDevice.VxHandset = Nothing
                 audioDevice.VxStudio.Dispose()
@@ -374,7 +375,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
     Private Sub Line_SetDialingCli(sender As Object, e As SetDialingCliEventArgs)
 
         Dim line As Core.VirtualLine = sender
-        Dim vxLine = _Vx.Studio.Lines(line.LineNumber - 1)
+        Dim vxLine = _Vx.Studio.Lines(line.LineNumber)
         vxLine.CLI = e.Cli
 
     End Sub
@@ -626,7 +627,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
     ''' <summary>
     ''' Always holds through the master studio, whatever device has the call.
     ''' </summary>
-    Public Sub HoldLine(ByVal line As VirtualLine)
+    Public Overloads Sub HoldLine(ByVal line As VirtualLine)
 
         _VxStudio.HoldLine(line.LineNumber, line.PhonecallSession.Phonecall.Screened)
         RemoveCallFromVxVoipDevice(line.PhonecallSession)
@@ -1000,7 +1001,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
             If prompt Or Not (String.IsNullOrEmpty(defValue) = False AndAlso
                 Vx.AllStudios.ContainsValue(defValue)) Then
                 defValue = String.Empty
-                BringToFront(dialog.Handle)
+                Core.Globals.BringToFront(dialog.Handle)
                 result = dialog.ShowDialog(_Owner)
             End If
             Select Case result
@@ -1067,7 +1068,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
             If prompt Or Not (String.IsNullOrEmpty(defValue) = False AndAlso
                 _Vx.Shows.ContainsValue(defValue)) Then
                 defValue = String.Empty
-                BringToFront(dialog.Handle)
+                Core.Globals.BringToFront(dialog.Handle)
                 result = dialog.ShowDialog(_Owner)
             End If
             Select Case result

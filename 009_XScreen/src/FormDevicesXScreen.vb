@@ -31,7 +31,7 @@ Public Class FormDevicesXScreen
         If virtualDevice.OwnerIndex = 0 Then Return Nothing
 
         Select Case Globals.LivewireStreamMethod
-            Case IApplicationType.LivewireStreamMethodType.LivewireControlPort
+            Case IApplicationType.LivewireStreamMethodType.LWCP
                 ' Both directions must be known. The air address feeds WaveIn and the caller
                 ' address feeds WaveOut.
                 If _SourcesVx.ContainsKey(virtualDevice.OwnerIndex) AndAlso _DestinationsVx.ContainsKey(virtualDevice.OwnerIndex) Then
@@ -43,7 +43,7 @@ Public Class FormDevicesXScreen
                     Log.General.WriteWarning("No Livewire source found for device {0}", virtualDevice.OwnerIndex)
                 End If
 
-            Case IApplicationType.LivewireStreamMethodType.CallProviderQuery
+            Case IApplicationType.LivewireStreamMethodType.TCP
                 If _Sources.ContainsKey(virtualDevice.OwnerIndex) AndAlso _Destinations.ContainsKey(virtualDevice.OwnerIndex) Then
                     Dim RTPE = GetValue("RTPE", _Sources(virtualDevice.OwnerIndex))
                     ' The source is used only when RTPE is exactly "1". A missing RTPE counts as
@@ -68,7 +68,7 @@ Public Class FormDevicesXScreen
 
     Private Sub QueryCallProviderForLWStreams()
         Select Case Globals.LivewireStreamMethod
-            Case IApplicationType.LivewireStreamMethodType.CallProviderQuery
+            Case IApplicationType.LivewireStreamMethodType.TCP
                 Try
                     Log.General.WriteLine("Querying LW streams - telnet method")
                     _Sources.Clear()
@@ -100,7 +100,7 @@ Public Class FormDevicesXScreen
                 Catch ex As Exception
                     Log.General.WriteError("Retrieving sources/destinations - {0}", ex.ToString)
                 End Try
-            Case IApplicationType.LivewireStreamMethodType.LivewireControlPort
+            Case IApplicationType.LivewireStreamMethodType.LWCP
                 Try
                     Log.General.WriteLine("Querying LW streams - LWCP method")
                     If TypeOf MyBase.CallProvider Is CallProviderVx Then

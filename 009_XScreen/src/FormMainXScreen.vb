@@ -31,6 +31,10 @@ Public Class FormMainXScreen
         End If
     End Sub
 
+    Protected Overrides Function CreateFormDevices() As FormDevices
+        Return New FormDevicesXScreen(_DockableBar, AddressOf Device_Clicked, Nothing)
+    End Function
+
     ''' <summary>
     ''' Failure to set up server devices ends the application.
     ''' </summary>
@@ -43,13 +47,13 @@ Public Class FormMainXScreen
     ''' </summary>
     Protected Overrides Function GetLicenseId() As ILicenseId
         Select Case Globals.CallProvider
-            Case IApplicationType.CallProvider.NX
+            Case IApplicationType.CallProvider.Nx
                 Return New LicenseIdNx()
-            Case IApplicationType.CallProvider.VIRTUAL_PLATFORM
+            Case IApplicationType.CallProvider.iQ
                 Return New LicenseIdVxIq
-            Case IApplicationType.CallProvider.DIGICON_3200
+            Case IApplicationType.CallProvider.Vx
                 Return New LicenseIdVx
-            Case IApplicationType.CallProvider.DIGICON_HX6
+            Case IApplicationType.CallProvider.HX6
                 Return New LicenseIdHX6
             Case Else
                 Return Nothing

@@ -239,7 +239,7 @@ Public MustInherit Class LicenseId
 
     Protected Sub New()
         ' Detect firmware check
-        Dim skipfirmwarecheck As Boolean = Convert.ToBoolean(IniFile.GetIniSetting(Globals.SettingsInifile, "xscreen", "skipfirmwarecheck", 0))
+        Dim skipfirmwarecheck As Boolean = CBool(IniFile.GetIniSetting(Globals.SettingsInifile, "xscreen", "skipfirmwarecheck", "0"))
         ' The ini value defaults to 0, which is false, so the hardware check runs unless it is
         ' explicitly disabled.
         If skipfirmwarecheck Then
@@ -267,7 +267,7 @@ Public Class LicenseIdVxIq
     ''' Get Call provider hardware MAC address
     ''' </summary>
     ''' <returns>Call provider MAC address</returns>
-    Protected Overrides ReadOnly Property CallProviderMacAddress() As String
+    Protected Overrides ReadOnly Property CallProviderMacAddress() As String Implements Core.ILicenseId.CallProviderMacAddress
         Get
             ' Detection repeats while the result is empty, so each access after a failure connects
             ' again and may reopen the settings dialog.

@@ -26,7 +26,7 @@ Public Class LicenseIdNx
     ''' Get Call provider hardware MAC address
     ''' </summary>
     ''' <returns>Call provider MAC address</returns>
-    Protected Overrides ReadOnly Property CallProviderMacAddress() As String
+    Protected Overrides ReadOnly Property CallProviderMacAddress() As String Implements Core.ILicenseId.CallProviderMacAddress
         Get
             If String.IsNullOrEmpty(_detectedCallProvMac) Then _detectedCallProvMac = GetCallProviderMacAddress()
             Return _detectedCallProvMac

@@ -33,6 +33,7 @@ Partial Class DialogSettings
         Me.radioBtnLocation = New System.Windows.Forms.RadioButton()
         Me.radioBtnWeb = New System.Windows.Forms.RadioButton()
         Me.radioBtnLayout = New System.Windows.Forms.RadioButton()
+        Me.radioBtnClock = New System.Windows.Forms.RadioButton()
         Me.radioBtnGPIO = New System.Windows.Forms.RadioButton()
         Me.radioBtnBuddy = New System.Windows.Forms.RadioButton()
         Me.radioBtnChat = New System.Windows.Forms.RadioButton()
@@ -75,6 +76,7 @@ Partial Class DialogSettings
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnLocation, 0, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnWeb, 0, 11)
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnLayout, 0, 8)
+        Me.TableLayoutPanel1.Controls.Add(Me.radioBtnClock, 0, 9)
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnGPIO, 0, 7)
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnBuddy, 0, 3)
         Me.TableLayoutPanel1.Controls.Add(Me.radioBtnChat, 0, 6)
@@ -132,6 +134,12 @@ Partial Class DialogSettings
         Me.radioBtnLayout.Name = "radioBtnLayout"
         Me.radioBtnLayout.TabStop = True
         Me.radioBtnLayout.UseVisualStyleBackColor = True
+        '
+        'radioBtnClock
+        '
+        resources.ApplyResources(Me.radioBtnClock, "radioBtnClock")
+        Me.radioBtnClock.Name = "radioBtnClock"
+        Me.radioBtnClock.UseVisualStyleBackColor = True
         '
         'radioBtnGPIO
         '
@@ -235,6 +243,7 @@ Partial Class DialogSettings
     Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents radioBtnHandset As System.Windows.Forms.RadioButton
     Friend WithEvents radioBtnLayout As System.Windows.Forms.RadioButton
+    Friend WithEvents radioBtnClock As System.Windows.Forms.RadioButton
     Friend WithEvents radioBtnGPIO As System.Windows.Forms.RadioButton
     Friend WithEvents radioBtnChat As System.Windows.Forms.RadioButton
     Friend WithEvents radioBtnData As System.Windows.Forms.RadioButton

@@ -367,7 +367,8 @@ Public Class DialogSettings
   Private Sub radioBtnLayout_CheckedChanged(sender As Object, e As EventArgs) Handles radioBtnLayout.CheckedChanged
     ToggleSelection(radioBtnLayout, SettingsPageType.Layout)
   End Sub
-  Private Sub radioBtnClock_CheckedChanged(sender As Object, e As EventArgs)
+  Private Sub radioBtnClock_CheckedChanged(sender As Object, e As EventArgs) Handles radioBtnClock.CheckedChanged
+    ToggleSelection(radioBtnClock, SettingsPageType.Clock)
   End Sub
   Private Sub radioBtnWeb_CheckedChanged(sender As Object, e As EventArgs) Handles radioBtnWeb.CheckedChanged
     ToggleSelection(radioBtnWeb, SettingsPageType.Web)

@@ -14,6 +14,7 @@ Partial Class FormLines
         AddHandler visualLine.VisualChanged, AddressOf CheckLongestHeld
         _Lines.Add(visualLine)
         FlowLayoutPanelLines.Controls.Add(visualLine)
+        _DockableBar.AddLine(visualLine)
     End Sub
 
     Public Sub RemoveLines()
@@ -22,6 +23,7 @@ Partial Class FormLines
             visualLine.Dispose()
         Next
         _Lines.Clear()
+        _DockableBar.RemoveLines()
     End Sub
 
 End Class

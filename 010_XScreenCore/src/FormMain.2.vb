@@ -354,9 +354,9 @@ Partial Public MustInherit Class FormMain
                 Log.General.WriteLine("Attempting application to display on {0}", _startScreen.DeviceName)
                 Dim h As Int32
                 h = Me.Handle.ToInt32
-                ' The window is resized to the whole working area of the chosen screen. A failure
-                ' is only logged, so the window still shows.
-                SetWindowPos(h, 0, _startScreen.WorkingArea.Location.X, _startScreen.WorkingArea.Location.Y, _startScreen.WorkingArea.Width, _startScreen.WorkingArea.Height, SWP_FRAMECHANGED)
+                ' The window is resized to the whole working area of the chosen screen (through
+                ' Windows Forms: USER32 does not exist under Mono). A failure is only logged.
+                Me.Bounds = _startScreen.WorkingArea
             End If
 
         Catch ex As Exception

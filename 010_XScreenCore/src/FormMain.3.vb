@@ -318,7 +318,7 @@ Partial Public MustInherit Class FormMain
     End Function
 
 
-    Protected Sub Device_Clicked(ByVal sender As Object, ByVal e As PhonecallMouseEventArgs)
+    Protected Sub Device_Clicked(ByVal sender As Object, ByVal e As PhonecallMouseEventArgs) Handles _DockableBar.DeviceClicked
         Try
             Dim vd As VisualDevice = CType(sender, VisualDevice)
             ProcessDeviceClick(vd.VirtualDevice, e)
@@ -478,7 +478,7 @@ Partial Public MustInherit Class FormMain
         Return True
     End Function
 
-    Private Sub Line_Clicked(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Line_Clicked(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _DockableBar.LineClicked
         Try
             VirtualLine_Clicked(CType(sender, VisualLine).VirtualLine, e)
         Catch ex As Exception

@@ -81,4 +81,126 @@ Partial Public MustInherit Class FormMain
         BeginInvoke(New MethodInvoker(AddressOf RestartApplication))
     End Sub
 
+    ''' <summary>
+    ''' F3 and the button set whether a device that must take a call drops, instead of holds, its call.
+    ''' </summary>
+    Private Sub ToolStripButtonDumpMode_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButtonDumpMode.CheckedChanged
+        If _CallProvider IsNot Nothing Then _CallProvider.DumpMode = ToolStripButtonDumpMode.Checked
+    End Sub
+
+    Private Sub _CallProvider_AcceptCallsChanged(ByVal sender As Object, ByVal e As AcceptCallsChangedEventArgs) Handles _CallProvider.AcceptCallsChanged
+        BeginInvoke(New ChangeAcceptCallsModeDelegate(Sub(args) SetAcceptCallsToolbarIcon()), e)
+    End Sub
+
+    ''' <summary>
+    ''' The sender is the line whose call the details dock is to show.
+    ''' </summary>
+    Private Sub _CallProvider_SwitchCallDetails(ByVal sender As Object, ByVal e As EventArgs) Handles _CallProvider.SwitchCallDetails
+        Dim line As VirtualLine = CType(sender, VirtualLine)
+        If line.HasSession Then BeginInvoke(New FormCallDetails.SetCallDelegate(AddressOf _CallDetailsDock.SetCall), line.PhonecallSession.Phonecall, line.PhonecallSession, True, True, True)
+    End Sub
+
+    ''' <summary>
+    ''' A buddy learns of a recording made on the master.
+    ''' </summary>
+    Private Sub _CallProvider_CallRecordingAvailable(ByVal sender As Object, ByVal e As CallRecordingEventArgs) Handles _CallProvider.CallRecordingAvailable
+        BeginInvoke(New OnRecordingAvailableClientDelegate(Sub(args) OnRecordingAvailable(args.AudioRecordingEventArgs)), e)
+    End Sub
+
+    Private Sub _DevicesDock_RecordingAvailable(ByVal sender As Object, ByVal e As PhoneBOX.Audio.RecordingAvailableEventArgs) Handles _DevicesDock.RecordingAvailable
+        BeginInvoke(New OnRecordingAvailableDelegate(AddressOf OnRecordingAvailable), e)
+    End Sub
+
+    ''' <summary>
+    ''' The dock panel stays hidden from the clearing of the lines until LinesAdded lays it out again.
+    ''' </summary>
+    Private Sub _CallProvider_LinesCleared(ByVal sender As Object, ByVal e As EventArgs) Handles _CallProvider.LinesCleared
+        BeginInvoke(New MethodInvoker(Sub() DockPanelMain.Visible = False))
+    End Sub
+
+    ''' <summary>
+    ''' The master has disconnected this buddy: no reconnecting, the user is told and the buddy exits.
+    ''' </summary>
+    Private Sub _CallProvider_ServerForcedDisconnect(ByVal sender As Object, ByVal e As EventArgs) Handles _CallProvider.ServerForcedDisconnect
+        If _Client IsNot Nothing Then RemoveHandler _Client.Disconnected, AddressOf _Client_Disconnected
+        BeginInvoke(New MethodInvoker(Sub()
+                                          BBMessageBox.Show("The master has disconnected this buddy.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                          ApplicationExit()
+                                      End Sub))
+    End Sub
+
+    Private Sub ToolStripButtonUpdate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButtonUpdate.Click
+        Globals.OpenUpdateWebsite(False)
+    End Sub
+
+    Private Sub ToolStripButtonDemo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButtonDemo.Click
+        _CallProvider.MakeDemoCall(String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the compact bar and minimises the main window; a second click hides the bar again.
+    ''' </summary>
+    Private Sub ToolStripButtonMini_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButtonMini.Click
+        _DockableBar.Visible = Not _DockableBar.Visible
+        If _DockableBar.Visible Then WindowState = FormWindowState.Minimized
+    End Sub
+
+    ''' <summary>
+    ''' Installs a licence file as /lic does; the restart checks it.
+    ''' </summary>
+    Private Sub LoadNewLicenseToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LoadNewLicenseToolStripMenuItem.Click
+        Using dialog As New OpenFileDialog With {.Filter = String.Format("Licence (*{0})|*{0}", Globals.LicenseExtension)}
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            IO.File.Copy(dialog.FileName, Globals.LicenseFile, True)
+        End Using
+        Globals.SignalRestart = True
+        ApplicationExit()
+    End Sub
+
+    ''' <summary>
+    ''' The admin password is kept as a SHA-256 hash in the ini; none is set at first.
+    ''' </summary>
+    Private Shared Function AdminPasswordHash(ByVal password As String) As String
+        Using sha As New Security.Cryptography.SHA256Managed
+            Return Convert.ToBase64String(sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(password)))
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Turning admin on asks for the admin password, if one is set; the Admin menu follows the check.
+    ''' </summary>
+    Private Sub EnableAdminToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles EnableAdminToolStripMenuItem.Click
+        Dim stored As String = IniFile.GetIniSetting(Globals.SettingsInifile, "admin", "password", "")
+        If Not EnableAdminToolStripMenuItem.Checked AndAlso stored <> "" Then
+            Using dialog As New DialogPassword
+                If AdminPasswordHash(dialog.ShowDialog()) <> stored Then
+                    BBMessageBox.Show(My.Resources.DialPasswordIncorrect, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
+            End Using
+        End If
+        EnableAdminToolStripMenuItem.Checked = Not EnableAdminToolStripMenuItem.Checked
+        AdminToolStripMenuItem.Enabled = EnableAdminToolStripMenuItem.Checked
+    End Sub
+
+    Private Sub ChangeAdminPasswordToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ChangeAdminPasswordToolStripMenuItem.Click
+        Using dialog As New DialogPassword
+            Dim password As String = dialog.ShowDialog()
+            If password <> "" Then IniFile.SaveIniSetting(Globals.SettingsInifile, "admin", "password", AdminPasswordHash(password))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Load layout lists the built-in layout and the saved ones each time the Tools menu opens.
+    ''' </summary>
+    Private Sub ToolStripDropDownButtonTools_DropDownOpening(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripDropDownButtonTools.DropDownOpening
+        LoadLayoutToolStripMenuItem.DropDownItems.Clear()
+        LoadLayoutToolStripMenuItem.DropDownItems.Add(Globals.DEFAULTLAYOUTNAME, Nothing, AddressOf LoadLayoutToolStripMenuItem_SubItemClick)
+        If IO.Directory.Exists(Log.CommonApplicationData) Then
+            For Each file As String In IO.Directory.GetFiles(Log.CommonApplicationData, "*.soloLayout")
+                LoadLayoutToolStripMenuItem.DropDownItems.Add(IO.Path.GetFileNameWithoutExtension(file), Nothing, AddressOf LoadLayoutToolStripMenuItem_SubItemClick)
+            Next
+        End If
+    End Sub
+
 End Class

@@ -534,8 +534,8 @@ Public NotInheritable Class Globals
 
     Public Shared Sub BringToFront(ByVal handle As IntPtr)
 
-        ' Windows can decline a foreground change requested by a background process.
-        SetForegroundWindow(handle)
+        ' Activates the window through Windows Forms: USER32 does not exist under Mono.
+        Control.FromHandle(handle).FindForm().Activate()
 
     End Sub
 

@@ -247,7 +247,7 @@ Public Class SettingsXScreen
 
     End Sub
 
-    Private Sub comboBoxDefaultStudio_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub comboBoxDefaultStudio_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles comboBoxDefaultStudio.SelectedIndexChanged
         PopDefaultVxShow()
     End Sub
 
