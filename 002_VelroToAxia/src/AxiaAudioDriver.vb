@@ -54,8 +54,8 @@ Public Class AxiaAudioDriver
         Send("ADD GPI")
     End Sub
 
-    Private Inputs(DualGPIOs - 1) As AxiaGpio
-    Private Outputs(DualGPIOs - 1) As AxiaGpio
+    Private Inputs(Short.MaxValue - 1) As AxiaGpio ' an Element's GPIO numbers are Livewire channels (1-32767), not 1-16
+    Private Outputs(Short.MaxValue - 1) As AxiaGpio
 
     Public Event Disconnected As EventHandler
     Public Event GpiStateChange As EventHandler(Of AxiaGpioStateChangeEventArgs)

@@ -1227,7 +1227,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
                                 ' For example, if the matching device is third in _Devices,
                                 ' hybridNumber ends at 2. With no seizing vSet it stays 0.
                                 hybridNumber = 0
-                                Dim seizingClient As vSetClient = vSetHook.GetClientBySeizedLineNumber(vxLine.LineNumber)
+                                Dim seizingClient As vSetClient = If(vSetHook Is Nothing, Nothing, vSetHook.GetClientBySeizedLineNumber(vxLine.LineNumber))
 
                                 If seizingClient IsNot Nothing Then
 
@@ -1420,7 +1420,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
                     ' Only linked calls are recovered this way. A call with no device in any other
                     ' state stays unshown.
-                    If vxLine.CallState = VxStudioLineStateChangedEventArgs.VxCallState.CallLinked Then
+                    If vxLine.CallState = VxStudioLineStateChangedEventArgs.VxCallState.CallLinked AndAlso vSetHook IsNot Nothing Then
 
 
                         Dim seizingClient As vSetClient = vSetHook.GetClientBySeizedLineNumber(vxLine.LineNumber)

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' A call on a VX line. It starts not established; CallProviderVx establishes it once the line is
-''' past ringing. received is True for a call first seen ringing in.
+''' past ringing. received is True for a call first seen ringing in. Its call record is made in the
+''' Call table at once, filled from the caller's last call.
 ''' </summary>
 <Serializable()>
 Public Class PhonecallSessionVx
@@ -12,6 +13,10 @@ Public Class PhonecallSessionVx
     Public Sub New(ByVal received As Boolean, ByVal cli As String, ByVal service As Service, ByVal lineNumber As Integer)
         MyBase.New(Now, received, False, cli, service.ProfileName, lineNumber)
         Me.LineNumber = lineNumber
+        Dim last As New PhonecallRecord(Guid.Empty)
+        If PreviousCallData IsNot Nothing Then last = New PhonecallRecord(PreviousCallData)
+        SetPhonecall(New PhonecallRecord(Data.Call.CreateCallRecord(Now, GetCLI, received, last.Name, last.Location, last.Point, last.Category, last.PostalAddress, Data.CoreDataProvider.DataGroup, service.ProfileName, last.Gender, last.AgeRating, last.Rating)) With
+                     {.Number = GetCLI, .Inbound = received, .Name = last.Name, .Location = last.Location, .Point = last.Point, .Category = last.Category, .PostalAddress = last.PostalAddress, .Gender = last.Gender, .AgeRating = last.AgeRating, .Rating = last.Rating, .AlertLevel = last.AlertLevel})
     End Sub
 
     ''' <summary>The audio does not pass through XScreen, so there is no jitter to report.</summary>

@@ -9,7 +9,7 @@ Public Class VoipVxPhone
 
     ''' <param name="extensions">Names the phone: its "in/out" extensions, or the handset's line id.</param>
     Public Sub New(ByVal extensions As String)
-        AudioDevice = New PhoneBOX.Audio.AudioDevice(String.Format("VX softphone {0}", extensions), Core.Globals.AudioFolder, 16, 8000, 1)
+        AudioDevice = New PhoneBOX.Audio.AudioDeviceHandset(String.Format("VX softphone {0}", extensions), Core.Globals.AudioFolder, Core.Globals.SupportedCodecs, Nothing)
     End Sub
 
     Public Sub StartAudio(ByVal e As StartAudioEventArgs)

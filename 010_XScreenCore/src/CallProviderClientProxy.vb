@@ -693,7 +693,7 @@ SignalWaiting:
         SendAsyncCommand(New StoCLineCommand(vl.GUID, StoCLineCommand.MethodType.PhonecallPropertyChanged, e))
     End Sub
     Public Sub ServerDisconnect()
-        SendAsyncCommand(New StoCEvents(StoCEvents.MethodType.ServerDisconnect, EventArgs.Empty))
+        SendCommand(New StoCEvents(StoCEvents.MethodType.ServerDisconnect, EventArgs.Empty))
     End Sub
 
     Public Sub CallRecordingAvailable(ByVal sender As Object, ByVal e As CallRecordingEventArgs)

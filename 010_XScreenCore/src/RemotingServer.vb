@@ -51,7 +51,7 @@ Public MustInherit Class RemotingServer
             tcpClient.startListening(False)
             ThreadPool.QueueUserWorkItem(AddressOf SendConfirmConnected, client)
         Catch ex As Exception
-            ThreadPool.QueueUserWorkItem(AddressOf SendAllBuddiesInUse, client)
+            SendAllBuddiesInUse(client)
             Log.General.WriteWarning("Error during ClientConnected - {0} - disconnect client", ex.Message)
             If client IsNot Nothing Then DisconnectClient(client)
             Throw

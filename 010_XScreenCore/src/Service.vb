@@ -11,7 +11,7 @@ Public MustInherit Class Service
         registered
         noRegister
         LineIdle
-        Ready
+        Ready = registered
     End Enum
 
     Public Property ProfileName() As String

@@ -9,9 +9,12 @@ Public Class AudioDevice
     Implements IDisposable
 
     Public Event AvailabiltyChanged As EventHandler
-    ' Dial and HangUp come from a handset's own signalling, which the stand-in does not have.
+    ' Dial and HangUp come from a handset's own signalling (AudioDeviceHandset ends calls; it dials none).
     Public Event Dial As EventHandler(Of DialEventArgs)
     Public Event HangUp As EventHandler(Of SessionEventArgs)
+    Protected Sub OnHangUp(sessionGuid As Guid)
+        RaiseEvent HangUp(Me, New SessionEventArgs(sessionGuid))
+    End Sub
     Public Event LocalAudioEndpointChanged As EventHandler(Of EndPointChangedEventArgs)
     Public Event RecordingAvailable As EventHandler(Of RecordingAvailableEventArgs)
     Public Event WaveOutLevel As EventHandler(Of WaveLevelEventArgs)
@@ -157,25 +160,6 @@ Public Class AudioDevice
             StopAudio(sessionGuid)
         Next
     End Sub
-End Class
-
-''' <summary>A SIP handset position: the handset's own call (its SDP offer), the codecs it takes and the address it is reached on from outside.</summary>
-Public Class AudioDeviceHandset
-    Inherits AudioDevice
-
-    Public Class HandsetCall
-        Public Property RemoteSDPBody As String
-    End Class
-
-    Public Sub New(name As String, folder As String, supportedCodec As List(Of CodecDefinition.Codecs), externalIp As IPAddress)
-        MyBase.New(name, folder, 16, 8000, 1)
-        Me.SupportedCodec = supportedCodec
-        Me.ExternalIp = externalIp
-    End Sub
-
-    Public ReadOnly Property HandsetSession As New HandsetCall
-    Public ReadOnly Property SupportedCodec As List(Of CodecDefinition.Codecs)
-    Public ReadOnly Property ExternalIp As IPAddress
 End Class
 
 ''' <summary>A recording in progress: raw little-endian PCM in the device's format.</summary>

@@ -8,7 +8,7 @@ Public Class [Call]
         ' When Globals.IsBuddy is set, the record is created through the remote CoreClientData
         ' connection and the local database is not used.
         If Globals.IsBuddy Then
-            CoreDataProvider.CoreClientDataConnection.CoreClientData.CreateCallRecord(startTime, number, inbound, name, location, point, category, postalAddress, soloGroup, lineGroup, gender, age, rating)
+            Return CoreDataProvider.CoreClientDataConnection.CoreClientData.CreateCallRecord(startTime, number, inbound, name, location, point, category, postalAddress, soloGroup, lineGroup, gender, age, rating)
         Else
             Using command As New KiteCommandProvider("INSERT INTO Call(CallGuid, StartTime,[Number],Inbound,[name],location,point,category,postalAddress,soloGroup,lineGroup,gender,age, rating) VALUES(@CallGuid,@StartTime,@Number,@Inbound,@name,@location,@point,@category,@postalAddress,@soloGroup,@lineGroup,@gender,@age, @rating);")
                 ' The write is given one second before the command times out.
