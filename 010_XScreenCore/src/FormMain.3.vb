@@ -623,7 +623,7 @@ Partial Public MustInherit Class FormMain
         If dialogSaveLayout.ShowDialog(Me) = DialogResult.OK Then
             ' The typed name becomes the file name in the common application data folder. Loading
             ' builds the same path, so the two must stay in step.
-            Dim layoutFileName = Log.CommonApplicationData & "\" & dialogSaveLayout.TextBoxLayoutname.Text & ".soloLayout"
+            Dim layoutFileName = Path.Combine(Log.CommonApplicationData, dialogSaveLayout.TextBoxLayoutname.Text & ".soloLayout")
             Dim output As New MemoryStream
             ' The layout is written to memory first so a comment can be added before the file is
             ' saved.
@@ -680,7 +680,7 @@ Partial Public MustInherit Class FormMain
         If menuItem.Text = "(Default)" Then
             LoadDockForms("(Default)", 0)
         Else
-            LoadDockForms(Log.CommonApplicationData & "\" & menuItem.Text & ".soloLayout", 0)
+            LoadDockForms(Path.Combine(Log.CommonApplicationData, menuItem.Text & ".soloLayout"), 0)
         End If
     End Sub
 

@@ -215,64 +215,7 @@ Public Class AudioJobsTests
     End Sub
 
 
-    ''' <summary>The main form without its start-up (licence, network, audio), as FormMainTests builds it; its device dock gives every device a real audio device.</summary>
-    Private Class MainForm
-        Inherits FormMain
-        Public Sub New(provider As CallProvider)
-            _DockableBar = New DockableBarSolo()
-            _CallLogDock = New FormCallLog()
-            _DirectoryDock = New FormDirectory()
-            _ChatDock = New FormChat()
-            _CallDetailsDock = New FormCallDetails()
-            _LinesDock = New FormLines(Nothing, Nothing, Nothing, Nothing, Nothing, _DockableBar)
-            _DevicesDock = CreateFormDevices()
-            _DevicesDock.CallProvider = provider
-            _CallProvider = provider
-            _CallLogDock.Handle.ToInt64()   ' as when the layout shows the docks: the call log takes BeginInvoke
-        End Sub
-        Public ReadOnly Property Editor As ToolStripDropDownButton
-            Get
-                Return CType(CType(Controls.Find("ToolStripMain", True).Single(), ToolStrip).Items.Find("ToolStripButtonEditor", True).Single(), ToolStripDropDownButton)
-            End Get
-        End Property
-        ''' <summary>Lets go of the provider, whose events the form would otherwise still take after it is closed.</summary>
-        Public Sub Release()
-            _CallProvider = Nothing
-        End Sub
-        Public Sub Run(method As String, ParamArray args As Object())
-            GetType(FormMain).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Me, args)
-        End Sub
-        Protected Overrides Sub OnLoad(e As EventArgs)
-        End Sub
-        Protected Overrides Sub InitRemotingServer(port As Integer)
-        End Sub
-        Protected Overrides Function CreateRemotingClient(server As String, port As Integer) As RemotingClient
-            Return Nothing
-        End Function
-        Protected Overrides Sub InitServerDevicesFailed()
-        End Sub
-        Protected Overrides Function CreateFormDevices() As FormDevices
-            Return New AudioDevices(_DockableBar)
-        End Function
-        Protected Overrides Function GetLicenseId() As ILicenseId
-            Return Nothing
-        End Function
-        Protected Overrides Sub CloseCallsOnLocalDevices()
-        End Sub
-        Protected Overrides Function CallExistsOnLocalDevice() As Boolean
-            Return False
-        End Function
-    End Class
 
-    Private Class AudioDevices
-        Inherits FormDevices
-        Public Sub New(bar As DockableBarSolo)
-            MyBase.New(bar, Nothing, Nothing)
-        End Sub
-        Protected Overrides Function CreateAudioDevice(virtualDevice As VirtualDevice) As AudioDevice
-            Return New AudioDevice("Device " & virtualDevice.OwnerIndex, Globals.AudioFolder, 16, 8000, 1)
-        End Function
-    End Class
 
     Private Shared Sub SetGlobal(name As String, value As Object)
         GetType(Globals).GetField(name, BindingFlags.Public Or BindingFlags.Static).SetValue(Nothing, value)   ' read-only fields Globals fills from the ini once
@@ -294,7 +237,7 @@ Public Class AudioJobsTests
         TestSupport.OnUiThread(
             Sub()
                 Dim provider As New TestProvider()
-                Using form As New MainForm(provider)
+                Using form As New TestForm(provider, True)
                     form.Show()
                     Dim device As New VirtualDevice(Drawing.Color.Aqua, Globals.ClientGuid, 0, "", 1, VirtualDevice.DeviceTypes.Phone) With {.Handset = True}
                     provider.OnDeviceAdded(New DeviceEventArgs(device, Nothing, True))
@@ -359,7 +302,7 @@ Public Class AudioJobsTests
             Next
             TestSupport.OnUiThread(
                 Sub()
-                    Using form As New MainForm(master.Server.CallProvider)
+                    Using form As New TestForm(master.Server.CallProvider, True)
                         form.Run("_TimerPurge_Elapsed", Nothing, Nothing)
                         form.Release()
                     End Using

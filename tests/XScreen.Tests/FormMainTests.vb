@@ -13,66 +13,7 @@ Imports XScreen.Core
 <Collection("XScreen.Core Globals")>
 Public Class FormMainTests
 
-    ''' <summary>The program's main form without its start-up (licence, network, audio); the docks are made as Load makes them.</summary>
-    Private Class TestForm
-        Inherits FormMain
 
-        Public Sub New(provider As CallProvider)
-            _DockableBar = New DockableBarSolo()
-            _CallLogDock = New FormCallLog()
-            _DirectoryDock = New FormDirectory()
-            _ChatDock = New FormChat()
-            _CallDetailsDock = New FormCallDetails()
-            _LinesDock = New FormLines(Nothing, Nothing, Nothing, Nothing, Nothing, _DockableBar)
-            _DevicesDock = CreateFormDevices()
-            _CallProvider = provider
-        End Sub
-
-        Public ReadOnly Property Docks As DockContent()
-            Get
-                Return {_LinesDock, _DevicesDock, _CallDetailsDock, _CallLogDock, _DirectoryDock, _ChatDock, _ClockDock}
-            End Get
-        End Property
-
-        Public Function Item(name As String) As ToolStripItem
-            Return CType(Controls.Find("ToolStripMain", True).Single(), ToolStrip).Items.Find(name, True).Single()
-        End Function
-
-        Public Sub Run(method As String, ParamArray args As Object())
-            GetType(FormMain).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Me, args)
-        End Sub
-
-        Protected Overrides Sub OnLoad(e As EventArgs)
-        End Sub
-        Protected Overrides Sub InitRemotingServer(port As Integer)
-        End Sub
-        Protected Overrides Function CreateRemotingClient(server As String, port As Integer) As RemotingClient
-            Return Nothing
-        End Function
-        Protected Overrides Sub InitServerDevicesFailed()
-        End Sub
-        Protected Overrides Function CreateFormDevices() As FormDevices
-            Return New TestDevices(_DockableBar)
-        End Function
-        Protected Overrides Function GetLicenseId() As ILicenseId
-            Return Nothing
-        End Function
-        Protected Overrides Sub CloseCallsOnLocalDevices()
-        End Sub
-        Protected Overrides Function CallExistsOnLocalDevice() As Boolean
-            Return False
-        End Function
-    End Class
-
-    Private Class TestDevices
-        Inherits FormDevices
-        Public Sub New(bar As DockableBarSolo)
-            MyBase.New(bar, Nothing, Nothing)
-        End Sub
-        Protected Overrides Function CreateAudioDevice(virtualDevice As VirtualDevice) As AudioDevice
-            Return Nothing
-        End Function
-    End Class
 
 
     ''' <summary>Runs the test on its own UI thread with a shown TestForm, after the test ini and database exist.</summary>

@@ -2,6 +2,7 @@ Imports System.Net
 Imports System.Threading
 Imports System.Windows.Forms
 Imports PhoneBOX.Audio
+Imports WeifenLuo.WinFormsUI.Docking
 Imports XScreen.Core
 
 ' The program keeps its state in shared members (Globals, Licensing, Log) and fixed ports: one test at a time.
@@ -160,4 +161,101 @@ Public Class TestApplicationType
     Public ReadOnly Property SplashBackground As Drawing.Image = Nothing Implements IApplicationType.SplashBackground
     Public ReadOnly Property ToolStripLogo As Drawing.Image = Nothing Implements IApplicationType.ToolStripLogo
     Public ReadOnly Property LivewireStreamMethod As IApplicationType.LivewireStreamMethodType = IApplicationType.LivewireStreamMethodType.None Implements IApplicationType.LivewireStreamMethod
+End Class
+
+''' <summary>
+''' The program's main form without its start-up (licence, network, audio): the docks are made as Load
+''' makes them. With audio, the devices dock gives every device an audio device of the stand-in.
+''' </summary>
+Public Class TestForm
+    Inherits FormMain
+
+    Private ReadOnly _Audio As Boolean
+
+    Public Sub New(provider As CallProvider, Optional audio As Boolean = False)
+        _Audio = audio
+        _DockableBar = New DockableBarSolo()
+        _CallLogDock = New FormCallLog()
+        _DirectoryDock = New FormDirectory()
+        _ChatDock = New FormChat()
+        _CallDetailsDock = New FormCallDetails()
+        _LinesDock = New FormLines(Nothing, Nothing, Nothing, Nothing, Nothing, _DockableBar)
+        _DevicesDock = CreateFormDevices()
+        _DevicesDock.CallProvider = provider
+        _CallProvider = provider
+        _CallLogDock.Handle.ToInt64()   ' as when the layout shows the docks: the call log takes BeginInvoke
+    End Sub
+
+    Public ReadOnly Property Docks As DockContent()
+        Get
+            Return {_LinesDock, _DevicesDock, _CallDetailsDock, _CallLogDock, _DirectoryDock, _ChatDock, _ClockDock}
+        End Get
+    End Property
+
+    Public ReadOnly Property Clock As ClockDock
+        Get
+            Return _ClockDock
+        End Get
+    End Property
+
+    Public ReadOnly Property Panel As DockPanel
+        Get
+            Return CType(Controls.Find("DockPanelMain", True).Single(), DockPanel)
+        End Get
+    End Property
+
+    Public Function Item(name As String) As ToolStripItem
+        Return CType(Controls.Find("ToolStripMain", True).Single(), ToolStrip).Items.Find(name, True).Single()
+    End Function
+
+    Public ReadOnly Property Editor As ToolStripDropDownButton
+        Get
+            Return CType(Item("ToolStripButtonEditor"), ToolStripDropDownButton)
+        End Get
+    End Property
+
+    ''' <summary>Lets go of the provider, whose events the form would otherwise still take after it is closed.</summary>
+    Public Sub Release()
+        _CallProvider = Nothing
+    End Sub
+
+    Public Sub Run(method As String, ParamArray args As Object())
+        GetType(FormMain).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Me, args)
+    End Sub
+
+    Protected Overrides Sub OnLoad(e As EventArgs)
+    End Sub
+    Protected Overrides Sub InitRemotingServer(port As Integer)
+    End Sub
+    Protected Overrides Function CreateRemotingClient(server As String, port As Integer) As RemotingClient
+        Return Nothing
+    End Function
+    Protected Overrides Sub InitServerDevicesFailed()
+    End Sub
+    Protected Overrides Function CreateFormDevices() As FormDevices
+        Return New TestDevices(_DockableBar, _Audio)
+    End Function
+    Protected Overrides Function GetLicenseId() As ILicenseId
+        Return Nothing
+    End Function
+    Protected Overrides Sub CloseCallsOnLocalDevices()
+    End Sub
+    Protected Overrides Function CallExistsOnLocalDevice() As Boolean
+        Return False
+    End Function
+End Class
+
+Public Class TestDevices
+    Inherits FormDevices
+
+    Private ReadOnly _Audio As Boolean
+
+    Public Sub New(bar As DockableBarSolo, audio As Boolean)
+        MyBase.New(bar, Nothing, Nothing)
+        _Audio = audio
+    End Sub
+
+    Protected Overrides Function CreateAudioDevice(virtualDevice As VirtualDevice) As AudioDevice
+        Return If(_Audio, New AudioDevice("Device " & virtualDevice.OwnerIndex, Globals.AudioFolder, 16, 8000, 1), Nothing)
+    End Function
 End Class
