@@ -105,9 +105,9 @@ Public NotInheritable Class SqlTableSync
             sql.Append(CreateColumnScript(column))
             sql.AppendLine(",")
         Next
-        ' Drops the trailing "," plus CRLF (3 characters) left by AppendLine, e.g. "[Id] [int]
+        ' Drops the trailing "," plus the line ending left by AppendLine, e.g. "[Id] [int]
         ' NOT NULL,\r\n" becomes "[Id] [int] NOT NULL"; this assumes at least one column.
-        sql.Remove(sql.Length - 3, 3)
+        sql.Remove(sql.Length - 1 - Environment.NewLine.Length, 1 + Environment.NewLine.Length)
 
         ' set up the primary key(s)
         If table.PrimaryKey.Length > 0 Then

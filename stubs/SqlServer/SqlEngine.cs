@@ -1,6 +1,6 @@
 // Stand-in for Microsoft SQL Server's query engine: runs the T-SQL forms the program sends on SQLite
-// (Mono.Data.Sqlite), translating TOP n, '+' on strings, UCASE, DELETE *, TRUNCATE TABLE and
-// CREATE PROCEDURE <name> ... AS <statement>.
+// (Mono.Data.Sqlite), translating TOP n, '+' on strings, UCASE, DELETE *, TRUNCATE TABLE,
+// BEGIN/COMMIT/ROLLBACK TRAN and CREATE PROCEDURE <name> ... AS <statement>.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -16,6 +16,7 @@ namespace SqlServerStandIn
         public string[] Types = new string[0];   // uniqueidentifier, datetime, bit, tinyint, smallint, int, bigint, float, nvarchar, varchar
         public List<object[]> Rows = new List<object[]>();
         public int Count = -1;                   // rows affected or returned; -1 = none
+        public byte[] EnvChange;                 // an ENVCHANGE token to send first (transactions)
     }
 
     public sealed class SqlEngine
@@ -37,9 +38,16 @@ namespace SqlServerStandIn
         {
             string body;
             lock (db)
-                if (!procs.TryGetValue(name, out body)) throw new Exception("Could not find stored procedure '" + name + "'.");
+                if (!procs.TryGetValue(name, out body) && !Catalog.TryGetValue(name, out body)) throw new Exception("Could not find stored procedure '" + name + "'.");
             return Execute(body, args);
         }
+
+        // The system procedures SqlTableSync asks (sp_tables, sp_helpindex), answered from SQLite's catalog.
+        static readonly Dictionary<string, string> Catalog = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
+        {
+            { "sp_tables", "SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table' AND name=@table_name COLLATE NOCASE" },
+            { "sp_helpindex", "SELECT name AS index_name FROM sqlite_master WHERE type='index' AND tbl_name=@objname COLLATE NOCASE" },
+        };
 
         public Result Execute(string sql, IList<KeyValuePair<string, object>> args)
         {
@@ -84,6 +92,7 @@ namespace SqlServerStandIn
             sql = sql.Trim().TrimEnd(';').Trim();
             sql = Regex.Replace(sql, @"^DELETE\s+\*\s+FROM\s", "DELETE FROM ", I);
             sql = Regex.Replace(sql, @"^TRUNCATE\s+TABLE\s", "DELETE FROM ", I);
+            sql = Regex.Replace(sql, @"^(BEGIN|COMMIT|ROLLBACK)\s+TRAN(SACTION)?\b.*$", "$1", I);
             sql = Regex.Replace(sql, @"\bUCASE\s*\(", "UPPER(", I);
             sql = Regex.Replace(sql, @"'\s*\+|\+\s*'", m => m.Value.Replace("+", "||"));  // '+' next to a string literal joins strings
             sql = Regex.Replace(sql, @"@\w+", m => m.Value.ToLowerInvariant());          // variables are case-insensitive

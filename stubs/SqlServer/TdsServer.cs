@@ -1,7 +1,7 @@
 // Stand-in for Microsoft SQL Server's network side: a TDS 7.4 listener (MS-TDS) on 127.0.0.1 for
 // System.Data.SqlClient. PRELOGIN (no encryption), LOGIN7 (any SQL login), SQL batches, RPC
-// (sp_executesql and stored procedures) and ATTENTION; results go back with column types and
-// DONE row counts. The statements run on SqlEngine.
+// (sp_executesql and stored procedures), ATTENTION and transaction requests; results go back with
+// column types and DONE row counts. The statements run on SqlEngine.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -18,6 +18,7 @@ namespace SqlServerStandIn
         static readonly Encoding Ansi = Encoding.GetEncoding(1252);
         readonly SqlEngine engine;
         readonly TcpListener listener;
+        readonly List<TcpClient> clients = new List<TcpClient>();
 
         public TdsServer(SqlEngine engine, int port)
         {
@@ -32,9 +33,16 @@ namespace SqlServerStandIn
             listener.Start();
             new Thread(() =>
             {
-                try { while (true) { TcpClient c = listener.AcceptTcpClient(); new Thread(() => Serve(c)) { IsBackground = true }.Start(); } }
+                try { while (true) { TcpClient c = listener.AcceptTcpClient(); lock (clients) clients.Add(c); new Thread(() => Serve(c)) { IsBackground = true }.Start(); } }
                 catch (SocketException) { }   // listener closed
             }) { IsBackground = true }.Start();
+        }
+
+        // Goes down as a stopped server does: no new connections, open ones cut.
+        public void Stop()
+        {
+            listener.Stop();
+            lock (clients) foreach (TcpClient c in clients) c.Close();
         }
 
         void Serve(TcpClient client)
@@ -55,6 +63,7 @@ namespace SqlServerStandIn
                             case 0x01: Send(s, Run(false, () => engine.Execute(Encoding.Unicode.GetString(msg, BitConverter.ToInt32(msg, 0), msg.Length - BitConverter.ToInt32(msg, 0)), null))); break;
                             case 0x03: Send(s, Run(true, () => Rpc(msg))); break;
                             case 0x06: Send(s, Done(0xFD, 0x20, 0, 0)); break;   // ATTENTION: acknowledge
+                            case 0x0E: Send(s, Run(false, () => Transaction(msg))); break;
                             default: Send(s, Run(false, () => { throw new NotSupportedException("TDS message type " + type); })); break;
                         }
                     }
@@ -79,6 +88,19 @@ namespace SqlServerStandIn
             }
             if (!name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase)) return engine.ExecuteProcedure(name, args);
             return engine.Execute((string)args[0].Value, args.GetRange(Math.Min(2, args.Count), args.Count - Math.Min(2, args.Count)));
+        }
+
+        // Transaction manager request (begin, commit, rollback), run as BEGIN/COMMIT/ROLLBACK TRAN; SqlClient
+        // learns the outcome from an ENVCHANGE carrying the transaction descriptor.
+        Result Transaction(byte[] msg)
+        {
+            int request = BitConverter.ToUInt16(msg, BitConverter.ToInt32(msg, 0));
+            string sql = request == 5 ? "BEGIN TRAN" : request == 7 ? "COMMIT TRAN" : request == 8 ? "ROLLBACK TRAN" : null;
+            if (sql == null) throw new NotSupportedException("Transaction request " + request);
+            Result res = engine.Execute(sql, null);   // descriptor 1: begun (type 8, new value), committed (9) or rolled back (10) (old value)
+            res.EnvChange = request == 5 ? new byte[] { 0xE3, 11, 0, 8, 8, 1, 0, 0, 0, 0, 0, 0, 0, 0 }
+                                         : new byte[] { 0xE3, 11, 0, (byte)(request == 7 ? 9 : 10), 0, 8, 1, 0, 0, 0, 0, 0, 0, 0 };
+            return res;
         }
 
         // A parameter's TYPE_INFO and value.
@@ -150,6 +172,7 @@ namespace SqlServerStandIn
             try
             {
                 Result res = job();
+                if (res.EnvChange != null) w.Bytes(res.EnvChange);
                 if (res.Names.Length > 0) WriteResult(w, res);
                 return Done(doneToken, res.Count >= 0 ? 0x10 : 0, res.Names.Length > 0 ? 0xC1 : 0xC3, res.Count, w);
             }
