@@ -39,13 +39,16 @@ Public Class ServicesTests
             Assert.Null(proxy.RetrieveLicense_2("ID-1", pending))
             Assert.False(pending)
 
-            Using dialog As New DialogLicenseXScreen("ID-1", New FakeLicenseId(), ILicenseId.Type.XScreen), answers As New DialogAnswerer(Nothing)
-                For Each field In {"_Email", "_Site"}
-                    CType(GetType(DialogLicenseXScreen).GetField(field, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), TextBox).Text = "studio@example.org"
-                Next
-                Click(dialog, "RequestLicense")
-                Assert.Equal(1, answers.Answered.Count)   ' the "request could not be submitted" box
-            End Using
+            TestSupport.OnUiThread(
+                Sub()
+                    Using dialog As New DialogLicenseXScreen("ID-1", New FakeLicenseId(), ILicenseId.Type.XScreen), answers As New DialogAnswerer(Nothing)
+                        For Each field In {"_Email", "_Site"}
+                            CType(GetType(DialogLicenseXScreen).GetField(field, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), TextBox).Text = "studio@example.org"
+                        Next
+                        Click(dialog, "RequestLicense")
+                        Assert.Equal(1, answers.Answered.Count)   ' the "request could not be submitted" box
+                    End Using
+                End Sub)
             Assert.Equal({"CheckLicense_20", "RetrieveLicense_2", "RequestLicenseXScreen2"}, service.Calls.ToArray())
             Assert.False(File.Exists(Globals.LicenseFile))
         Finally
