@@ -288,6 +288,7 @@ Public Class BuddySide : Inherits MarshalByRefObject
 
     ''' <summary>As a click on a ringing line with a device selected: answer to that device.</summary>
     Public Sub Answer(lineNumber As Integer, deviceName As String)
+        Threading.SpinWait.SpinUntil(Function() Line(lineNumber).PhonecallSession IsNot Nothing, 5000)   ' the ringing call's session follows its state
         _Client.ClientEvents.Answer(_Client.ClientEvents.Devices.Values.Single(Function(d) d.DeviceName = deviceName).GUID, Line(lineNumber).GUID)
     End Sub
 
