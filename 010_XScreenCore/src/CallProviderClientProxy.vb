@@ -697,7 +697,7 @@ SignalWaiting:
     End Sub
 
     Public Sub CallRecordingAvailable(ByVal sender As Object, ByVal e As CallRecordingEventArgs)
-        Dim device As VirtualDevice = DirectCast(sender, VisualDevice).VirtualDevice
+        Dim device As VirtualDevice = DirectCast(sender, VirtualDevice)
         SendAsyncCommand(New StoCDeviceCommand(device.GUID, StoCDeviceCommand.MethodType.CallRecordingAvailable, e))
     End Sub
 

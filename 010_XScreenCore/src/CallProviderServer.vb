@@ -127,6 +127,7 @@ Public MustInherit Class CallProviderServer
             AddHandler d.SessionAdded, AddressOf client.OnDeviceSessionAdded
             AddHandler d.SessionRemoved, AddressOf client.OnDeviceSessionRemoved
             AddHandler d.FaderStateChanged, AddressOf client.OnDeviceFaderStateChanged
+            AddHandler d.CallRecordingAvailable, AddressOf client.CallRecordingAvailable
             Threading.Thread.Sleep(35)
           End If
         Next
@@ -207,6 +208,7 @@ Public MustInherit Class CallProviderServer
     AddHandler d.LockCall, AddressOf LockCall
     AddHandler d.ReinviteCall, AddressOf ReinviteCall
     AddHandler d.ConferenceModeChanged, AddressOf OnConferenceModeChanged
+    AddHandler d.CallRecordingAvailable, AddressOf CallRecordingAvailableServer
 
     ' Devices whose name starts with "VSET" start out unavailable.
     If d.DeviceName.StartsWith("VSET") Then

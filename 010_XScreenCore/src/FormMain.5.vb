@@ -235,6 +235,7 @@ Partial Public MustInherit Class FormMain
 					item.Enabled = False 'We don't have the recording yet
 				End If
 
+                   _CallLogDock.ShowEditIcon(e)   ' the live recording marks its calls' rows
                    _CallLogDock.EnableCallLogRecording(e.RecordingGuid)
 
                    ' Keep at most five recordings in the menu. New items are appended, so index 0

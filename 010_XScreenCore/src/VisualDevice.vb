@@ -619,6 +619,8 @@ Public Partial Class VisualDevice
         _AudioDevice_RecordingAvailable(sender, e.AudioRecordingEventArgs)
     End Sub
     Private Sub _AudioDevice_RecordingAvailable(ByVal sender As Object, ByVal e As PhoneBOX.Audio.RecordingAvailableEventArgs) Handles _AudioDevice.RecordingAvailable
+        ' On the master the device's own recording goes out through the virtual device (database, buddies) and comes back here.
+        If sender Is _AudioDevice Then _VirtualDevice.CallRecordingAvailableClient(New CallRecordingEventArgs(Guid.Empty, e.RecordingGuid, _VirtualDevice.GUID, e)) : Return
         Try
             ' The recording path is derived from the recording guid: <AudioFolder>\<guid>.pcm.
             _RecordingFileName = Path.Combine(Globals.AudioFolder, String.Format("{0}.pcm", e.RecordingGuid))

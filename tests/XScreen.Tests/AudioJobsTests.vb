@@ -287,6 +287,47 @@ Public Class AudioJobsTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' On the master a device's recording goes through its virtual device to the server: the Recording row and
+    ''' the links to the touched calls are stored, so the call log lists the call with the recording icon.
+    ''' </summary>
+    <Fact>
+    Public Sub Recording_OnTheMasterStoredWithItsCallAndShownInTheCallLog()
+        Using master As New VxMaster("127.0.0.66", "defaultmode=Screener")
+            Globals.AudioControl = Globals.InitAudioControl(IntPtr.Zero, False, 4)
+            Dim callGuid As Guid = Data.Call.CreateCallRecord(Now.AddSeconds(-5), "01632960004", True, "Cy Caller", "Hull", "", "", "", Data.CoreDataProvider.DataGroup, "P", 0, 0, 0)
+            TestSupport.OnUiThread(
+                Sub()
+                    Using form As New TestForm(master.Server.CallProvider, True)
+                        form.Show()
+                        form.Release()   ' the recording reaches the form through its devices dock
+                        Dim device = master.Device(1)
+                        master.Server.CallProvider.OnDeviceAdded(New DeviceEventArgs(device, Nothing, True))   ' as the devices dock takes it, with audio
+                        Dim log = CType(form.Docks(3), FormCallLog)   ' the call log lists the call
+                        log._CallProvider_CallLogEntry(Nothing, New CallLogEventArgs(callGuid, Guid.Empty, CallLogEventArgs.Change.added))
+                        Dim session As New TestSession()
+                        session.SetPhonecall(New PhonecallRecord(callGuid))
+                        Using probe As New UdpClient(New IPEndPoint(IPAddress.Parse("127.0.0.67"), 0))
+                            session.LocalAudioEndpoint = CType(probe.Client.LocalEndPoint, IPEndPoint)
+                        End Using
+                        device.VisualDevice.AudioDevice.StartAudio(session)
+                        SendRtp(session.LocalAudioEndpoint, 10)
+                        device.VisualDevice.AudioDevice.StopAudio(session.PhonecallSessionGuid)
+                        TestSupport.Pump() : Thread.Sleep(50) : TestSupport.Pump()
+
+                        Dim recordingGuid = Path.GetFileNameWithoutExtension(CStr(form.Editor.DropDownItems(form.Editor.DropDownItems.Count - 1).Tag))
+                        Assert.Equal({callGuid}, Data.Recording.GetRecordingCalls(New Guid(recordingGuid)).Rows.Cast(Of DataRow)().Select(Function(r) CType(r("CallGuid"), Guid)))
+                        Dim list = CType(log.Controls.Find("ListViewCallLog", True).Single(), ListViewCallLog)
+                        Dim cell = list.Items.Cast(Of ListViewItemCallLog)().Single(Function(i) i.Phonecall.DbCallGuid = callGuid).SubItems(1)
+                        Dim icons = CType(GetType(ListViewCallLog).GetField("_SubItemImages", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(list), Runtime.CompilerServices.ConditionalWeakTable(Of ListViewItem.ListViewSubItem, Object))
+                        Dim icon As Object = Nothing
+                        Assert.True(icons.TryGetValue(cell, icon))
+                        Assert.Equal(CInt(ImageListSmallIndex.AudioDownLoaded), CInt(icon))
+                    End Using
+                End Sub)
+        End Using
+    End Sub
+
     ''' <summary>The daily purge: FormMain's purge timer → CallProviderServer.PurgeAudioRecordings (rows and .pcm files past 7 days), then the calls past PurgeCalls.</summary>
     <Fact>
     Public Sub Purge_DailyTimerDeletesOldRecordingsTheirFilesAndOldCalls()

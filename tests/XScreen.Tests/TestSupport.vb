@@ -159,7 +159,7 @@ Public Class TestApplicationType
     Public ReadOnly Property LockCallButtonVisible As Boolean = True Implements IApplicationType.LockCallButtonVisible
     Public ReadOnly Property SplashIcon As Drawing.Icon = Nothing Implements IApplicationType.SplashIcon
     Public ReadOnly Property SplashBackground As Drawing.Image = Nothing Implements IApplicationType.SplashBackground
-    Public ReadOnly Property ToolStripLogo As Drawing.Image = Nothing Implements IApplicationType.ToolStripLogo
+    Public ReadOnly Property ToolStripLogo As Drawing.Image = XScreen.Core.My.Resources.PB_logo Implements IApplicationType.ToolStripLogo
     Public ReadOnly Property LivewireStreamMethod As IApplicationType.LivewireStreamMethodType = IApplicationType.LivewireStreamMethodType.None Implements IApplicationType.LivewireStreamMethod
 End Class
 
