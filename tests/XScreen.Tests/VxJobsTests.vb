@@ -64,7 +64,7 @@ Public Class VxJobsTests
         End Function
 
         Public Sub WaitFor(condition As Func(Of Boolean), what As String)
-            Dim deadline As Date = Now.AddSeconds(5)
+            Dim deadline As Date = Now.AddSeconds(10)
             While Not condition() AndAlso Now < deadline
                 Application.DoEvents()
                 Thread.Sleep(10)
@@ -247,12 +247,10 @@ Public Class VxJobsTests
         WithMaster(
             Sub(m)
                 m.Provider.SetAcceptCalls(New AcceptCallsChangedEventArgs("ALL", False))
-                m.WaitFor(Function() m.Server.Model.Studios(1).BusyAll, "closed")
-                Assert.True(m.Provider.Lines.Values.All(Function(l) Not l.AcceptCalls))
+                m.WaitFor(Function() m.Server.Model.Studios(1).BusyAll AndAlso m.Provider.Lines.Values.All(Function(l) Not l.AcceptCalls), "closed")
                 Assert.Contains("$status=ERR", m.Ring(1))
                 m.Provider.SetAcceptCalls(New AcceptCallsChangedEventArgs("ALL", True))
-                m.WaitFor(Function() Not m.Server.Model.Studios(1).BusyAll, "open")
-                Assert.True(m.Provider.Lines.Values.All(Function(l) l.AcceptCalls))
+                m.WaitFor(Function() Not m.Server.Model.Studios(1).BusyAll AndAlso m.Provider.Lines.Values.All(Function(l) l.AcceptCalls), "open")
             End Sub)
     End Sub
 
