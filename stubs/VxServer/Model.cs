@@ -22,6 +22,7 @@ namespace VxServerStandIn
         public string State = "IDLE", CallState = "IDLE", Direction = "IN", Remote = "", CallerId = "", Comment = "", OwnerIp = "";
         public int Hybrid;
         public bool Locked;
+        public SipCall Sip;   // the call to the master softphone while the line is on it (Clear leaves it for the BYE)
 
         public bool HasCall { get { return CallState != "IDLE"; } }
 

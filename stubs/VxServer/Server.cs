@@ -34,6 +34,7 @@ namespace VxServerStandIn
         public readonly Model Model = new Model();
         public readonly IPAddress Address;
         public string Password = "", Version = "2.3.4", ConsoleModel = "iQ6";
+        public IPEndPoint Softphone;   // the studios' master handset as a SIP softphone; null: a plain handset
         readonly List<Client> _clients = new List<Client>();
         readonly List<TcpListener> _listeners = new List<TcpListener>();
         readonly Client _operator;   // commands typed on standard input (or passed to Execute)
@@ -291,10 +292,20 @@ namespace VxServerStandIn
                 default:
                     return null;
             }
-            return Notify(s, s.LineEvent(n), c);
+            return Notify(s, LineEvent(s, n), c);
         }
 
-        /// <summary>Puts line n on a handset (handset=TRUE, ip=..) or on a hybrid (hybrid=H); a call already on that hybrid goes on hold.</summary>
+        /// <summary>The line's event, after calling the softphone when the line has just gone on the master handset, or hanging it up when the line has left it.</summary>
+        string LineEvent(Studio s, int n)
+        {
+            Line l = s.GetLine(n);
+            bool onSoftphone = Softphone != null && l.State == "ON_HANDSET" && l.OwnerIp == "";
+            if (onSoftphone && l.Sip == null) l.Sip = new SipCall(Address, Softphone, n);
+            if (!onSoftphone && l.Sip != null) { l.Sip.Bye(); l.Sip = null; }
+            return s.LineEvent(n);
+        }
+
+        /// <summary>Puts line n on a handset (handset=TRUE, ip=..), on the master handset (hybrid=0) or on a hybrid (hybrid=H); a call already on that hybrid or master handset goes on hold.</summary>
         bool Take(Client c, Studio s, int n, Dictionary<string, string> p)
         {
             Line l = s.GetLine(n);
@@ -306,16 +317,17 @@ namespace VxServerStandIn
                 return true;
             }
             int hybrid;
-            if (!int.TryParse(Get(p, "hybrid"), out hybrid) || hybrid < 1 || hybrid > s.Hybrids) return false;
+            if (!int.TryParse(Get(p, "hybrid"), out hybrid) || hybrid < 0 || hybrid > s.Hybrids) return false;
+            string state = hybrid == 0 ? "ON_HANDSET" : "ON_AIR";
             for (int i = 1; i <= s.Lines.Length; i++)
             {
                 Line other = s.Lines[i - 1];
-                if (i == n || other.Hybrid != hybrid || other.State != "ON_AIR") continue;
+                if (i == n || other.Hybrid != hybrid || other.State != state || other.OwnerIp != "") continue;
                 other.State = "ON_HOLD";
                 other.Hybrid = 0;
-                Notify(s, s.LineEvent(i), null);
+                Notify(s, LineEvent(s, i), null);
             }
-            l.State = "ON_AIR";
+            l.State = state;
             l.Hybrid = hybrid;
             l.OwnerIp = "";
             return true;

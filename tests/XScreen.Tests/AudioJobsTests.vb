@@ -175,6 +175,42 @@ Public Class AudioJobsTests
     End Sub
 
     ''' <summary>
+    ''' A ringing line answered to the master softphone through CallProviderVx: the VX stand-in takes it on hybrid 0 (the
+    ''' master handset, ON_HANDSET), the VOIPMASTER device gets the call and the VX calls the softphone over SIP (its
+    ''' offer reaches the handset, which records); dropping the call has the VX send BYE, which ends the recording.
+    ''' </summary>
+    <Fact>
+    Public Sub Softphone_TakesALineAnsweredToItThroughTheVxAndHangsUpOnDrop()
+        Dim sip As New IPEndPoint(IPAddress.Parse("127.0.0.69"), 5060)
+        Environment.SetEnvironmentVariable("PHONEBOX_HANDSET_SIP", sip.ToString())
+        SetCodecs(False)
+        Using master As New VxMaster("127.0.0.68", "softphoneenabled=true")
+            master.Vx.Softphone = sip
+            Dim device = master.Device(0)
+            Dim handset = Assert.IsType(Of AudioDeviceHandset)(device.AudioDevice)
+            Dim hungUp As New ManualResetEventSlim(), recorded As RecordingAvailableEventArgs = Nothing
+            AddHandler handset.HangUp, Sub(s, e) hungUp.Set()
+            AddHandler handset.RecordingAvailable, Sub(s, e) recorded = e
+
+            master.Vx.Execute("ring studio.line#3 number=""5551234"", caller_id=""Jane""")
+            Dim line3 = master.Server.CallProvider.Lines.Values.Single(Function(l) l.LineNumber = 3)
+            Assert.True(SpinWait.SpinUntil(Function() line3.HasSession, 5000))
+            Dim session = line3.PhonecallSession
+            master.Server.CallProvider.Answer(line3.GUID, device.GUID, New IPEndPoint(IPAddress.Loopback, 0), New IPEndPoint(IPAddress.Loopback, 0))
+            Assert.True(SpinWait.SpinUntil(Function() device.HasSession(session.PhonecallSessionGuid) AndAlso handset.HandsetSession.RemoteSDPBody IsNot Nothing, 5000))
+            Assert.Contains("c=IN IP4 127.0.0.68", handset.HandsetSession.RemoteSDPBody)   ' the VX's own RTP address
+            Assert.Equal("ON_HANDSET", master.Vx.Model.Studios(0).GetLine(3).State)   ' taken on hybrid 0, the master handset
+
+            Thread.Sleep(300)
+            master.Server.CallProvider.DropCall(session.PhonecallSessionGuid)
+            Assert.True(SpinWait.SpinUntil(Function() master.Vx.Model.Studios(0).GetLine(3).State = "IDLE", 3000))   ' the VX drops the line
+            Assert.True(hungUp.Wait(5000))
+            Assert.NotNull(recorded)
+            Assert.True(recorded.RecordingLength > TimeSpan.FromMilliseconds(200))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' [xscreen] vsetenabled: vSetListener on 20518 takes the configured vSet's connection, the device
     ''' shows connected, the vSet's commands are relayed to the VX and its answers come back; answering a
     ''' line on the vSet puts it on that handset at the VX. The VX stand-in listens on ::1, since a
