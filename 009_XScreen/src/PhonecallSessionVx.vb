@@ -13,10 +13,7 @@ Public Class PhonecallSessionVx
     Public Sub New(ByVal received As Boolean, ByVal cli As String, ByVal service As Service, ByVal lineNumber As Integer)
         MyBase.New(Now, received, False, cli, service.ProfileName, lineNumber)
         Me.LineNumber = lineNumber
-        Dim last As New PhonecallRecord(Guid.Empty)
-        If PreviousCallData IsNot Nothing Then last = New PhonecallRecord(PreviousCallData)
-        SetPhonecall(New PhonecallRecord(Data.Call.CreateCallRecord(Now, GetCLI, received, last.Name, last.Location, last.Point, last.Category, last.PostalAddress, Data.CoreDataProvider.DataGroup, service.ProfileName, last.Gender, last.AgeRating, last.Rating)) With
-                     {.Number = GetCLI, .Inbound = received, .Name = last.Name, .Location = last.Location, .Point = last.Point, .Category = last.Category, .PostalAddress = last.PostalAddress, .Gender = last.Gender, .AgeRating = last.AgeRating, .Rating = last.Rating, .AlertLevel = last.AlertLevel})
+        CreateCallRecord(received, service.ProfileName)
     End Sub
 
     ''' <summary>The audio does not pass through XScreen, so there is no jitter to report.</summary>

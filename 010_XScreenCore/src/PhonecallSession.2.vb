@@ -19,6 +19,17 @@ Partial Public MustInherit Class PhonecallSession
     End Property
 
     ''' <summary>
+    ''' Makes this session's row in the Call table, filled from the caller's last call, for a
+    ''' provider's session (VX, Nx) that has no call record of its own.
+    ''' </summary>
+    Protected Sub CreateCallRecord(ByVal received As Boolean, ByVal lineGroup As String)
+        Dim last As New PhonecallRecord(Guid.Empty)
+        If PreviousCallData IsNot Nothing Then last = New PhonecallRecord(PreviousCallData)
+        SetPhonecall(New PhonecallRecord(Data.Call.CreateCallRecord(Now, GetCLI, received, last.Name, last.Location, last.Point, last.Category, last.PostalAddress, Data.CoreDataProvider.DataGroup, lineGroup, last.Gender, last.AgeRating, last.Rating)) With
+                     {.Number = GetCLI, .Inbound = received, .Name = last.Name, .Location = last.Location, .Point = last.Point, .Category = last.Category, .PostalAddress = last.PostalAddress, .Gender = last.Gender, .AgeRating = last.AgeRating, .Rating = last.Rating, .AlertLevel = last.AlertLevel})
+    End Sub
+
+    ''' <summary>
     ''' A failed lookup is logged and leaves no previous call.
     ''' </summary>
     Private Sub LookupPreviousCallData(ByVal number As String)
