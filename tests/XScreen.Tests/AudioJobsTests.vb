@@ -35,7 +35,12 @@ Public Class AudioJobsTests
             Globals.SetLocalIp(IPAddress.Loopback)
             Server = New RemotingServerVx(Nothing, 5072, Nothing)
             ' As the devices dock does for each added device: its control, here without audio.
-            AddHandler Server.CallProvider.DeviceAdded, Sub(s, e) Visuals.Add(New VisualDevice(Nothing, Visuals.Count + 1, "A", e.VirtualDevice, True))
+            ' Each device's visual gets a window handle, as when shown in the dock, so SessionRemoved can BeginInvoke.
+            AddHandler Server.CallProvider.DeviceAdded,
+                Sub(s, e)
+                    Visuals.Add(New VisualDevice(Nothing, Visuals.Count + 1, "A", e.VirtualDevice, True))
+                    Visuals.Last().CreateControl()
+                End Sub
             Server.CallProvider.InitServerDevices()
             Server.CallProvider.CreateProviders()
         End Sub
@@ -207,6 +212,7 @@ Public Class AudioJobsTests
             Assert.True(hungUp.Wait(5000))
             Assert.NotNull(recorded)
             Assert.True(recorded.RecordingLength > TimeSpan.FromMilliseconds(200))
+            Assert.True(SpinWait.SpinUntil(Function() Not line3.HasSession AndAlso Not device.HasSession(session.PhonecallSessionGuid), 5000))   ' the line and the device let the call go
         End Using
     End Sub
 
