@@ -304,7 +304,7 @@ Partial Public MustInherit Class FormMain
 
        Private Sub ToolStripMenuItemSendLogs_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItemSendLogs.Click
            Try
-               Compression.Zip.ShowEmailDialog(Log.Instance.LogFileFolder, New Compression.DialogEmailLog.fileMask() {New Compression.DialogEmailLog.fileMask("*.log", Compression.DialogEmailLog.fileMaskSelectMode.exclusive), New Compression.DialogEmailLog.fileMask("*.ini", Compression.DialogEmailLog.fileMaskSelectMode.inclusive)}, "mail.example")
+               Compression.Zip.ShowEmailDialog(Log.Instance.LogFileFolder, New Compression.DialogEmailLog.fileMask() {New Compression.DialogEmailLog.fileMask("*.log", Compression.DialogEmailLog.fileMaskSelectMode.exclusive), New Compression.DialogEmailLog.fileMask("*.ini", Compression.DialogEmailLog.fileMaskSelectMode.inclusive)}, VelroTo.Common.Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "smtp", "server", "mail.example"))
            Catch ex As Exception
                Log.General.WriteError(ex.ToString)
                BBMessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)

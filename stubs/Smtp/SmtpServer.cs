@@ -1,5 +1,5 @@
 // Stand-in for the mail server named by the ini's [smtp] server, to which FormCallDetails (010) sends
-// the prize e-mail with System.Net.Mail.SmtpClient (port 25, no TLS, no login). A minimal SMTP
+// the prize e-mail and Tools > Send logs (VelroTo.Common's Zip.ShowEmailDialog) the zipped logs, with System.Net.Mail.SmtpClient (port 25, no TLS, no login). A minimal SMTP
 // receiver (RFC 5321: HELO/EHLO, MAIL, RCPT, DATA, RSET, NOOP, QUIT) that writes each message it
 // receives to FOLDER as NNNN.eml: the envelope as Return-Path/X-Envelope-To lines, then the data as sent.
 // `mono Smtp.exe ADDRESS PORT FOLDER`, e.g. `mono Smtp.exe 127.0.0.7 25 /tmp/mail` with [smtp] server=127.0.0.7

@@ -224,6 +224,43 @@ Public Class UiJobsTests
         End Try
     End Sub
 
+    ''' <summary>Tools > Send logs mails the newest log and every ini of the log folder, zipped, through the [smtp] server.</summary>
+    <Fact>
+    Public Sub SendLogs_MailsTheZippedLogs()
+        Dim mail As String = Path.Combine(TestApplicationType.Folder, "logmail")
+        If Directory.Exists(mail) Then Directory.Delete(mail, True)
+        Dim smtp As New SmtpStandIn.SmtpServer(TestSupport.Address, 25, mail)
+        smtp.Start()
+        VelroTo.Common.Log.CreateInstance()
+        Dim older As String = Path.Combine(VelroTo.Common.Log.Instance.LogFileFolder, "UiJobs older.log")
+        Try
+            IO.File.WriteAllText(older, "yesterday")
+            IO.File.SetLastWriteTime(older, Now.AddDays(-1))
+            Dim expected = Directory.GetFiles(VelroTo.Common.Log.Instance.LogFileFolder, "*.ini").Select(Function(f) Path.GetFileName(f)).Concat({Application.ProductName & ".log"}).OrderBy(Function(n) n)
+            WithForm(
+                Sub(form)
+                    Using answer As New OnDialog(Sub(f)
+                                                     f.Controls.Find("TextBoxFrom", True).Single().Text = "studio@example.org"
+                                                     f.Controls.Find("TextBoxTo", True).Single().Text = "support@example.org"
+                                                     CType(f.AcceptButton, Button).PerformClick()
+                                                 End Sub)
+                        Member(Of ToolStripMenuItem)(form, "ToolStripMenuItemSendLogs").PerformClick()
+                        Assert.Equal({"DialogEmailLog"}, answer.Seen)
+                    End Using
+                End Sub)
+            Dim message As String = IO.File.ReadAllText(Directory.GetFiles(mail, "*.eml").Single())
+            Assert.Contains("X-Envelope-To: support@example.org", message)
+            Dim attachment As String = Text.RegularExpressions.Regex.Match(message, "application/zip(?:.+\r\n)+\r\n([A-Za-z0-9+/=\r\n]+)").Groups(1).Value
+            Using zip As New IO.Compression.ZipArchive(New MemoryStream(Convert.FromBase64String(attachment)))
+                Assert.Equal(expected, zip.Entries.Select(Function(e) e.Name).OrderBy(Function(n) n))
+            End Using
+        Finally
+            VelroTo.Common.Log.CloseInstance()
+            IO.File.Delete(older)
+            smtp.Stop()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Tools > Unlock docking lets the user move the docks and the next click locks them again; on Mono
     ''' DockPanelSuite refuses end-user docking, so there the docks stay locked.

@@ -1,7 +1,8 @@
 Namespace Compression
 
     ''' <summary>
-    ''' Lists the files of a folder that match the masks and lets the user tick the ones to send.
+    ''' Lists the files of a folder that match the masks and lets the user tick the ones to send, and asks
+    ''' for the sender's and the recipient's e-mail addresses.
     ''' An inclusive mask ticks every matching file; an exclusive mask ticks only the newest matching file.
     ''' </summary>
     Public Class DialogEmailLog
@@ -23,6 +24,8 @@ Namespace Compression
         End Class
 
         Private ReadOnly _list As New CheckedListBox With {.Dock = DockStyle.Fill, .CheckOnClick = True}
+        Private ReadOnly _from As New TextBox With {.Name = "TextBoxFrom", .Dock = DockStyle.Fill}
+        Private ReadOnly _to As New TextBox With {.Name = "TextBoxTo", .Dock = DockStyle.Fill}
 
         Public Sub New(folder As String, masks() As fileMask)
             Text = "Send log files"
@@ -30,7 +33,12 @@ Namespace Compression
             Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
             Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
             buttons.Controls.AddRange(New Control() {cancel, ok})
+            Dim addresses As New TableLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True, .ColumnCount = 2}
+            addresses.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
+            addresses.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+            addresses.Controls.AddRange(New Control() {New Label With {.Text = "From", .AutoSize = True}, _from, New Label With {.Text = "To", .AutoSize = True}, _to})
             Controls.Add(_list)
+            Controls.Add(addresses)
             Controls.Add(buttons)
             AcceptButton = ok
             CancelButton = cancel
@@ -47,33 +55,46 @@ Namespace Compression
                 Return _list.CheckedItems.Cast(Of String)().ToArray()
             End Get
         End Property
+
+        Public ReadOnly Property EmailFrom As String
+            Get
+                Return _from.Text
+            End Get
+        End Property
+
+        Public ReadOnly Property EmailTo As String
+            Get
+                Return _to.Text
+            End Get
+        End Property
     End Class
 
-    ''' <summary>Zips chosen log files for sending by e-mail.</summary>
+    ''' <summary>Zips chosen log files and sends them by e-mail.</summary>
     Public NotInheritable Class Zip
         Private Sub New()
         End Sub
 
         ''' <summary>
-        ''' Asks which files of the folder to send, zips them into the temp folder and opens a new e-mail to emailTo
-        ''' that names the zip file to attach.
+        ''' Asks which files of the folder to send and the addresses, zips the files and mails the zip as an
+        ''' attachment through the SMTP server smtpServer (its default port, no login).
         ''' </summary>
-        Public Shared Sub ShowEmailDialog(folder As String, masks() As DialogEmailLog.fileMask, emailTo As String)
-            Dim files As String()
+        Public Shared Sub ShowEmailDialog(folder As String, masks() As DialogEmailLog.fileMask, smtpServer As String)
             Using dialog As New DialogEmailLog(folder, masks)
                 If dialog.ShowDialog() <> DialogResult.OK Then Return
-                files = dialog.SelectedFiles
-            End Using
-            Dim zipName As String = Path.Combine(Path.GetTempPath(), Application.ProductName & " logs " & DateTime.Now.ToString("yyyyMMdd-HHmmss") & ".zip")
-            Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(zipName, IO.Compression.ZipArchiveMode.Create)
-                For Each file As String In files
-                    ' the open log file is shared for writing, so it is copied rather than opened exclusively
-                    Using source As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), target As Stream = archive.CreateEntry(Path.GetFileName(file)).Open()
-                        source.CopyTo(target)
+                Using zip As New MemoryStream(), message As New Net.Mail.MailMessage(dialog.EmailFrom, dialog.EmailTo, Application.ProductName & " log files", String.Join(Environment.NewLine, dialog.SelectedFiles)), smtp As New Net.Mail.SmtpClient(smtpServer)
+                    Using archive As New IO.Compression.ZipArchive(zip, IO.Compression.ZipArchiveMode.Create, True)
+                        For Each file As String In dialog.SelectedFiles
+                            ' the open log file is shared for writing, so it is copied rather than opened exclusively
+                            Using source As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), target As Stream = archive.CreateEntry(Path.GetFileName(file)).Open()
+                                source.CopyTo(target)
+                            End Using
+                        Next
                     End Using
-                Next
+                    zip.Position = 0
+                    message.Attachments.Add(New Net.Mail.Attachment(zip, Application.ProductName & " logs " & DateTime.Now.ToString("yyyyMMdd-HHmmss") & ".zip", "application/zip"))
+                    smtp.Send(message)
+                End Using
             End Using
-            Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", emailTo, Uri.EscapeDataString(Application.ProductName & " log files"), Uri.EscapeDataString("Please attach " & zipName)))
         End Sub
     End Class
 
