@@ -10,8 +10,8 @@ Public MustInherit Class Service
         connecting
         registered
         noRegister
-        LineIdle
         Ready = registered
+        LineIdle = Ready
     End Enum
 
     Public Property ProfileName() As String

@@ -160,14 +160,15 @@ Public Class NxTests
     Public Sub Dial_FromTheHandset_SeizesALineAndKeysThePrefixedNumber()
         WithNx("Anna",
             Sub(provider, nx, show)
-                Dim l = Line(provider, 2)
+                Dim l = provider.GetFreeDialLine()   ' as Make call picks it: the idle lines are free, the last first
+                Assert.Equal(4, l.LineNumber)
                 provider.Dial(Device(provider, 0).GUID, l.GUID, "01234567", Ep, Ep, Nothing, Nothing)
                 Dim deadline = Now.AddSeconds(10)
-                While (show.Lines(2).CallerId <> "901234567" OrElse Not l.HasSession) AndAlso Now < deadline
+                While (show.Lines(3).CallerId <> "901234567" OrElse Not l.HasSession) AndAlso Now < deadline
                     TestSupport.Pump()
                 End While
-                Assert.Equal("901234567", show.Lines(2).CallerId)   ' more than 4 digits: the prefix goes first
-                Assert.Equal(LineState.Speaker, show.Lines(2).State)
+                Assert.Equal("901234567", show.Lines(3).CallerId)   ' more than 4 digits: the prefix goes first
+                Assert.Equal(LineState.Speaker, show.Lines(3).State)
                 Assert.True(l.PhonecallSession.Established)
                 Assert.Equal("01234567", l.PhonecallSession.Phonecall.Number)
                 Assert.Equal(1, Device(provider, 0).PhonecallSessions.Count)
