@@ -1,10 +1,13 @@
 // Stands in for the Nx12 phone system behind the AldeBex producer control (008's AP coclass): its
 // shows (host, directors, lines, hybrids), the state of each line and the controls (APControl)
 // connected to it. A test starts one at an address and makes its lines ring with Ring; a run of the
-// program gets one from the ALDEBEX_NX12 environment variable.
+// program gets one from the ALDEBEX_NX12 environment variable, and rings and hangs up its lines from
+// the file ALDEBEX_INPUT names.
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Threading;
 
 namespace AldeBexStandIn
 {
@@ -85,7 +88,30 @@ namespace AldeBexStandIn
                 foreach (string d in f[4].Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries)) show.Directors[d.TrimEnd('*')] = d.EndsWith("*");
                 system.Shows.Add(show);
             }
+            string input = Environment.GetEnvironmentVariable("ALDEBEX_INPUT");
+            SynchronizationContext context = SynchronizationContext.Current ?? new SynchronizationContext();
+            if (input != null) new Thread(() => system.Read(input, context)) { IsBackground = true }.Start();
             return system;
+        }
+
+        /// <summary>
+        /// The far end in a run, from the lines of the file (a FIFO, opened again after each writer): `ring SHOW NUMBER`
+        /// rings a line, `hangup SHOW LINE` (1-based) hangs one up. Each runs on the thread that connected, where the
+        /// control's callbacks come.
+        /// </summary>
+        void Read(string input, SynchronizationContext context)
+        {
+            while (true)
+                foreach (string text in File.ReadLines(input))
+                {
+                    string[] f = text.Split(new[] { ' ' }, 3, StringSplitOptions.RemoveEmptyEntries);
+                    NxShow s = f.Length == 3 ? Show(f[1]) : null;
+                    int n;
+                    if (s != null && f[0] == "ring") context.Send(_ => Ring(s, f[2]), null);
+                    else if (s != null && f[0] == "hangup" && int.TryParse(f[2], out n) && n >= 1 && n <= s.Lines.Length)
+                        context.Send(_ => { lock (this) Set(s, n - 1, s.BusyAll ? LineState.BusyAll : LineState.Idle, null, 0, 0); }, null);
+                    else Console.Error.WriteLine("AldeBex stand-in: not understood: " + text);
+                }
         }
 
         NxSystem(string address)
