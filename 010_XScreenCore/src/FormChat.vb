@@ -102,6 +102,9 @@ Public Class FormChat
 
         ' New rows go in at index 0, so the newest message is always on top.
         DataGridViewChat.Rows.Insert(0, New DataGridViewRowChat(Now, name, e.Text, color))
+        ' Mono sizes a new row for the default font, not the grid's larger one, and draws no text
+        ' that does not fit.
+        DataGridViewChat.Rows(0).MinimumHeight = DataGridViewChat.DefaultCellStyle.Font.Height
 
     End Sub
 
