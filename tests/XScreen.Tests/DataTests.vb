@@ -130,6 +130,8 @@ Public Class DataTests
             Sub()
                 Using history As New DialogCallerHistory()
                     history.Populate(New TestProvider(), New PhonecallRecord(Guid.Empty) With {.Number = number, .Name = name})
+                    Assert.EndsWith(name, Find(Of RadioButton)(history, "RadioButtonByName").Text)
+                    Assert.EndsWith(number, Find(Of RadioButton)(history, "RadioButtonByNumber").Text)
                     Dim list = Find(Of ListView)(history, "lvHistory")
                     Assert.Equal(2, list.Items.Count)
                     Assert.Equal("Second / call", list.Items(1).SubItems(4).Text)

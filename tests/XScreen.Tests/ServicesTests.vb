@@ -42,11 +42,14 @@ Public Class ServicesTests
             TestSupport.OnUiThread(
                 Sub()
                     Using dialog As New DialogLicenseXScreen("ID-1", New FakeLicenseId(), ILicenseId.Type.XScreen), answers As New DialogAnswerer(Nothing)
-                        For Each field In {"_Email", "_Site"}
-                            CType(GetType(DialogLicenseXScreen).GetField(field, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), TextBox).Text = "studio@example.org"
-                        Next
+                        Dim box = Function(field As String) CType(GetType(DialogLicenseXScreen).GetField(field, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), TextBox)
+                        box("_Email").Text = "studio@example.org"
+                        box("_Site").Text = "abc"   ' too short: refused before the service is asked
                         Click(dialog, "RequestLicense")
-                        Assert.Equal(1, answers.Answered.Count)   ' the "request could not be submitted" box
+                        box("_Site").Text = "studio@example.org"
+                        Click(dialog, "RequestLicense")
+                        Assert.Equal(2, answers.Answered.Count)   ' and the "request could not be submitted" box
+                        Assert.Contains("at least 4 characters", answers.Answered(0))
                     End Using
                 End Sub)
             Assert.Equal({"CheckLicense_20", "RetrieveLicense_2", "RequestLicenseXScreen2"}, service.Calls.ToArray())
@@ -155,7 +158,7 @@ Public Class ServicesTests
 
     ''' <summary>
     ''' Answers the modal dialogs the program opens on this thread: an open-file dialog gets fileName,
-    ''' a message box is answered Yes (closing an OK box as well).
+    ''' a message box is answered Yes (closing an OK box as well) and its text kept in Answered.
     ''' </summary>
     Private NotInheritable Class DialogAnswerer
         Implements IDisposable
@@ -178,7 +181,7 @@ Public Class ServicesTests
                         Else
                             Continue For
                         End If
-                        Answered.Add(f.Text)
+                        Answered.Add(If(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)), f.Text))   ' Mono's message box keeps its text there
                     Next
                 End Sub
             _timer.Start()

@@ -4,8 +4,8 @@ Imports WeifenLuo.WinFormsUI.Docking
 Imports XScreen.Core
 
 ''' <summary>
-''' The remaining user jobs of 010 under Xvfb: clock and countdown, image and web docks, About, the close
-''' dialog, saved layouts, docking lock, and the settings dialog writing the ini.
+''' The remaining user jobs of 010 under Xvfb: clock and countdown, image and web docks, the docks'
+''' texts, About, the close dialog, saved layouts, docking lock, and the settings dialog writing the ini.
 ''' </summary>
 <Collection("XScreen.Core Globals")>
 Public Class UiJobsTests
@@ -158,7 +158,43 @@ Public Class UiJobsTests
             End Sub)
     End Sub
 
-    ''' <summary>Closing asks Quit or Reconnect: Quit lets the window close, Reconnect keeps it and restarts the program.</summary>
+    ''' <summary>
+    ''' Mono draws no text that does not fit its control: in the default layout the docks' columns have
+    ''' their headers, the call details' buttons room for their texts, and a chat row for its font.
+    ''' </summary>
+    <Fact>
+    Public Sub Docks_TextsHaveRoomUnderMono()
+        WithForm(
+            Sub(form)
+                form.ClientSize = New Drawing.Size(1024, 700)
+                form.Run("InitialConfig")
+                form.Run("LoadDockForms", "(Default)", 6)
+                Dim headers = Function(list As String) Find(Of ListView)(form, list).Columns.Cast(Of ColumnHeader)().Select(Function(c) c.Text)
+                Assert.Equal({"", "", "Time", "Name", "Location", "Number", "Rating"}, headers("ListViewCallLog"))
+                Assert.Equal({"", "Name", "Location", "Number", "Rating"}, headers("ListViewDirectory"))
+                For Each name As String In {"ButtonDial", "ButtonCopyToDirectory", "ButtonHistory"}
+                    Dim button As Button = Find(Of Button)(form, name)
+                    Assert.True(button.Height >= button.PreferredSize.Height, name)
+                Next
+                Dim toDirectory As Button = Find(Of Button)(form, "ButtonCopyToDirectory")
+                Assert.True(toDirectory.Width >= toDirectory.PreferredSize.Width)
+
+                Dim provider As New TestProvider()
+                Using chat As New FormChat With {.CallProvider = provider}
+                    chat.Show()
+                    provider.OnChatReceived(New ChatEventArgs(Guid.NewGuid(), "buddy", "Buddy", "Traffic at 18:45"))
+                    TestSupport.Pump()
+                    Dim grid As DataGridView = Find(Of DataGridView)(chat, "DataGridViewChat")
+                    Assert.Equal("Traffic at 18:45", grid.Rows(0).Cells(2).Value)
+                    Assert.True(grid.Rows(0).Height >= grid.DefaultCellStyle.Font.Height)
+                End Using
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Closing asks Quit or Reconnect: Quit lets the window close, Reconnect keeps it and restarts the program.
+    ''' With no buddies to warn about, the dialog drops its info text and both buttons stay inside it.
+    ''' </summary>
     <Fact>
     Public Sub Close_QuitOrReconnect()
         Globals.IsBuddy = True   ' a buddy: no buddies of its own to warn about
@@ -166,10 +202,15 @@ Public Class UiJobsTests
             For Each choice As String In {"ButtonQuit", "ButtonReconnect"}
                 WithForm(
                     Sub(form)
-                        Using answer As New OnDialog(Sub(f) CType(f.Controls.Find(choice, True).Single(), Button).PerformClick())
+                        Dim inside As Boolean
+                        Using answer As New OnDialog(Sub(f)
+                                                         inside = f.Controls.OfType(Of Button)().All(Function(b) b.Top >= 0 AndAlso b.Bottom <= f.ClientSize.Height)
+                                                         CType(f.Controls.Find(choice, True).Single(), Button).PerformClick()
+                                                     End Sub)
                             form.Item("ToolStripButtonClose").PerformClick()
                             Assert.Equal({"DialogClose"}, answer.Seen)
                         End Using
+                        Assert.True(inside)
                         If choice = "ButtonQuit" Then
                             Assert.True(form.IsDisposed OrElse Not form.Visible)
                             Assert.False(Globals.SignalRestart)
