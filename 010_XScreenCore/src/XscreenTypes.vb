@@ -182,8 +182,8 @@ End Class
         added
         modified
         removed
-        Remove = removed
-        Disconnected = modified
+        Remove = added
+        Disconnected = added
     End Enum
 
     Public Enum PropertyType

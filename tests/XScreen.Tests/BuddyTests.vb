@@ -135,6 +135,31 @@ Public Class BuddyTests
     End Sub
 
     <Fact>
+    Public Sub CallThatEnds_EntersTheCallLogOfTheMasterAndOfTheBuddy()
+        Using master As New Master("127.0.0.79")
+            WithBuddy(Sub(buddy)
+                          buddy.OpenCallLog()
+                          Dim callGuid As Guid
+                          TestSupport.OnUiThread(
+                              Sub()
+                                  Using log As New FormCallLog() With {.CallProvider = master.Provider}
+                                      master.Vx.Execute("ring studio.line#4 number=""5551234"", caller_id=""Jane""")
+                                      Eventually("ringing", Function() master.LineState(4))
+                                      Dim line As VirtualLine = master.Provider.Lines.Values.Single(Function(l) l.LineNumber = 4)
+                                      callGuid = line.PhonecallSession.Phonecall.DbCallGuid
+                                      master.Provider.Answer(master.Provider.Devices.Values.Single(Function(d) d.DeviceName = "Hybrid 1").GUID, line.GUID)
+                                      Eventually("active", Function() master.LineState(4))
+                                      master.Vx.Execute("hangup studio.line#4")
+                                      Eventually("idle", Function() master.LineState(4))
+                                      Assert.Contains(callGuid, Find(Of ListView)(log, "ListViewCallLog").Items.Cast(Of ListViewItemCallLog)().Select(Function(i) i.Phonecall.DbCallGuid))
+                                  End Using
+                              End Sub)
+                          Eventually(True, Function() buddy.CallLogLists(callGuid))
+                      End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Chat_BetweenMasterAndBuddy_AndClockCountdown()
         Using master As New Master("127.0.0.75")
             WithBuddy(Sub(buddy)
@@ -241,6 +266,7 @@ Public Class BuddySide : Inherits MarshalByRefObject
     Private _State As String = "connected"
     Private ReadOnly _Complete As New ManualResetEvent(False)
     Private ReadOnly _Chats As New List(Of String)
+    Private _CallLog As FormCallLog
 
     ''' <summary>A buddy of another version (the version it reports is its own assembly's).</summary>
     Private Class OtherVersionClient : Inherits RemotingClient
@@ -306,6 +332,15 @@ Public Class BuddySide : Inherits MarshalByRefObject
 
     Public Function CallName(callGuid As Guid) As String
         Return CStr(Data.Call.GetCallRecord(callGuid).Rows(0)("name"))
+    End Function
+
+    ''' <summary>The buddy's call log on its provider, as ClientLoadComplete gives it.</summary>
+    Public Sub OpenCallLog()
+        _CallLog = New FormCallLog() With {.CallProvider = _Client.ClientEvents}
+    End Sub
+
+    Public Function CallLogLists(callGuid As Guid) As Boolean
+        Return CType(_CallLog.Controls.Find("ListViewCallLog", True).Single(), ListView).Items.Cast(Of ListViewItemCallLog)().Any(Function(i) i.Phonecall.DbCallGuid = callGuid)
     End Function
 
     Public Sub Chat(text As String)
