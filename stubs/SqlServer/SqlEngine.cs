@@ -1,6 +1,7 @@
 // Stand-in for Microsoft SQL Server's query engine: runs the T-SQL forms the program sends on SQLite
 // (Mono.Data.Sqlite), translating TOP n, '+' on strings, UCASE, DELETE *, TRUNCATE TABLE,
-// BEGIN/COMMIT/ROLLBACK TRAN and CREATE PROCEDURE <name> ... AS <statement>.
+// BEGIN/COMMIT/ROLLBACK TRAN, CREATE PROCEDURE <name> ... AS <statement> and
+// CREATE TRIGGER <name> ON <table> AFTER INSERT AS <statement>.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -103,6 +104,10 @@ namespace SqlServerStandIn
                 sql = Regex.Replace(sql, @"^CREATE\s+TABLE\s", "CREATE TABLE IF NOT EXISTS ", I);
                 sql = Regex.Replace(sql, @"\b(n?varchar\s*\(\s*\d+\s*\))", "$1 COLLATE NOCASE", I);
             }
+            Match trigger = Regex.Match(sql, @"^CREATE\s+TRIGGER\s+(\w+)\s+ON\s+\[?(\w+)\]?\s+AFTER\s+INSERT\s+AS\s+(.*)$", I);
+            if (trigger.Success)   // a row trigger; the inserted rows are the row just written
+                sql = string.Format("CREATE TRIGGER IF NOT EXISTS {0} AFTER INSERT ON {1} BEGIN {2}; END", trigger.Groups[1].Value, trigger.Groups[2].Value,
+                    Regex.Replace(trigger.Groups[3].Value, @"\binserted\b", "(SELECT * FROM " + trigger.Groups[2].Value + " WHERE rowid = NEW.rowid)", I));
             return sql;
         }
 

@@ -331,7 +331,8 @@ Public Class AudioJobsTests
 
     ''' <summary>
     ''' On the master a device's recording goes through its virtual device to the server: the Recording row and
-    ''' the links to the touched calls are stored, so the call log lists the call with the recording icon.
+    ''' the links to the touched calls are stored, so the call log lists the call with the recording icon; a call that enters
+    ''' the log after its recording has it in its row (the schema's trigger fills the Call row).
     ''' </summary>
     <Fact>
     Public Sub Recording_OnTheMasterStoredWithItsCallAndShownInTheCallLog()
@@ -365,6 +366,12 @@ Public Class AudioJobsTests
                         Dim icon As Object = Nothing
                         Assert.True(icons.TryGetValue(cell, icon))
                         Assert.Equal(CInt(ImageListSmallIndex.AudioDownLoaded), CInt(icon))
+
+                        ' A call that enters the log after its recording (it leaves its device first) brings the recording in its row.
+                        log.Clear()
+                        log._CallProvider_CallLogEntry(Nothing, New CallLogEventArgs(callGuid, Guid.Empty, CallLogEventArgs.Change.added))
+                        cell = list.Items.Cast(Of ListViewItemCallLog)().Single(Function(i) i.Phonecall.DbCallGuid = callGuid).SubItems(1)
+                        Assert.Equal(New Guid(recordingGuid), Assert.IsType(Of Dictionary(Of String, CallRecordingRecord))(cell.Tag).Values.Single().RecordingGuid)
                     End Using
                 End Sub)
         End Using

@@ -288,7 +288,7 @@ Public Class [Call]
 
         ' There is one row per linked recording. A call with no recording still gives one row,
         ' because of the RIGHT JOIN from Recording, with its Recording columns null. The SQL
-        ' Server query returns no recording columns.
+        ' Server query gives the call's last linked recording, from the Call row.
         Dim sqlQueryAccess As String = _
         "SELECT Call.*, Recording.*, Alert.AlertLevel " & _
         "FROM Recording RIGHT JOIN ((Call LEFT JOIN Alert ON Call.Number=Alert.Number) LEFT JOIN CallRecording ON Call.CallGuid = CallRecording.CallGuid) ON Recording.RecordingGuid = CallRecording.RecordingGuid " & _

@@ -1,5 +1,5 @@
 -- XScreen call database (SQL Server). Call also carries the recording columns that the call log
--- reads from Call.* (FormCallLog.vb); they stay NULL on this path.
+-- reads from Call.* (FormCallLog.vb); CallRecordingLinked fills them when a recording is linked to the call.
 CREATE TABLE [Call] (
     CallGuid uniqueidentifier NOT NULL PRIMARY KEY,
     StartTime datetime NOT NULL,
@@ -45,6 +45,12 @@ CREATE TABLE CallRecording (
     RecordingGuid uniqueidentifier NOT NULL,
     PRIMARY KEY (CallGuid, RecordingGuid)
 )
+GO
+-- A call keeps its last linked recording.
+CREATE TRIGGER CallRecordingLinked ON CallRecording AFTER INSERT
+AS
+UPDATE [Call] SET RecordingGuid = r.RecordingGuid, RecordingTime = r.RecordingTime, RecordingLength = r.RecordingLength, BitRate = r.BitRate, SampleRate = r.SampleRate, Channels = r.Channels
+FROM inserted i INNER JOIN Recording r ON r.RecordingGuid = i.RecordingGuid WHERE [Call].CallGuid = i.CallGuid
 GO
 CREATE TABLE [Directory] (
     EntryGuid uniqueidentifier NOT NULL PRIMARY KEY,
