@@ -20,13 +20,15 @@ Partial Public MustInherit Class PhonecallSession
 
     ''' <summary>
     ''' Makes this session's row in the Call table, filled from the caller's last call, for a
-    ''' provider's session (VX, Nx) that has no call record of its own.
+    ''' provider's session (VX, Nx) that has no call record of its own. The number is stored in the
+    ''' form SetCLI looks it up by, so that the caller's next call finds this one and his alert.
     ''' </summary>
     Protected Sub CreateCallRecord(ByVal received As Boolean, ByVal lineGroup As String)
         Dim last As New PhonecallRecord(Guid.Empty)
         If PreviousCallData IsNot Nothing Then last = New PhonecallRecord(PreviousCallData)
-        SetPhonecall(New PhonecallRecord(Data.Call.CreateCallRecord(Now, GetCLI, received, last.Name, last.Location, last.Point, last.Category, last.PostalAddress, Data.CoreDataProvider.DataGroup, lineGroup, last.Gender, last.AgeRating, last.Rating)) With
-                     {.Number = GetCLI, .Inbound = received, .Name = last.Name, .Location = last.Location, .Point = last.Point, .Category = last.Category, .PostalAddress = last.PostalAddress, .Gender = last.Gender, .AgeRating = last.AgeRating, .Rating = last.Rating, .AlertLevel = last.AlertLevel})
+        Dim number As String = Data.Locations.GetFullNumber(GetCLI)
+        SetPhonecall(New PhonecallRecord(Data.Call.CreateCallRecord(Now, number, received, last.Name, last.Location, last.Point, last.Category, last.PostalAddress, Data.CoreDataProvider.DataGroup, lineGroup, last.Gender, last.AgeRating, last.Rating)) With
+                     {.Number = number, .Inbound = received, .Name = last.Name, .Location = last.Location, .Point = last.Point, .Category = last.Category, .PostalAddress = last.PostalAddress, .Gender = last.Gender, .AgeRating = last.AgeRating, .Rating = last.Rating, .AlertLevel = last.AlertLevel})
     End Sub
 
     ''' <summary>

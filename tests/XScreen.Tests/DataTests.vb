@@ -118,6 +118,21 @@ Public Class DataTests
         Assert.Equal(PhonecallRecord.AlertType.Warning, nextCall.AlertLevel)
     End Sub
 
+    ''' <summary>A caller who rings again from a number without its area code (the test ini's 44 and 20) gets his last details and his alert.</summary>
+    <Fact>
+    Public Sub CallFromALocalNumber_NextCallGetsItsDetailsAndAlert()
+        TestSupport.Start()
+        Dim number As String = Random.Next(2000000, 9999999).ToString()
+        Dim first As PhonecallRecord = Arrives(number)
+        Assert.Equal("20" & number, first.Number)
+        first.SignalPropertyChanged(CallLogEventArgs.PropertyType.Name, "Al Local")
+        first.SignalPropertyChanged(CallLogEventArgs.PropertyType.Location, "Camden")
+        first.SignalPropertyChanged(CallLogEventArgs.PropertyType.AlertLevel, PhonecallRecord.AlertType.Banned)
+        Dim nextCall As PhonecallRecord = Arrives(number)
+        Assert.Equal({"Al Local", "Camden"}, {nextCall.Name, nextCall.Location})
+        Assert.Equal(PhonecallRecord.AlertType.Banned, nextCall.AlertLevel)
+    End Sub
+
     <Fact>
     Public Sub CallerHistory_ByNumberAndByName()
         TestSupport.Start()
