@@ -582,7 +582,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
             If vxHandsetClient IsNot Nothing AndAlso dvc.Handset AndAlso vxHandsetClient.BuddyHandsetIp IsNot Globals.LocalIp Then
                 _VoipPhones("SoftPhone " & vxHandsetClient.BuddyHandsetIp).VxHandset.VxStudio.DropLine(line.LineNumber)
                 RemoveCallFromVxVoipDevice(line.PhonecallSession)
-            ElseIf dvc.IsVSet() Then
+            ElseIf dvc IsNot Nothing AndAlso dvc.IsVSet() Then
                 vSetHook.ConnectedClient(dvc.DeviceIPAddress).LineCommand(LineCommandType.OnDrop, line)
             Else
                 _VxStudio.DropLine(line.LineNumber)

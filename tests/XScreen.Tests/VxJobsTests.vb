@@ -140,7 +140,7 @@ Public Class VxJobsTests
     End Sub
 
     <Fact>
-    Public Sub IncomingCall_RingsIsAnsweredHeldUnheldAndDropped()
+    Public Sub IncomingCall_RingsIsAnsweredHeldUnheldAndDroppedOnHold()
         WithMaster(
             Sub(m)
                 Dim line As VirtualLine = m.Answered(2, 1)
@@ -155,6 +155,8 @@ Public Class VxJobsTests
                 m.WaitFor(Function() m.OnDevice(line, 1) AndAlso m.Vx(2).State = "ON_AIR", "unheld")
                 Assert.Equal(VirtualLine.LineState.active, line.State)
 
+                m.Provider.HoldLine(line.GUID)   ' a held call is on no device
+                m.WaitFor(Function() m.Vx(2).State = "ON_HOLD", "held again")
                 m.Provider.DropCall(line.PhonecallSession.PhonecallSessionGuid)
                 m.WaitFor(Function() Not line.HasSession AndAlso m.Vx(2).State = "IDLE", "dropped")
                 Assert.Equal(0, m.Device(1).PhonecallSessions.Count)
