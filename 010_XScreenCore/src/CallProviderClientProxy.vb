@@ -372,7 +372,7 @@ SignalWaiting:
                     If Globals.ApplicationFlavour <> IApplicationType.FunctionalityFlavour.XScreenFlavour Then
                         _Server.AddBuddyDevice(Me, deviceEventArgs.VirtualDevice, deviceEventArgs.Visible)
                     Else
-                        If deviceEventArgs.VirtualDevice.DeviceName.StartsWith("VSet") Then
+                        If deviceEventArgs.VirtualDevice.IsVSet() Then
                             _Server.AddBuddyVSetDevice(Me, deviceEventArgs.VirtualDevice, False)
                         Else
                             _Server.AddBuddyVoipDevice(Me, deviceEventArgs.VirtualDevice)

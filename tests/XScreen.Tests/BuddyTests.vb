@@ -121,6 +121,25 @@ Public Class BuddyTests
         End Using
     End Sub
 
+    ''' <summary>[xscreen] softphoneenabled on a buddy: its softphone device, which has no name, registers on the master and takes a call.</summary>
+    <Fact>
+    Public Sub CallAnsweredOnBuddySoftphone()
+        Using master As New Master("127.0.0.79")
+            IniFile.SaveIniSetting(TestApplicationType.IniFile, "xscreen", "softphoneenabled", "true")
+            Try
+                WithBuddy(Sub(buddy)
+                              master.Vx.Execute("ring studio.line#3 number=""5551234"", caller_id=""Jane""")
+                              Eventually("3:ringing", Function() buddy.Lines()(2))
+                              buddy.Answer(3, Nothing)
+                              Eventually("active", Function() master.LineState(3))
+                              Eventually("ON_HANDSET", Function() master.Vx.Model.Studios(0).Lines(2).State)
+                          End Sub)
+            Finally
+                IniFile.SaveIniSetting(TestApplicationType.IniFile, "xscreen", "softphoneenabled", "false")
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CallData_CreatedAndReadByBuddyThroughRemoting()
         Using master As New Master("127.0.0.74")
