@@ -73,6 +73,10 @@ Private Sub _CallProvider_LineAdded( _
 ByVal sender As Object, ByVal e As LineEventArgs) _
 Handles _CallProvider.LineAdded
 _Lines.Add(e.VirtualLine)
+If (Not _Providers.ContainsKey(e.VirtualLine.ProviderName)) Then
+_Providers.Add(e.VirtualLine.ProviderName, _
+New ProviderState(_Providers.Count))
+End If
 ' The line is already in _Lines, so its session is included in the recount.
 If (e.Session IsNot Nothing) Then _
 CheckLineStates(Nothing)

@@ -69,10 +69,13 @@ Public Class GpioTests
         End Try
     End Sub
 
+    ''' <summary>Hooked before the line arrives, as on a buddy, whose lines come from the master after the hook.</summary>
     <Fact>
     Public Sub AdvantechOutputsShowRingingAndDeviceCalls()
         Dim outputs As Byte() = FakeCard.Find(1).Outputs
+        _Provider.Lines.Clear()
         Using gpio As IDisposable = Hook("AdvantechGPIRemoteInterface", 1, "card 1")
+            _Provider.OnLineAdded(New LineEventArgs(_Line, Nothing))
             _Line.AddSession(New TestSession(False))
             Assert.Equal(&H10, CInt(outputs(0)))   ' output 4: provider 0 ringing
             _Device.AddSession(_Line, True)
