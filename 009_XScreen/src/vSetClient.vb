@@ -40,7 +40,7 @@ Public MustInherit Class vSetClient
         End If
     End Sub
 
-    ''' <summary>Forwards each line, without waiting for the VX's reply (that comes back as received data).</summary>
+    ''' <summary>Forwards each line, without waiting for the VX's reply (that comes back as received data); when the connection ends the listener configures the handset afresh.</summary>
     Private Sub Listen()
         Try
             Dim reader As New IO.StreamReader(_Client.GetStream(), Text.Encoding.ASCII)
@@ -57,6 +57,7 @@ Public MustInherit Class vSetClient
             LogInfo.WriteLine("vSet {0} connection ended - {1}", Key(), ex.Message)
         End Try
         Disconnect()
+        Parent.OnVSetDisconnected(Me)
     End Sub
 
     ''' <summary>Writes one line to the vSet; dropped while it is not connected.</summary>

@@ -42,10 +42,10 @@ Public Class vSetListener
         End If
     End Sub
 
-    Protected Sub OnVSetDisconnected(ByVal sender As vSetClient)
+    Protected Friend Sub OnVSetDisconnected(ByVal sender As vSetClient)
         listOfClientsConnected.Remove(sender.Key())
         ' Returning the handset to the configured list lets the same address connect again later.
-        AddClientToListOfConfigured(sender.IPAddressOfDevice, sender.IPAddressOfClient, sender.IPAddressOfVX)
+        AddClientToListOfConfigured(sender.GUID, sender.IPAddressOfDevice, sender.IPAddressOfClient)
         RaiseEvent OnClientDisconnected(sender)
     End Sub
 

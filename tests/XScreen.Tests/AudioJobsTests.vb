@@ -219,17 +219,19 @@ Public Class AudioJobsTests
     ''' <summary>
     ''' [xscreen] vsetenabled: vSetListener on 20518 takes the configured vSet's connection, the device
     ''' shows connected, the vSet's commands are relayed to the VX and its answers come back; answering a
-    ''' line on the vSet puts it on that handset at the VX. The VX stand-in listens on ::1, since a
+    ''' line on the vSet puts it on that handset at the VX; a vSet that goes away is taken again when it
+    ''' comes back. The VX stand-in listens on ::1, since a
     ''' listener on 127.0.0.x:20518 and the vSet listener on 0.0.0.0:20518 can't both be open.
     ''' </summary>
     <Fact>
-    Public Sub VSet_ConnectsRelaysToTheVxAndTakesALine()
+    Public Sub VSet_ConnectsRelaysToTheVxTakesALineAndReconnects()
+        TestSupport.Start()
         IniFile.SaveIniSetting(TestApplicationType.IniFile, "Vset", "ipaddress", "127.0.0.63")
         Using master As New VxMaster("::1", "vsetenabled=true"), vset As New TcpClient(New IPEndPoint(IPAddress.Parse("127.0.0.63"), 0))
             Dim device = master.Device(0)
             Assert.Equal("VSET MASTER", device.DeviceName)
-            Dim connected As New ManualResetEventSlim()
-            AddHandler device.DeviceConnectionStateChanged, Sub(s, e) connected.Set()
+            Dim states As New Concurrent.ConcurrentQueue(Of Boolean)
+            AddHandler device.DeviceConnectionStateChanged, Sub(s, e) states.Enqueue(e.IsConnected)
             vset.Connect(IPAddress.Loopback, 20518)
             Dim writer As New StreamWriter(vset.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
             Dim reader As New StreamReader(vset.GetStream())
@@ -241,7 +243,7 @@ Public Class AudioJobsTests
                                 End While
                                 Return line
                             End Function
-            Assert.True(connected.Wait(5000))
+            Assert.True(SpinWait.SpinUntil(Function() states.Count = 1, 5000))
             writer.WriteLine("select studio id = 1")
             writer.WriteLine("get line_list")
             Assert.DoesNotContain("$trxi", readUntil("line_list"))
@@ -253,6 +255,14 @@ Public Class AudioJobsTests
             Dim onHandset = readUntil("ON_HANDSET")
             Assert.Contains("raddr=""::1""", onHandset)
             Assert.Contains("127.0.0.63", onHandset)
+
+            vset.Close()   ' the handset goes away, and is taken again when it comes back
+            Using again As New TcpClient(New IPEndPoint(IPAddress.Parse("127.0.0.63"), 0))
+                Assert.True(SpinWait.SpinUntil(Function() states.Count = 2, 5000))
+                again.Connect(IPAddress.Loopback, 20518)
+                Assert.True(SpinWait.SpinUntil(Function() states.Count = 3, 5000))
+                Assert.Equal({True, False, True}, states.ToArray())
+            End Using
         End Using
     End Sub
 
