@@ -93,11 +93,12 @@ Partial Public MustInherit Class FormMain
     End Sub
 
     ''' <summary>
-    ''' The sender is the line whose call the details dock is to show.
+    ''' The sender is the line whose call the details dock is to show. A report of the call already
+    ''' shown leaves the dock, and the field being typed in, as they are.
     ''' </summary>
     Private Sub _CallProvider_SwitchCallDetails(ByVal sender As Object, ByVal e As EventArgs) Handles _CallProvider.SwitchCallDetails
         Dim line As VirtualLine = CType(sender, VirtualLine)
-        If line.HasSession Then BeginInvoke(New FormCallDetails.SetCallDelegate(AddressOf _CallDetailsDock.SetCall), line.PhonecallSession.Phonecall, line.PhonecallSession, True, True, True)
+        If line.HasSession AndAlso line.PhonecallSession.Phonecall IsNot _CallDetailsDock.CurrentCall Then BeginInvoke(New FormCallDetails.SetCallDelegate(AddressOf _CallDetailsDock.SetCall), line.PhonecallSession.Phonecall, line.PhonecallSession, True, True, True)
     End Sub
 
     ''' <summary>

@@ -89,10 +89,17 @@ Public Class FormMainTests
                 Dim session As New TestSession()
                 session.SetPhonecall(New PhonecallRecord(callGuid))
                 line.AddSession(session)
+                form.Run("LoadDockForms", "(Default)", 6)
                 provider.OnSwitchCallDetails(line)
                 Pump()
                 Dim details As FormCallDetails = form.Docks.OfType(Of FormCallDetails)().Single()
                 Assert.Same(session.Phonecall, details.CurrentCall)
+                ' A name typed in goes to the VX as the line's comment, and the VX reports the line back: the typing stays in Name.
+                Dim name As Control = details.Controls.Find("TextBoxName", True).Single()
+                Assert.True(name.Focus())
+                provider.OnSwitchCallDetails(line)
+                Pump()
+                Assert.True(name.Focused)
 
                 ' A recording made here (devices dock) and one announced by the master (provider).
                 Dim editor As ToolStripDropDownButton = CType(form.Item("ToolStripButtonEditor"), ToolStripDropDownButton)
