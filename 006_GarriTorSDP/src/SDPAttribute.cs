@@ -113,7 +113,7 @@ namespace GarriTor.SDP
 				return stringBuilder.ToString();
 			}
 			AttributeKeyValue attributeKeyValue2 = kv_;
-			stringBuilder.AppendFormat("{0}:{1}", attributeKeyValue2.Key, attributeKeyValue2.Value);
+			stringBuilder.AppendFormat(string.IsNullOrEmpty(attributeKeyValue2.Value) ? "{0}" : "{0}:{1}", attributeKeyValue2.Key, attributeKeyValue2.Value);
 			// One space separates the main value from the pairs, mirroring the split in Parse.
 			if (keyvalueList.Count != 0)
 			{

@@ -15,7 +15,8 @@ namespace CSharp.Tests
             "a=ptime:20\r\n" +
             "m=audio 49170 RTP/AVP 0 9 101\r\n" +
             "a=rtpmap:9 G722/8000\r\n" +
-            "a=rtpmap:101 telephone-event/8000\r\n";
+            "a=rtpmap:101 telephone-event/8000\r\n" +
+            "a=sendrecv\r\n";
 
         [Fact]
         public void ParseKeepsSessionConnectionMediaAndItsAttributes()
