@@ -313,6 +313,7 @@ Partial Public MustInherit Class FormMain
             NewDialog.ShowDialog(Me)
             Globals.SignalRestart = True
             ApplicationExit()
+            Return False
         End If
         Return True
     End Function

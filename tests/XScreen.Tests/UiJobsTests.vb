@@ -228,6 +228,23 @@ Public Class UiJobsTests
         End Try
     End Sub
 
+    ''' <summary>With no [regional] CountryCode the start's settings check shows the first-time location dialog, then stops the start for the restart.</summary>
+    <Fact>
+    Public Sub FirstTimeLocation_StopsTheStartForARestart()
+        Try
+            WithForm(
+                Sub(form)
+                    Using answer As New OnDialog(Sub(f) f.Close())
+                        Assert.False(CBool(GetType(FormMain).GetMethod("CheckServerSettings", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, Nothing)))
+                        Assert.Equal({"DialogFirstTimeLocationSettings"}, answer.Seen)
+                    End Using
+                    Assert.True(Globals.SignalRestart)
+                End Sub)
+        Finally
+            Globals.SignalRestart = False
+        End Try
+    End Sub
+
     ''' <summary>Save layout writes the docks to a named file and makes it the default; Load layout lists it and lays it out again.</summary>
     <Fact>
     Public Sub Layout_SaveThenLoadFromTheMenu()
