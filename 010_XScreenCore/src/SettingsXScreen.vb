@@ -60,10 +60,10 @@ Public Class SettingsXScreen
 
         If IsBuddy Then
             TextBoxOutboundDialPrefix.Text = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "outbounddialprefix", String.Empty)
-            ' Text is parsed when Value is next read; it is held to 0–50 here and 0–4000 for the
-            ' delay, and non-numeric text falls back to the previous value.
-            NumericUpDownDialPrefixCharLength.Text = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "dialprefixcharlength", "0")
-            NumericUpDownDialDelay.Text = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "postlinebuttonpause", "250")
+            ' Value is held to 0–50 here and 0–4000 for the delay; a value outside, or non-numeric
+            ' text, throws.
+            NumericUpDownDialPrefixCharLength.Value = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "dialprefixcharlength", "0")
+            NumericUpDownDialDelay.Value = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "postlinebuttonpause", "250")
 
             GroupBoxCallProvider.Enabled = False
             comboBoxDefaultShow.Enabled = False
@@ -73,8 +73,8 @@ Public Class SettingsXScreen
 
         Else
             TextBoxOutboundDialPrefix.Text = IniFile.GetIniSetting(SettingsInifile, "xscreen", "outbounddialprefix", String.Empty)
-            NumericUpDownDialPrefixCharLength.Text = IniFile.GetIniSetting(SettingsInifile, "xscreen", "dialprefixcharlength", "0")
-            NumericUpDownDialDelay.Text = IniFile.GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", "250")
+            NumericUpDownDialPrefixCharLength.Value = IniFile.GetIniSetting(SettingsInifile, "xscreen", "dialprefixcharlength", "0")
+            NumericUpDownDialDelay.Value = IniFile.GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", "250")
         End If
 
 

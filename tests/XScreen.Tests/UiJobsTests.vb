@@ -343,11 +343,13 @@ Public Class UiJobsTests
             End Sub)
     End Sub
 
-    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK.</summary>
+    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK, the XScreen page's numbers as the ini had them.</summary>
     <Fact>
     Public Sub Settings_PagesSaveToTheIni()
         OnUi(
             Sub()
+                SetIni("xscreen", "dialprefixcharlength", "4")
+                SetIni("xscreen", "postlinebuttonpause", "300")
                 Using dialog As New DialogSettings(), answer As New OnDialog(
                         Sub(f)
                             If Not TypeOf f Is DialogSettings Then f.Close() : Return
@@ -363,12 +365,13 @@ Public Class UiJobsTests
                             CType(pages(SettingsPageType.Image).Controls.Find("RadioButtonStretchImage", True).Single(), RadioButton).Checked = True
                             CType(f.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
                         End Sub)
+                    CType(dialog.SettingsControls(SettingsPageType.XScreenSettings), SettingsXScreen).Initialise()   ' as FormMainXScreen does
                     Assert.Equal(DialogResult.OK, dialog.ShowDialog())
                     Assert.Equal({"DialogSettings"}, answer.Seen)
                 End Using
                 For Each saved In {({"smtp", "server", "mail.studio.example.org"}), ({"Chat", "ChatCountdownAutoInterval", "7"}),
                                    ({"webviewer", "defaulturl", "http://127.0.0.1:8019/news.html"}), ({"imageviewer", "imagefile", "/tmp/studio.png"}),
-                                   ({"imageviewer", "displaytype", "2"})}
+                                   ({"imageviewer", "displaytype", "2"}), ({"xscreen", "dialprefixcharlength", "4"}), ({"xscreen", "postlinebuttonpause", "300"})}
                     Assert.Equal(saved(2), VelroTo.Common.Settings.IniFile.GetIniSetting(TestApplicationType.IniFile, saved(0), saved(1), ""))
                 Next
             End Sub)
