@@ -55,6 +55,9 @@ Partial Public MustInherit Class FormMain
     End Sub
 
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' Start-up runs once: Mono raises Load again when ShowForm's ShowInTaskbar change
+        ' recreates the handle.
+        RemoveHandler Load, AddressOf FormMain_Load
         Try
             ' The form stays hidden through all of Load; only ShowForm makes it visible.
             Me.Visible = False
@@ -314,11 +317,12 @@ Partial Public MustInherit Class FormMain
             ' the error and exits.
             SetMainButtonRightPadding(CByte(Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "layout", "MainButtonRightPadding", "0")))
 
-            ' Only the server shows the window at this point.
+            ' Only the server shows the window at this point, once Load has returned: under Mono a
+            ' handle recreated inside Load leaves the first window on screen.
             If Not Globals.IsBuddy Then
                 _BackupAgent = New AccessBackupAgent()
                 _BackupAgent.StartAgent()
-                ShowForm()
+                BeginInvoke(New MethodInvoker(AddressOf ShowForm))
             End If
 
         Catch cpe As CallProviderException
@@ -339,7 +343,11 @@ Partial Public MustInherit Class FormMain
     End Sub
 
     Private Sub ShowForm()
+        ' Under Mono this change recreates the handle, and the dock panel's windows come back with
+        ' its auto-hide strip over the docks unless the panel is hidden meanwhile.
+        DockPanelMain.Visible = False
         Me.ShowInTaskbar = True
+        DockPanelMain.Visible = True
         Dim formWindowsState As FormWindowState = FormWindowState.Normal
         ' Full screen is the default, and the setting is compared case-insensitively.
         If Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "layout", "fullscreen", "true").ToLower = "true" Then

@@ -18,7 +18,7 @@ Public Class BuddyTests
     Private Const Port As Integer = 5071
 
     ''' <summary>The master: VX stand-in, its RemotingServerVx with hybrids and lines, and ClientData on 3006.</summary>
-    Private NotInheritable Class Master : Implements IDisposable
+    Private NotInheritable Class Master : Inherits MarshalByRefObject : Implements IDisposable
         Public ReadOnly Vx As VxServerStandIn.VxServer
         Public ReadOnly Server As RemotingServer
         Private Shared ReadOnly Data As New Lazy(Of RemotingServerData)(Function() New RemotingServerData())
@@ -45,6 +45,10 @@ Public Class BuddyTests
                 Return Server.CallProvider
             End Get
         End Property
+
+        Public Function BuddyCount() As Integer
+            Return Provider.Buddies.Count
+        End Function
 
         Public Function LineState(number As Integer) As String
             Return Provider.Lines.Values.Single(Function(l) l.LineNumber = number).State.ToString
@@ -265,6 +269,23 @@ Public Class BuddyTests
         End Using
     End Sub
 
+    ''' <summary>The buddy's own window (FormMainXScreen's Load, then ShowForm once the master's lines are in): started once, its docks on screen.</summary>
+    <Fact>
+    Public Sub BuddyWindow_OpensWithTheMastersLinesInItsDocks()
+        Using master As New Master("127.0.0.79")
+            Dim ini As String = File.ReadAllText(TestApplicationType.IniFile)
+            Try
+                IniFile.SaveIniSetting(TestApplicationType.IniFile, "buddy", "master", "127.0.0.1")
+                IniFile.SaveIniSetting(TestApplicationType.IniFile, "buddy", "port", Port.ToString)
+                IniFile.SaveIniSetting(TestApplicationType.IniFile, "xscreen", "localip", "127.0.0.1")
+                IniFile.SaveIniSetting(TestApplicationType.IniFile, "regional", "CountryCode", "44")
+                WithBuddy(Sub(buddy) Assert.Equal({"1:on screen", "2:on screen", "3:on screen", "4:on screen", "buddies at the master: 1"}, buddy.OpenWindow(AddressOf master.BuddyCount)), False)
+            Finally
+                File.WriteAllText(TestApplicationType.IniFile, ini)
+            End Try
+        End Using
+    End Sub
+
     Private Shared Function Find(Of T As Control)(form As Control, name As String) As T
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
@@ -376,6 +397,37 @@ Public Class BuddySide : Inherits MarshalByRefObject
 
     Public Function LicenceName() As String
         Return Licensing.Name
+    End Function
+
+    ''' <summary>
+    ''' Starts the buddy's main window as Sub Main does, its master named in the ini. A second after
+    ''' the window is shown: each line of its lines dock, whether the screen shows it there, and how
+    ''' many buddies the master has. Then the window ends.
+    ''' </summary>
+    Public Function OpenWindow(masterBuddies As Func(Of Integer)) As String()
+        Dim seen As String() = Nothing
+        TestSupport.OnUiThread(
+            Sub()
+                Using form As New XScreen.FormMainXScreen, timer As New Windows.Forms.Timer With {.Interval = 1000}, shot As New Drawing.Bitmap(1, 1)
+                    Dim shownTicks As Integer
+                    AddHandler timer.Tick,
+                        Sub()
+                            If form.Visible AndAlso form.ShowInTaskbar Then shownTicks += 1
+                            If shownTicks < 2 OrElse seen IsNot Nothing Then Return
+                            Using screen As Drawing.Graphics = Drawing.Graphics.FromImage(shot)
+                                seen = form.Controls.Find("FlowLayoutPanelLines", True).Single().Controls.Cast(Of VisualLine).Select(
+                                    Function(line)
+                                        screen.CopyFromScreen(line.PointToScreen(New Drawing.Point(line.Width \ 2, line.Height \ 2)), Drawing.Point.Empty, shot.Size)
+                                        Return line.VirtualLine.LineNumber & If(shot.GetPixel(0, 0).ToArgb = VisualLine.IdleColour.ToArgb, ":on screen", ":hidden")
+                                    End Function).Append("buddies at the master: " & masterBuddies()).ToArray()
+                            End Using
+                            Application.ExitThread()
+                        End Sub
+                    timer.Start()
+                    Application.Run(form)
+                End Using
+            End Sub)
+        Return seen
     End Function
 
     Public Sub Close()
