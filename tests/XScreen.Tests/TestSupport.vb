@@ -31,7 +31,7 @@ Public Module TestSupport
                 "[data]", "calldb=server=127.0.0.1," & sql.Port & ";database=Solo;User Id=sa;Password=x;Connection Timeout=5",
                 "[licensing]", "url=http://" & Address & ":8017/sololicense.asmx",
                 "[smtp]", "server=" & Address, "emailFrom=studio@example.org", "prizeWinnerEmail=prizes@example.org",
-                "[regional]", "CountryCode=44", "AreaCode=20", "ipLookupUrl=http://" & Address & ":8018/ip", "geoLookupUrl=http://" & Address & ":8018/ip_query.php?ip={0}"})
+                "[regional]", "AreaCode=20", "ipLookupUrl=http://" & Address & ":8018/ip", "geoLookupUrl=http://" & Address & ":8018/ip_query.php?ip={0}"})
             Return sql
         End Function)
 
