@@ -287,6 +287,8 @@ Public Class CallProviderVx : Inherits CallProviderServer
                 audioDevice.VxStudio.Dispose()
                 audioDevice.VxStudio = Nothing
             Next
+            ' Emptied, as the provider is closed again after its disposal.
+            _VoipPhones.Clear()
         End If
 
         If _Vx IsNot Nothing Then
@@ -640,7 +642,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
         If dvc IsNot Nothing Then
             Dim vxHandsetClient = FindVoipByDevice(dvc)
             If vxHandsetClient IsNot Nothing AndAlso dvc.Handset AndAlso vxHandsetClient.BuddyHandsetIp IsNot Globals.LocalIp Then
-                _VoipPhones("SoftPhone " & vxHandsetClient.BuddyHandsetIp).VxHandset.VxStudio.HoldLine(line.LineNumber, line.PhonecallSession.Phonecall.Screened)
+                _VoipPhones("SoftPhone " & vxHandsetClient.BuddyHandsetIp).VxHandset.VxStudio.SetLineComment(line.LineNumber, comment)
             Else
                 _VxStudio.CommentLine(line.LineNumber, comment)
             End If

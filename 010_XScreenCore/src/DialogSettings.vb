@@ -197,7 +197,7 @@ Public Class DialogSettings
       End If
 
       'default group for solo
-      _Data.TextBoxSoloGroup.Text = GetIniSetting(SettingsInifile, "data", "SoloGroup", "Data1")
+      _Data.TextBoxSoloGroup.Text = GetIniSetting(SettingsInifile, "data", "SoloGroup", "Group1")
       _Data.NumericUpDownPurgeCalls.Value = GetIniSetting(SettingsInifile, "data", "purgeCallsDays", 1000)
 
       If _Data.NumericUpShowTimeout.Enabled Then 'when licensing lite, we really don't want to alter settings in .ini file

@@ -125,7 +125,7 @@ Public Class BuddyTests
         End Using
     End Sub
 
-    ''' <summary>[xscreen] softphoneenabled on a buddy: its softphone device, which has no name, registers on the master and takes a call.</summary>
+    ''' <summary>[xscreen] softphoneenabled on a buddy: its softphone device, which has no name, registers on the master and takes a call, whose name goes to the VX as its comment; the master then quits.</summary>
     <Fact>
     Public Sub CallAnsweredOnBuddySoftphone()
         Using master As New Master("127.0.0.79")
@@ -137,6 +137,12 @@ Public Class BuddyTests
                               buddy.Answer(3, Nothing)
                               Eventually("active", Function() master.LineState(3))
                               Eventually("ON_HANDSET", Function() master.Vx.Model.Studios(0).Lines(2).State)
+                              buddy.NameCall(3, "Ken")   ' typed into call details' Name: the VX gets it as the comment
+                              Eventually("Ken", Function() master.Vx.Model.Studios(0).Lines(2).Comment)
+                              Assert.Equal("ON_HANDSET", master.Vx.Model.Studios(0).Lines(2).State)
+                              ' Quitting with the buddy still there: FormMain_FormClosed disposes the provider, which closes it, then closes it again.
+                              master.Provider.Dispose()
+                              master.Provider.Close()
                           End Sub)
             Finally
                 IniFile.SaveIniSetting(TestApplicationType.IniFile, "xscreen", "softphoneenabled", "false")
@@ -368,6 +374,12 @@ Public Class BuddySide : Inherits MarshalByRefObject
 
     Public Sub RenameCall(callGuid As Guid, name As String)
         _Client.ClientEvents.CallLogEntryChanged(callGuid, Globals.ClientGuid, CallLogEventArgs.PropertyType.Name, name)
+    End Sub
+
+    ''' <summary>As call details do when a name is typed for the line's call.</summary>
+    Public Sub NameCall(lineNumber As Integer, name As String)
+        Line(lineNumber).PhonecallSession.Phonecall.Name = name
+        Line(lineNumber).PhonecallSession.Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Name, name)
     End Sub
 
     Public Function CallName(callGuid As Guid) As String

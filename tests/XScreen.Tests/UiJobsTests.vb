@@ -343,7 +343,7 @@ Public Class UiJobsTests
             End Sub)
     End Sub
 
-    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK, the XScreen page's numbers as the ini had them.</summary>
+    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK, the XScreen page's numbers and the call group as the program had them.</summary>
     <Fact>
     Public Sub Settings_PagesSaveToTheIni()
         OnUi(
@@ -371,7 +371,8 @@ Public Class UiJobsTests
                 End Using
                 For Each saved In {({"smtp", "server", "mail.studio.example.org"}), ({"Chat", "ChatCountdownAutoInterval", "7"}),
                                    ({"webviewer", "defaulturl", "http://127.0.0.1:8019/news.html"}), ({"imageviewer", "imagefile", "/tmp/studio.png"}),
-                                   ({"imageviewer", "displaytype", "2"}), ({"xscreen", "dialprefixcharlength", "4"}), ({"xscreen", "postlinebuttonpause", "300"})}
+                                   ({"imageviewer", "displaytype", "2"}), ({"xscreen", "dialprefixcharlength", "4"}), ({"xscreen", "postlinebuttonpause", "300"}),
+                                   ({"data", "SoloGroup", Data.CoreDataProvider.DataGroup})}   ' the group the program works in, with none set
                     Assert.Equal(saved(2), VelroTo.Common.Settings.IniFile.GetIniSetting(TestApplicationType.IniFile, saved(0), saved(1), ""))
                 Next
             End Sub)
