@@ -638,15 +638,18 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
     Private Sub ChangeLineComment(ByVal line As VirtualLine, ByVal comment As String)
 
-        Dim dvc = FindDevice(line.PhonecallSession)
-        If dvc IsNot Nothing Then
-            Dim vxHandsetClient = FindVoipByDevice(dvc)
-            If vxHandsetClient IsNot Nothing AndAlso dvc.Handset AndAlso vxHandsetClient.BuddyHandsetIp IsNot Globals.LocalIp Then
-                _VoipPhones("SoftPhone " & vxHandsetClient.BuddyHandsetIp).VxHandset.VxStudio.SetLineComment(line.LineNumber, comment)
-            Else
-                _VxStudio.CommentLine(line.LineNumber, comment)
+        ' Locked as ProcessLineState is, which takes a buddy softphone's call off its device and back.
+        SyncLock _VxStudio
+            Dim dvc = FindDevice(line.PhonecallSession)
+            If dvc IsNot Nothing Then
+                Dim vxHandsetClient = FindVoipByDevice(dvc)
+                If vxHandsetClient IsNot Nothing AndAlso dvc.Handset AndAlso vxHandsetClient.BuddyHandsetIp IsNot Globals.LocalIp Then
+                    _VoipPhones("SoftPhone " & vxHandsetClient.BuddyHandsetIp).VxHandset.VxStudio.SetLineComment(line.LineNumber, comment)
+                Else
+                    _VxStudio.CommentLine(line.LineNumber, comment)
+                End If
             End If
-        End If
+        End SyncLock
 
     End Sub
 

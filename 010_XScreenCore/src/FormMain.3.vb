@@ -514,9 +514,9 @@ Partial Public MustInherit Class FormMain
         Dim line As VisualLine = CType(sender, VisualLine)
 
         ' _nextClicked forces the details to show once, whatever the line state, and is consumed
-        ' here.
+        ' here. A refresh of the call already shown leaves the field being typed in as it is.
         If (line.VirtualLine.HasControlableSession AndAlso line.RecentlyClicked()) OrElse _nextClicked Then
-            _CallDetailsDock.SetCall(line.VirtualLine.PhonecallSession.Phonecall, line.VirtualLine.PhonecallSession, True, True, True)
+            If line.VirtualLine.PhonecallSession.Phonecall IsNot _CallDetailsDock.CurrentCall Then _CallDetailsDock.SetCall(line.VirtualLine.PhonecallSession.Phonecall, line.VirtualLine.PhonecallSession, True, True, True)
             _nextClicked = False
         End If
     End Sub

@@ -137,7 +137,10 @@ Public Class BuddyTests
                               buddy.Answer(3, Nothing)
                               Eventually("active", Function() master.LineState(3))
                               Eventually("ON_HANDSET", Function() master.Vx.Model.Studios(0).Lines(2).State)
-                              buddy.NameCall(3, "Ken")   ' typed into call details' Name: the VX gets it as the comment
+                              For Each typed In {"K", "Ke", "Ken"}   ' typed into call details' Name: the VX gets it as the comment
+                                  buddy.NameCall(3, typed)
+                                  Thread.Sleep(150)
+                              Next
                               Eventually("Ken", Function() master.Vx.Model.Studios(0).Lines(2).Comment)
                               Assert.Equal("ON_HANDSET", master.Vx.Model.Studios(0).Lines(2).State)
                               ' Quitting with the buddy still there: FormMain_FormClosed disposes the provider, which closes it, then closes it again.

@@ -100,6 +100,11 @@ Public Class FormMainTests
                 provider.OnSwitchCallDetails(line)
                 Pump()
                 Assert.True(name.Focused)
+                ' So does a refresh of its line within 15 s of the click that answered it, as each report of a buddy softphone's call brings.
+                Dim visual As New VisualLine(line)
+                GetType(VisualLine).GetField("_clickTime", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(visual, Now)
+                form.Run("Line_Active", visual, EventArgs.Empty)
+                Assert.True(name.Focused)
 
                 ' A recording made here (devices dock) and one announced by the master (provider).
                 Dim editor As ToolStripDropDownButton = CType(form.Item("ToolStripButtonEditor"), ToolStripDropDownButton)
