@@ -43,6 +43,7 @@ namespace VelroTo.VX
                         // event is raised.
                         if (lstLine.Count == 1)
                         {
+                            i++;
                             continue; //no info for this line.
                         }
 
