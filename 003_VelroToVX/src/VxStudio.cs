@@ -499,9 +499,7 @@ namespace VelroTo.VX
             {
                 comment = string.Empty;
             }
-            // Double quotes become single quotes so the value cannot close the quoted parameter;
-            // unlike SanitizeValue, line breaks are kept.
-            comment = comment.Replace('"', '\'');
+            comment = SanitizeValue(comment);
             SendMessage(string.Format("set studio.line#{0} comment = \"{1}\"", lineNumber, comment), string.Format("event studio.line#{0}", lineNumber), "ack studio.line");
         }
 
@@ -516,7 +514,7 @@ namespace VelroTo.VX
             {
                 callerId = string.Empty;
             }
-            callerId = callerId.Replace('"', '\'');
+            callerId = SanitizeValue(callerId);
             SendMessage(string.Format("set studio.line#{0} caller_id = \"{1}\"", lineNumber, callerId), string.Format("event studio.line#{0}", lineNumber), "ack studio.line");
         }
 
@@ -572,8 +570,10 @@ namespace VelroTo.VX
                         if (StudioLineEventEvent != null)
                         {// we have a listener to the event
                             List<VxStudioLineStateChangedEventArgs> myList = new List<VxStudioLineStateChangedEventArgs>();
+                            int lineNumber = 0;
                             foreach (string line in m_LineList)
                             {
+                                lineNumber++;
                                 // From the documentation:
                                 //studio.line_list WRITE ONLY list = "'state','callstate','direction','caller_id','remote','cause','rport','hybrid','comment'; ..."
                                 // 'state' - OFFHOOK / RINGING / BUSY	line is idle/available,incoming ringing signal, or in use
@@ -590,9 +590,9 @@ namespace VelroTo.VX
                                 // list can be shorter than m_LineList.
                                 if (lineParms.Length >= 9)
                                 {
-                                    // Line numbers are 1-based from IndexOf, so two entries with
-                                    // identical text both get the number of the first one.
-                                    VxStudioLineStateChangedEventArgs lineStateChanged = new VxStudioLineStateChangedEventArgs(m_LineList.IndexOf(line) + 1,
+                                    // Line numbers are 1-based positions in the list, so entries
+                                    // with identical text each get their own number.
+                                    VxStudioLineStateChangedEventArgs lineStateChanged = new VxStudioLineStateChangedEventArgs(lineNumber,
                                         (VxStudioLineStateChangedEventArgs.VxLineState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxLineState), lineParms[0]),
                                         (VxStudioLineStateChangedEventArgs.VxCallState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxCallState), lineParms[1]),
                                         Convert.ToInt32(lineParms[5]),
