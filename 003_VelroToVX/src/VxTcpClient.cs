@@ -322,6 +322,7 @@ namespace VelroTo.VX
 
         public virtual void Disconnect()
         {
+            m_autopingTimer.Stop();
             if (m_tcpClientSocketObj != null)
             {
                 Log.WriteLine("{0} - Disconnecting", ToString());
@@ -411,7 +412,12 @@ namespace VelroTo.VX
 
         void m_tcpClientSocketObj_Disconnected(object sender, EventArgs e)
         {
+            bool wasConnected = IsConnected;
             Disconnect();
+            if (wasConnected)
+            {
+                RaiseOnConnectionStateChanged(false);
+            }
         }
 
         void m_tcpClientSocketObj_DataSent(object sender, DataSentEventArgs e)
@@ -456,7 +462,10 @@ namespace VelroTo.VX
                 else {
                     // Clearing drops any earlier entry so that the Add below cannot collide on the
                     // unchanged id.
-                    m_transactions.Clear(); //should never be more than 1 pending transaction when trx ids are bypassed.
+                    lock (m_transactions)
+                    {
+                        m_transactions.Clear(); //should never be more than 1 pending transaction when trx ids are bypassed.
+                    }
                 }
 
                 // Wraps before the increment could overflow; the next id after int.MaxValue - 1
@@ -473,7 +482,10 @@ namespace VelroTo.VX
 
                 // Add throws if the id is still pending, for example after a wrap while an old
                 // fire-and-forget entry has had no reply.
-                m_transactions.Add(msgInfo.TransactionId, msgInfo);
+                lock (m_transactions)
+                {
+                    m_transactions.Add(msgInfo.TransactionId, msgInfo);
+                }
 
                 Log.WriteVerbose("{0} - Sending: {1}", this, msgInfo.ToString());
                 // Append the \r\n as per specification
@@ -499,9 +511,12 @@ namespace VelroTo.VX
             int sentTransaction = SendMessage(new VxMessageInfo(message, successPrefix, failurePrefix, null, null));
             // Marked after SendMessage returns; a reply arriving before this line is handled as a
             // normal pending reply and the entry is left in the table.
-            m_transactions[sentTransaction].responseStatus = VxResponseStatus.FireAndForget;
+            lock (m_transactions)
+            {
+                m_transactions[sentTransaction].responseStatus = VxResponseStatus.FireAndForget;
 
-            Log.WriteVerbose("marking message {0} as fire & forget", m_transactions[sentTransaction].ToString());
+                Log.WriteVerbose("marking message {0} as fire & forget", m_transactions[sentTransaction].ToString());
+            }
         }
 
         /// <summary>
@@ -519,19 +534,22 @@ namespace VelroTo.VX
                 var startTime = DateTime.Now;
                 var transactionId = SendMessage(msgInfo);
 
-                // Busy-waits on the calling thread while holding m_sendLock; replies are written
-                // into m_transactions by the socket receive handler, which does not take this
-                // lock.
+                // Busy-waits on the calling thread while holding m_sendLock; the socket receive
+                // handler, which does not take this lock, sets the status of msgInfo, the entry
+                // stored in m_transactions, so the loop reads it without locking the table.
                 do
                 {
-                    if (m_transactions[transactionId].responseStatus != VxResponseStatus.Pending)
+                    if (msgInfo.responseStatus != VxResponseStatus.Pending)
                     {
                         break;
                     }
                 } while ((DateTime.Now - startTime).TotalSeconds < waitTime.TotalSeconds);
 
-                msgInfo = m_transactions[transactionId];
-                m_transactions.Remove(transactionId);
+                lock (m_transactions)
+                {
+                    msgInfo = m_transactions[transactionId];
+                    m_transactions.Remove(transactionId);
+                }
 
                 // An Unmatched reply falls through all branches and returns an empty string
                 // without throwing.
@@ -579,14 +597,17 @@ namespace VelroTo.VX
                     // PassThrough is the waiting state here; the receive handler sets Success and
                     // stores the full raw message. On timeout the trailer is whatever the message
                     // info held.
-                    if (m_transactions[transactionId].responseStatus != VxResponseStatus.PassThrough)
+                    if (msgInfo.responseStatus != VxResponseStatus.PassThrough)
                     {
                         break;
                     }
                 } while ((DateTime.Now - startTime).TotalSeconds < waitTime.TotalSeconds);
 
-                msgInfo = m_transactions[transactionId];
-                m_transactions.Remove(transactionId);
+                lock (m_transactions)
+                {
+                    msgInfo = m_transactions[transactionId];
+                    m_transactions.Remove(transactionId);
+                }
                 retVal = msgInfo.trailer;
             }
             return retVal;
@@ -812,6 +833,7 @@ namespace VelroTo.VX
                     // With bypassTrxIds set, transactionId stays 0 and every line matches the
                     // single pending entry, which SendMessage stored under key 0 since the counter
                     // is not advanced in that mode.
+                    lock (m_transactions)
                     if ((!bypassTrxIds && transactionId != 0) || bypassTrxIds)
                     {
                         var result = m_transactions.ContainsKey(transactionId);

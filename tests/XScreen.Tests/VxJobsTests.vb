@@ -136,6 +136,25 @@ Public Class VxJobsTests
                 Assert.Equal("5551233", m.Line(3).PhonecallSession.GetCLI)
                 Assert.Equal({"Hybrid 1", "Hybrid 2"}, m.Provider.Devices.Values.Select(Function(d) d.DeviceName).OrderBy(Function(n) n))
                 Assert.True(m.Provider.Devices.Values.All(Function(d) d.VisualDevice IsNot Nothing))
+
+                ' The VX restarts: within seconds the master logs in again and hears a caller who
+                ' rings in (and hangs up to try again) until it does.
+                m.Server.Dispose()
+                Using restarted As New VxServer(m.Server.Address)
+                    restarted.Start()
+                    restarted.Execute("select studio id = 2")
+                    m.Server = restarted
+                    Dim deadline As Date = Now.AddSeconds(10)
+                    While m.Line(2).State <> VirtualLine.LineState.ringing AndAlso Now < deadline
+                        restarted.Execute("hangup studio.line#2")
+                        m.Ring(2)
+                        For i As Integer = 1 To 50
+                            Application.DoEvents()
+                            Thread.Sleep(10)
+                        Next
+                    End While
+                    Assert.Equal(VirtualLine.LineState.ringing, m.Line(2).State)
+                End Using
             End Sub, "select_show studio id = 2", "ring studio.line#3 number=""5551233""")
     End Sub
 
