@@ -91,6 +91,8 @@ public class Columns
 
     internal Columns(Table table) => _table = table;
 
+    public int Count => Names.Count;
+
     public Column this[object Item] =>
         Names.Exists(n => string.Equals(n, (string)Item, StringComparison.OrdinalIgnoreCase)) ? new Column { Name = (string)Item } : throw new ArgumentException($"Item cannot be found in the collection: {Item}");
 

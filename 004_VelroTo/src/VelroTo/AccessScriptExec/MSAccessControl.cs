@@ -47,9 +47,12 @@ public class MSAccessControl
                 }
             }
 
-            // The key is appended after the table is already in the catalog, so an empty key here
-            // would still be appended with no columns.
-            tbl.Keys.Append(key, KeyTypeEnum.adKeyPrimary);
+            // The key is appended after the table is already in the catalog, so it is appended
+            // only when at least one column was flagged.
+            if (key.Columns.Count > 0)
+            {
+                tbl.Keys.Append(key, KeyTypeEnum.adKeyPrimary);
+            }
         }
     }
 
