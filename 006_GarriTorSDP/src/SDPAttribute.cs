@@ -63,8 +63,8 @@ namespace GarriTor.SDP
 			string text = ParserHelper.stripStringFromTerminationCharacters(stringToParse);
 			int offset = 0;
 			kv_.Key = ParserHelper.NextStringByToken(text, ref offset, ":");
-			// True only when a ':' was found and consumed. A line with no ':' leaves every field
-			// unchanged except the key.
+			// True only when a ':' was found and consumed. A line with no ':' sets the key and
+			// marks the attribute as a property.
 			if (text.IndexOf(":") + 1 == offset)
 			{
 				isProperty = false;
@@ -98,18 +98,18 @@ namespace GarriTor.SDP
 				isProperty = true;
 				return true;
 			}
+			isProperty = true;
 			return true;
 		}
 
 		public override string ToString()
 		{
 			StringBuilder stringBuilder = new StringBuilder("a=");
-			// A property line writes only its value, not its key, so a parsed property comes back
-			// as "a=" plus the empty value.
+			// A property line writes its key followed by its value, with no ':' between them.
 			if (isProperty)
 			{
 				AttributeKeyValue attributeKeyValue = kv_;
-				stringBuilder.AppendFormat("{0}{1}", attributeKeyValue.Value, ParserHelper.CarriageReturnLineFeed);
+				stringBuilder.AppendFormat("{0}{1}{2}", attributeKeyValue.Key, attributeKeyValue.Value, ParserHelper.CarriageReturnLineFeed);
 				return stringBuilder.ToString();
 			}
 			AttributeKeyValue attributeKeyValue2 = kv_;
