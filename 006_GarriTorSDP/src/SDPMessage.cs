@@ -125,8 +125,9 @@ namespace GarriTor.SDP
                               
           //determine the type
           Type fieldType = GetTypeByFieldName(line[0]);
-          // Lines whose first letter has no matching type are skipped silently.
-          if(fieldType != null)
+          // Lines whose first letter has no matching type, and lines of one letter, are skipped
+          // silently.
+          if(fieldType != null && line.Length > 1)
           {
             fieldObj = (BaseField)Activator.CreateInstance(fieldType);
             

@@ -37,6 +37,11 @@ namespace CSharp.Tests
             Assert.Null(sdp.FindAttribute("rtpmap"));
             Assert.Equal("G722/8000", audio.FindRtpMap("9").KeyValueList[0].Key);
             Assert.Equal(Offer, sdp.ToString());
+
+            // A line of one letter is skipped, and the lines after it are still read.
+            var skipped = new SDPMessage();
+            Assert.True(skipped.Parse("v=0\r\na\r\ns=call\r\n"));
+            Assert.Equal("call", skipped.Fields.OfType<SDPSession>().Single().Name);
         }
 
         [Fact]
