@@ -68,8 +68,8 @@ namespace GarriTor.SDP
       List<BaseField>.Enumerator e = subList.GetEnumerator();
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current;
-        builder.Append((string)field.ToString());
+        BaseField field = e.Current;
+        builder.Append(field.ToString());
       }  
 
       return builder.ToString();
@@ -143,7 +143,7 @@ namespace GarriTor.SDP
       List<BaseField>.Enumerator e = subList.GetEnumerator();
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current; 
+        BaseField field = e.Current; 
       
         //find the rtpmap property
         if(field.FieldType == FieldTypes.Attribute)
@@ -169,7 +169,7 @@ namespace GarriTor.SDP
       List<BaseField>.Enumerator e = subList.GetEnumerator();
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current; 
+        BaseField field = e.Current; 
       
         //find the attribute with this key
         if(field.FieldType == FieldTypes.Attribute)

@@ -188,7 +188,7 @@ namespace GarriTor.SDP
       List<BaseField>.Enumerator e = fields_.GetEnumerator();
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current; 
+        BaseField field = e.Current; 
       
         //find the media of the given type
         if(field.FieldType == FieldTypes.Media)
@@ -214,7 +214,7 @@ namespace GarriTor.SDP
       List<BaseField>.Enumerator e = fields_.GetEnumerator();
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current; 
+        BaseField field = e.Current; 
       
         //find the attribute with this key
         if(field.FieldType == FieldTypes.Attribute)
@@ -242,13 +242,12 @@ namespace GarriTor.SDP
 
       while(e.MoveNext())
       {   
-        BaseField field = (BaseField)e.Current;      
+        BaseField field = e.Current;      
         
         //process non "letter field" content
-        string content = ""; content = field.ToString(); 
         
         //add to string
-        sdpString += content;
+        sdpString += field.ToString();
       }
 
       return sdpString;
