@@ -32,7 +32,7 @@ Public NotInheritable Class Devices
         Dim result As Dictionary(Of Integer, String)
 
         Try
-            checkError(Driver.DRV_DeviceGetList(buffer, 10, num))
+            checkError(Driver.DRV_DeviceGetList(buffer, MAX_DEVICES, num))
             list = DirectCast(Marshal.PtrToStructure(buffer, GetType(DEVSLIST)), DEVSLIST)
         Finally
             Marshal.FreeHGlobal(buffer)

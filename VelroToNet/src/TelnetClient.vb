@@ -105,7 +105,7 @@ Public Class TelnetClient
             If b = IAC AndAlso i + 1 < count Then
                 Dim command As Byte = buffer(i + 1)
                 If command = IAC Then
-                    If Not _inSubnegotiation Then text.Append(ChrW(255))
+                    If Not _inSubnegotiation Then text.Append(ChrW(IAC))
                     i += 2
                 ElseIf command >= WILL AndAlso command <= DONT AndAlso i + 2 < count Then
                     If command = [DO] Then _socket.Send(New Byte() {IAC, WONT, buffer(i + 2)})
