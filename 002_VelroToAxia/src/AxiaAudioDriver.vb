@@ -61,7 +61,7 @@ Public Class AxiaAudioDriver
     Public Event GpiStateChange As EventHandler(Of AxiaGpioStateChangeEventArgs)
     Public Event GpoStateChange As EventHandler(Of AxiaGpioStateChangeEventArgs)
 
-    Public Sub SetGpo(ByVal gpiNumber As Integer, ByVal pin As Integer, ByVal state As AxiaGpio.GpioState)
+    Public Sub SetGpo(ByVal gpoNumber As Integer, ByVal pin As Integer, ByVal state As AxiaGpio.GpioState)
         Dim sb As New System.Text.StringBuilder
         ' One character per pin: only the chosen pin carries a state, the rest send "x" so they
         ' stay as they are. Example: pin 2 High on GPO 3 sends "GPO 3 xxHxx". A pin outside 0 to 4
@@ -73,17 +73,17 @@ Public Class AxiaAudioDriver
                 sb.Append("x")
             End If
         Next
-        Send(String.Format("GPO {0} {1}", gpiNumber, sb))
+        Send(String.Format("GPO {0} {1}", gpoNumber, sb))
     End Sub
 
-    Public Sub SetGpos(ByVal gpiNumber As Integer, ByVal pin As Integer, ByVal state() As AxiaGpio.GpioState)
+    Public Sub SetGpos(ByVal gpoNumber As Integer, ByVal pin As Integer, ByVal state() As AxiaGpio.GpioState)
         Dim sb As New System.Text.StringBuilder
         For n As Integer = 0 To AxiaGpio.DualPins - 1
             ' state must hold at least DualPins (5) entries, otherwise this throws
             ' IndexOutOfRangeException. Closed is sent as "x", leaving that pin unchanged.
             sb.Append(AxiaGpio.GetGpioStateChar(state(n)))
         Next
-        Send(String.Format("GPO {0} {1}", gpiNumber, sb))
+        Send(String.Format("GPO {0} {1}", gpoNumber, sb))
     End Sub
 
     Public Sub SetGpi(ByVal gpiNumber As Integer, ByVal pin As Integer, ByVal state As AxiaGpio.GpioState)

@@ -199,8 +199,8 @@ Public Class LivewireAdvertismentClient
                     For Each kvp In terminal.MessagePackets
                         Dim oSource = kvp.Value
 
-                        Dim firstSourceAddress = CType(oSource.Values.Item("PSNM"), Byte())
-                        Dim firstSourceName = _GetStringFromTerminatedByteArray(firstSourceAddress)
+                        Dim sourceNameBytes = CType(oSource.Values.Item("PSNM"), Byte())
+                        Dim firstSourceName = _GetStringFromTerminatedByteArray(sourceNameBytes)
 
                         Dim PSID = CType(oSource.Values.Item("PSID"), UInt32)
                         Dim FAST = CType(oSource.Values.Item("FAST"), Byte)
@@ -692,7 +692,7 @@ Public Class LivewireAdvertismentClient
         ' TERM is added after all S entries.
         msg.Values.Add("TERM", term)
 
-        _SendMessageOutgoing(msg, New IPEndPoint(IPAddress.Parse("239.192.255.3"), 4001))
+        _SendMessageOutgoing(msg, New IPEndPoint(MulticastAddress, 4001))
 
     End Sub
 
@@ -715,7 +715,7 @@ Public Class LivewireAdvertismentClient
 
         msg.Values.Add("TERM", sTerm)
 
-        _SendMessageOutgoing(msg, New IPEndPoint(IPAddress.Parse("239.192.255.3"), 4001))
+        _SendMessageOutgoing(msg, New IPEndPoint(MulticastAddress, 4001))
     End Sub
 #End Region
 #End Region

@@ -59,9 +59,9 @@ namespace VelroTo.VX
             Dictionary<string, string> paramDictionary = GetParameters(response);
 
             string sList = paramDictionary["show_list"];
-            List<string> studioList = SplitList(sList);
+            List<string> showList = SplitList(sList);
 
-            foreach (string sRow in studioList)
+            foreach (string sRow in showList)
             {
                 List<string> lstRow = SplitList(sRow);
                 result.Add(lstRow[lstRow.Count - 2].Trim(), lstRow[lstRow.Count - 1].Trim());
@@ -87,9 +87,9 @@ namespace VelroTo.VX
             Dictionary<string, string> paramDictionary = GetParameters(response);
 
             string sList = paramDictionary["show_list"];
-            List<string> studioList = SplitList(sList);
+            List<string> showList = SplitList(sList);
 
-            foreach (string sRow in studioList)
+            foreach (string sRow in showList)
             {
                 List<string> lstRow = SplitList(sRow);
                 result.Add(lstRow[lstRow.Count - 2].Trim(), lstRow[lstRow.Count - 1].Trim());
@@ -192,13 +192,13 @@ namespace VelroTo.VX
                     string[] hlsArray = Regex.Split(hls, "],");
                     foreach (string hlsItem in hlsArray)
                     {
-                        string[] resamp2 = hlsItem.Replace("[", string.Empty).Replace("]", string.Empty).Split(',');
-                        VxStudioHybrid vxsh = new VxStudioHybrid(Convert.ToInt32(resamp2[0]), Convert.ToInt32(resamp2[1]), resamp2[2], (VxHybridState)Enum.Parse(typeof(VxHybridState), resamp2[3]));
+                        string[] hybridFields = hlsItem.Replace("[", string.Empty).Replace("]", string.Empty).Split(',');
+                        VxStudioHybrid vxsh = new VxStudioHybrid(Convert.ToInt32(hybridFields[0]), Convert.ToInt32(hybridFields[1]), hybridFields[2], (VxHybridState)Enum.Parse(typeof(VxHybridState), hybridFields[3]));
 
                         // Hybrids whose third field contains ":Fixed" go to FixedHybrids; all
                         // others are selectable. Both dictionaries are keyed 1, 2, 3 in arrival
                         // order.
-                        if (resamp2[2].Contains(":Fixed"))
+                        if (hybridFields[2].Contains(":Fixed"))
                         {
                             if (vxs.FixedHybrids == null)
                             {
@@ -280,8 +280,8 @@ namespace VelroTo.VX
                         string[] lineArray = Regex.Split(ln, "],");
                         foreach (string str in lineArray)
                         {
-                            string[] resamp2 = str.Replace("[", string.Empty).Replace("]", string.Empty).Split(',');
-                            VxShowLine vxShLn = new VxShowLine(lineCount, resamp2[0], resamp2[1], resamp2[2], Convert.ToInt32(resamp2[3]), (VxGeneralState)Enum.Parse(typeof(VxGeneralState), resamp2[4]), Convert.ToInt32(resamp2[5]));
+                            string[] lineFields = str.Replace("[", string.Empty).Replace("]", string.Empty).Split(',');
+                            VxShowLine vxShLn = new VxShowLine(lineCount, lineFields[0], lineFields[1], lineFields[2], Convert.ToInt32(lineFields[3]), (VxGeneralState)Enum.Parse(typeof(VxGeneralState), lineFields[4]), Convert.ToInt32(lineFields[5]));
                             vxsh.ShowLines.Add(lineCount, vxShLn);
                             lineCount++;
                         }

@@ -643,7 +643,7 @@ namespace VelroTo.VX
                     int receptionPort = parameters.ContainsKey("rport") ? int.Parse(parameters["rport"]) : 0;
                     int hybrid = parameters.ContainsKey("hybrid") ? int.Parse(parameters["hybrid"]) : 0;
                     int cause = parameters.ContainsKey("cause") ? int.Parse(parameters["cause"]) : 0;
-                    string offHook = parameters["state"];
+                    string lineState = parameters["state"];
                     // A state without callstate throws KeyNotFoundException; the two are expected
                     // together.
                     string callState = parameters["callstate"];
@@ -651,11 +651,11 @@ namespace VelroTo.VX
                     // state parses to BUSY.
                     bool busy = parameters.ContainsKey("busy")
                         ? parameters["busy"].Trim().ToUpper() == "TRUE"
-                        : (VxStudioLineStateChangedEventArgs.VxLineState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxLineState), offHook) ==
+                        : (VxStudioLineStateChangedEventArgs.VxLineState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxLineState), lineState) ==
                           VxStudioLineStateChangedEventArgs.VxLineState.BUSY;
                     string ownerIp = parameters.ContainsKey("owner_ip") ? parameters["owner_ip"] : "";
                     RaiseOnLineStateChanged(new VxStudioLineStateChangedEventArgs(index,
-                        (VxStudioLineStateChangedEventArgs.VxLineState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxLineState), offHook),
+                        (VxStudioLineStateChangedEventArgs.VxLineState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxLineState), lineState),
                         (VxStudioLineStateChangedEventArgs.VxCallState)Enum.Parse(typeof(VxStudioLineStateChangedEventArgs.VxCallState), callState),
                         hybrid, phoneNumber, direction, receptionPort, cause, busy, ownerIp, callerId));
                 }
@@ -717,12 +717,10 @@ namespace VelroTo.VX
         /// <returns></returns>
         public List<string> GetHybridList()
         {
-            var retVal = new List<string>();
             string command = SendMessageWaitResponse("get studio hybrid_list", "indi studio ", "ack studio ", SendTimeout);
             Dictionary<string, string> parameterList = GetParameters(command);
             // Throws KeyNotFoundException if the reply has no hybrid_list key.
-            retVal = SplitList(parameterList["hybrid_list"]);
-            return retVal;
+            return SplitList(parameterList["hybrid_list"]);
         }
 
         /// <summary>
@@ -877,11 +875,9 @@ namespace VelroTo.VX
         /// <returns></returns>
         public List<String> GetShowLines()
         {
-            var retVal = new List<String>();
             string command = SendMessageWaitResponse("get studio line_list", "indi studio ", "ack studio ", SendTimeout);
             Dictionary<string, string> parameterList = GetParameters(command);
-            retVal = SplitList(parameterList["line_list"]);
-            return retVal;
+            return SplitList(parameterList["line_list"]);
         }
 
         /// <summary>

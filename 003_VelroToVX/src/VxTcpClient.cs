@@ -44,7 +44,7 @@ namespace VelroTo.VX
         private object m_sendLock = new object(); //SendMessageWaitResponse will lock this object
 
         private Timer m_connectionCheckTimer;
-        private EventHandler m_connectionStateChonged;
+        private EventHandler m_connectionStateChanged;
         private EventHandler<VxTcpClientDataRecievedEventArgs> m_dataReceived;
 
         private bool m_enableICommandInterface = false;
@@ -173,26 +173,26 @@ namespace VelroTo.VX
             {
                 EventHandler eventHandler;
                 EventHandler eventHandlerCombined;
-                eventHandler = m_connectionStateChonged;
+                eventHandler = m_connectionStateChanged;
 
                 do
                 {
                     eventHandlerCombined = eventHandler;
                     // Lock-free add: retry until no other thread changed the delegate between the
                     // read and the swap.
-                    eventHandler = System.Threading.Interlocked.CompareExchange<EventHandler>(ref m_connectionStateChonged, eventHandlerCombined + value, eventHandler);
+                    eventHandler = System.Threading.Interlocked.CompareExchange<EventHandler>(ref m_connectionStateChanged, eventHandlerCombined + value, eventHandler);
                 } while (eventHandler != eventHandlerCombined);
             }
             remove
             {
                 EventHandler eventHandler;
                 EventHandler eventHandlerCombined;
-                eventHandler = m_connectionStateChonged;
+                eventHandler = m_connectionStateChanged;
 
                 do
                 {
                     eventHandlerCombined = eventHandler;
-                    eventHandler = System.Threading.Interlocked.CompareExchange<EventHandler>(ref m_connectionStateChonged, eventHandlerCombined - value, eventHandler);
+                    eventHandler = System.Threading.Interlocked.CompareExchange<EventHandler>(ref m_connectionStateChanged, eventHandlerCombined - value, eventHandler);
                 } while (eventHandler != eventHandlerCombined);
             }
         }
@@ -255,9 +255,9 @@ namespace VelroTo.VX
                 m_autopingTimer.Stop();
             }
 
-            if (m_connectionStateChonged != null)
+            if (m_connectionStateChanged != null)
             {
-                m_connectionStateChonged(this, EventArgs.Empty);
+                m_connectionStateChanged(this, EventArgs.Empty);
             }
         }
 
@@ -836,9 +836,8 @@ namespace VelroTo.VX
                     lock (m_transactions)
                     if ((!bypassTrxIds && transactionId != 0) || bypassTrxIds)
                     {
-                        var result = m_transactions.ContainsKey(transactionId);
                         // If we have an assocated transaction Id for this response, see if the response matches a message awaiting response
-                        if (result)
+                        if (m_transactions.ContainsKey(transactionId))
                         {
                             if (m_transactions[transactionId].responseStatus == VxResponseStatus.FireAndForget)
                             {

@@ -225,7 +225,7 @@ Friend Class SIPTransactionLayer
 
         Try
             SIPClient.Log.WriteLine(String.Format("START - Process Response received from {0}: {1} {2} - {3},{4},{5}", response.ReceivedFrom, response.StatusCode, response.ReasonPhrase, response.CallIdHeader.Value, response.FromHeader.Tag, response.ToHeader.Tag))
-        Catch sendFailedExcp As Exception
+        Catch ex As Exception
             SIPClient.Log.WriteError(String.Format("Process Response received from {0}", response.GetMessage()))
             SIPClient.Log.WriteError("{0}", response.ReceivedFrom)
             SIPClient.Log.WriteError("{0}", response.StatusCode)
@@ -312,14 +312,14 @@ Friend Class SIPTransactionLayer
         Dim tri As TransactionResponsePair = state
         Dim prackRequest As New SIPPrackRequest(tri.Transaction, tri.Response)
 
-        Dim rspsHeader As SIPHeader = tri.Response.GetHeader("RSEQ")
+        Dim rseqHeader As SIPHeader = tri.Response.GetHeader("RSEQ")
         Dim cseqHeader As SIPHeader = tri.Response.GetHeader("CSEQ")
 
-        If rspsHeader IsNot Nothing And cseqHeader IsNot Nothing Then
+        If rseqHeader IsNot Nothing And cseqHeader IsNot Nothing Then
 
             ' RAck is the RSeq value followed by the CSeq value. RSeq 1 with CSeq "1 INVITE" gives
             ' "1 1 INVITE". If either header is missing, no PRACK is sent.
-            Dim rackHeader As New SIPStandardHeader("RAck", String.Format("{0} {1}", rspsHeader.Value, cseqHeader.Value))
+            Dim rackHeader As New SIPStandardHeader("RAck", String.Format("{0} {1}", rseqHeader.Value, cseqHeader.Value))
             prackRequest.Headers.Add(rackHeader)
 
             ' For an INVITE the PRACK goes through a new client transaction and its result is
@@ -356,22 +356,22 @@ Friend Class SIPTransactionLayer
 
         Dim sipRequest As New SIPPrackRequest(session, response, SIPTransport.TransportProtocol.UDP, via, True)
 
-        Dim rspsHeader As SIPHeader = response.GetHeader("RSEQ")
+        Dim rseqHeader As SIPHeader = response.GetHeader("RSEQ")
         Dim cseqHeader As SIPHeader = response.GetHeader("CSEQ")
 
-        If rspsHeader IsNot Nothing And cseqHeader IsNot Nothing Then
+        If rseqHeader IsNot Nothing And cseqHeader IsNot Nothing Then
 
-            Dim rackHeader As New SIPStandardHeader("RAck", String.Format("{0} {1}", rspsHeader.Value, cseqHeader.Value))
+            Dim rackHeader As New SIPStandardHeader("RAck", String.Format("{0} {1}", rseqHeader.Value, cseqHeader.Value))
             sipRequest.Headers.Add(rackHeader)
 
             ' When OriginalInvite.A is Nothing, the PRACK is sent once to destination without a
             ' transaction.
             If session.OriginalInvite.A IsNot Nothing Then
-                Dim possiblyNull = Me.CreateClientTransaction().SendRequest(session.OriginalInvite.A, False, sipRequest)
-                If possiblyNull Is Nothing Then
+                Dim prackResponse = Me.CreateClientTransaction().SendRequest(session.OriginalInvite.A, False, sipRequest)
+                If prackResponse Is Nothing Then
                     SIPClient.Log.WriteWarning("Nothing received back from PRACK")
                 Else
-                    SIPClient.Log.WriteLine("Response received to PRACK: {0}", possiblyNull.StatusCode)
+                    SIPClient.Log.WriteLine("Response received to PRACK: {0}", prackResponse.StatusCode)
                 End If
             Else
                 SendRequestWithoutTransaction(destination, sipRequest)
@@ -561,8 +561,8 @@ Friend Class SIPTransactionLayer
             'If keep alives have been configured, send one every so often
             If _UdpKeepAliveEp IsNot Nothing Then
                 ' The counter grows by the timer interval in seconds and is compared with
-                ' _UdpRegistrySEcond (30), so a keep-alive goes out about every 30 s.
-                If _UDPNATKeepAliveCounter > _UdpRegistrySEcond Then
+                ' _UdpKeepAliveSeconds (30), so a keep-alive goes out about every 30 s.
+                If _UDPNATKeepAliveCounter > _UdpKeepAliveSeconds Then
                     ' The counter is reset before sending, so a send that throws still waits the
                     ' full period before trying again.
                     _UDPNATKeepAliveCounter = 0
@@ -591,7 +591,7 @@ Friend Class SIPTransactionLayer
     End Sub
 
 
-    Public _UdpRegistrySEcond As Integer = 30
+    Public _UdpKeepAliveSeconds As Integer = 30
     Private _UDPNATKeepAliveCounter As Integer
 
     Private Sub SendUDPNAT()
@@ -614,7 +614,7 @@ Friend Class SIPTransactionLayer
 
     Public Sub AddSession(session As SIPSession)
         SyncLock _sessionsLock
-            _sessions.Add(CType(session, SIPSession))
+            _sessions.Add(session)
             ' Cancelled and ended both go through SessionEnded, which removes the session and
             ' detaches these handlers.
             AddHandler session.SessionCancelled, AddressOf SessionEnded

@@ -81,13 +81,13 @@ public class MSAccessControl
         {
             using var oleDbConnection = new OleDbConnection(_connectionString);
             oleDbConnection.Open();
-            var sb = new OleDbCommand("SELECT Location FROM Locations WHERE AreaCode='VERSION'", oleDbConnection);
+            var versionCommand = new OleDbCommand("SELECT Location FROM Locations WHERE AreaCode='VERSION'", oleDbConnection);
             var text = string.Empty;
             try
             {
                 // A missing VERSION row gives a null scalar, and ToString on it throws, which the
                 // catch turns into an empty string.
-                text = sb.ExecuteScalar().ToString();
+                text = versionCommand.ExecuteScalar().ToString();
             }
             catch
             {
@@ -125,8 +125,8 @@ public class MSAccessControl
             oleDbConnection.Open();
             // All Swiss rows are removed first, so running this again rebuilds the same set
             // instead of adding duplicates.
-            var sb = new OleDbCommand("DELETE FROM Locations WHERE Country = 'Switzerland'", oleDbConnection);
-            sb.ExecuteNonQuery();
+            var deleteCommand = new OleDbCommand("DELETE FROM Locations WHERE Country = 'Switzerland'", oleDbConnection);
+            deleteCommand.ExecuteNonQuery();
             var oleDbCommand = oleDbConnection.CreateCommand();
             oleDbCommand.CommandText = "INSERT INTO Locations(AreaCode, Location, Country) VALUES('4121', 'Lausanne', 'Switzerland')";
             oleDbCommand.ExecuteNonQuery();
