@@ -73,15 +73,15 @@ Public Class CallProviderNx
             Select Case type
 
                 Case NxDirectorButtonType.NXNext
-                    _Nx.d.PostNextButton(0)
+                    _Nx.ProducerControl.PostNextButton(NX_NODEINDEX.DIRECTOR)
 
                 Case NxDirectorButtonType.DelayDump
                     ' Delay dump passes on both press and release. Next and record are posted
                     ' once per call.
-                    _Nx.d.PostDelayDumpButton(0, btnDown)
+                    _Nx.ProducerControl.PostDelayDumpButton(NX_NODEINDEX.DIRECTOR, btnDown)
 
                 Case NxDirectorButtonType.Recording
-                    _Nx.d.PostRecordButton(0)
+                    _Nx.ProducerControl.PostRecordButton(NX_NODEINDEX.DIRECTOR)
 
             End Select
 
@@ -89,7 +89,7 @@ Public Class CallProviderNx
 
             ' Without a handset only the Next button is passed on. Delay dump and record
             ' presses are dropped.
-            If type = NxDirectorButtonType.NXNext Then _Nx.d.PostNextButton(0)
+            If type = NxDirectorButtonType.NXNext Then _Nx.ProducerControl.PostNextButton(NX_NODEINDEX.DIRECTOR)
 
         End If
 
@@ -131,7 +131,7 @@ Public Class CallProviderNx
 
         SplashScreen.SetProgress(String.Format("Adding {0} lines", Globals.CallProviderName))
 
-        Dim nxService As New NxService(_Nx.d, 0, Me, 1, _Nx.TotalLines)
+        Dim nxService As New NxService(_Nx.ProducerControl, 0, Me, 1, _Nx.TotalLines)
 
         _Providers.Add(Globals.CallProviderName, nxService)
 
@@ -189,7 +189,7 @@ Public Class CallProviderNx
                         ' A screened call is pushed to the director only when a handset is
                         ' attached in locking mode.
                         If _HasHandset AndAlso _DirectorMode = CallProvider.HandsetOperationMode.Locking Then
-                            _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 1)
+                            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 1)
                         End If
 
                 End Select
@@ -249,23 +249,23 @@ Public Class CallProviderNx
         ' A handset in free access mode takes no lock. In locking mode the director line
         ' button is posted instead.
         If (device.Handset AndAlso _DirectorMode = CallProvider.HandsetOperationMode.Locking) Then
-            _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, device.OwnerIndex)
+            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, device.OwnerIndex)
 
         ElseIf (device.Handset AndAlso _DirectorMode = CallProvider.HandsetOperationMode.FreeAccess) Then
             'ignore in free access mode
 
         Else
-            _Nx.d.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
+            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
         End If
     End Sub
 
 
     Public Overrides Sub SendDTMF(ByVal key As Char, ByVal line As Integer, ByVal device As VirtualDevice)
         If device.Handset Then
-            _Nx.d.PostDialKey(NX_NODEINDEX.DIRECTOR, Convert.ToInt32(key))
+            _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.DIRECTOR, Convert.ToInt32(key))
 
         Else
-            _Nx.d.PostDialKey(NX_NODEINDEX.TALENT, Convert.ToInt32(key))
+            _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.TALENT, Convert.ToInt32(key))
 
         End If
     End Sub
@@ -332,10 +332,10 @@ Public Class CallProviderNx
                 If device IsNot Nothing Then
                     Select Case device.OwnerIndex
                         Case NX_NODEINDEX.DIRECTOR
-                            _Nx.d.PostDropButton(NX_NODEINDEX.DIRECTOR, 0)
+                            _Nx.ProducerControl.PostDropButton(NX_NODEINDEX.DIRECTOR, 0)
 
                         Case Else
-                            _Nx.d.PostDropButton(NX_NODEINDEX.TALENT, device.OwnerIndex - 1)
+                            _Nx.ProducerControl.PostDropButton(NX_NODEINDEX.TALENT, device.OwnerIndex - 1)
 
                     End Select
 
@@ -359,11 +359,11 @@ Public Class CallProviderNx
                 Select Case source.OwnerIndex
                     Case NX_NODEINDEX.DIRECTOR
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, 0)
-                        _Nx.d.PostHoldButton(NX_NODEINDEX.DIRECTOR, 0)
+                        _Nx.ProducerControl.PostHoldButton(NX_NODEINDEX.DIRECTOR, 0)
 
                     Case Else
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, source.OwnerIndex - 1)
-                        _Nx.d.PostHoldButton(NX_NODEINDEX.TALENT, source.OwnerIndex - 1)
+                        _Nx.ProducerControl.PostHoldButton(NX_NODEINDEX.TALENT, source.OwnerIndex - 1)
 
                 End Select
             End If
@@ -377,13 +377,13 @@ Public Class CallProviderNx
         Dim line = _Lines.Item(sourceLineGuid)
         ' A handset whose line is on air and locked is not transferred. Nothing is posted in
         ' that case.
-        Dim lineOnHold = line.State = VirtualLine.LineState.ActiveLocked
+        Dim lineLocked = line.State = VirtualLine.LineState.ActiveLocked
 
         Dim device = FindDevice(line.PhonecallSession)    'client
 
         If device IsNot Nothing AndAlso device.Handset Then
 
-            If lineOnHold Then Exit Sub
+            If lineLocked Then Exit Sub
 
         End If
 
@@ -395,11 +395,11 @@ Public Class CallProviderNx
 
                     Case NX_NODEINDEX.DIRECTOR
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, 0)
-                        _Nx.d.PostHoldButton(NX_NODEINDEX.DIRECTOR, 0)
+                        _Nx.ProducerControl.PostHoldButton(NX_NODEINDEX.DIRECTOR, 0)
 
                     Case Else
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, device.OwnerIndex - 1)
-                        _Nx.d.PostHoldButton(NX_NODEINDEX.TALENT, device.OwnerIndex - 1)
+                        _Nx.ProducerControl.PostHoldButton(NX_NODEINDEX.TALENT, device.OwnerIndex - 1)
 
                 End Select
             End If
@@ -424,19 +424,19 @@ Public Class CallProviderNx
                             destmgr.LockCalls(_Nx, line.PhonecallSession, 0)
 
                             If _Nx.Speaker = False Then
-                                _Nx.d.PostSpeakerButton(0)
+                                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
 
                             Else
-                                _Nx.d.PostSpeakerButton(0)
-                                _Nx.d.PostSpeakerButton(0)
+                                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+                                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
 
                             End If
 
-                            _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
+                            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
 
                         Case Else
                             destmgr.LockCalls(_Nx, line.PhonecallSession, destination.OwnerIndex - 1)
-                            _Nx.d.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, destination.OwnerIndex - 1)
+                            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, destination.OwnerIndex - 1)
 
                     End Select
                 End If
@@ -456,17 +456,17 @@ Public Class CallProviderNx
                     Case NX_NODEINDEX.DIRECTOR
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, 0)
                         If _Nx.Speaker = False Then
-                            _Nx.d.PostSpeakerButton(0)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                         Else
-                            _Nx.d.PostSpeakerButton(0)
-                            _Nx.d.PostSpeakerButton(0)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                         End If
 
-                        _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
+                        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
 
                     Case Else
                         nxMgr.LockCalls(_Nx, line.PhonecallSession, target.OwnerIndex - 1)
-                        _Nx.d.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, target.OwnerIndex - 1)
+                        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, target.OwnerIndex - 1)
 
                 End Select
             End If
@@ -480,12 +480,12 @@ Public Class CallProviderNx
                 ' One speaker press is posted when _Nx.Speaker is False and two when it is
                 ' True. The line button always follows the speaker presses.
                 If _Nx.Speaker = False Then
-                    _Nx.d.PostSpeakerButton(0)
+                    _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                 Else
-                    _Nx.d.PostSpeakerButton(0)
-                    _Nx.d.PostSpeakerButton(0)
+                    _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+                    _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                 End If
-                _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
+                _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
 
             Case Else
                 Using lockmgr = New NxLockManager
@@ -504,7 +504,7 @@ Public Class CallProviderNx
 
                     End If
 
-                    _Nx.d.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
+                    _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
 
                 End Using
 
@@ -550,32 +550,32 @@ Public Class CallProviderNx
 
                 ' The pause sits between the line button and the first dial key. It is read
                 ' from the local ini file even in buddy mode, and defaults to 250 ms.
-                Dim pausetime = CType(IniFile.GetIniSetting(Globals.SettingsInifile, "xscreen", "postlinebuttonpause", "250"), Integer)
+                Dim pausetime = CType(IniFile.GetIniSetting(Globals.SettingsInifile, "xscreen", "postlinebuttonpause", Globals.POST_LINE_BUTTON_PAUSE), Integer)
 
                 Select Case device.OwnerIndex
                     Case NX_NODEINDEX.DIRECTOR
                         If _Nx.Speaker = False Then
-                            _Nx.d.PostSpeakerButton(0)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                         Else
-                            _Nx.d.PostSpeakerButton(0)
-                            _Nx.d.PostSpeakerButton(0)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+                            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
                         End If
-                        _Nx.d.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
+                        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
 
                         Thread.Sleep(pausetime)
                         For Each ch As String In prefix & number
                             ' Asc gives the character code, so '9' is posted as 57. SendDTMF
                             ' gets the same codes through Convert.ToInt32.
-                            _Nx.d.PostDialKey(NX_NODEINDEX.DIRECTOR, Asc(ch))
+                            _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.DIRECTOR, Asc(ch))
                         Next
 
                     Case Else
-                        _Nx.d.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
+                        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.TALENT, line.LineNumber - 1, device.OwnerIndex - 1)
 
                         Thread.Sleep(pausetime)
                         For Each ch As String In prefix & number
 
-                            _Nx.d.PostDialKey(NX_NODEINDEX.TALENT, Asc(ch))
+                            _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.TALENT, Asc(ch))
                         Next
 
                 End Select
@@ -605,8 +605,8 @@ Public Class CallProviderNx
                 Dim show = dlg.ListBox1.SelectedItem
                 Dim location = _Nx.Shows(show)
                 _NxShow = show
-                _Nx.d.ConnectToShow(NX_NODEINDEX.DIRECTOR, show, "", location)
-                _Nx.d.ConnectToShow(NX_NODEINDEX.TALENT, show, "", location)
+                _Nx.ProducerControl.ConnectToShow(NX_NODEINDEX.DIRECTOR, show, "", location)
+                _Nx.ProducerControl.ConnectToShow(NX_NODEINDEX.TALENT, show, "", location)
 
             Else
                 Dim ret As DialogResult = DialogResult.OK
@@ -629,8 +629,8 @@ Public Class CallProviderNx
                         _NxShow = show
                         ' Director and talent nodes join the same show. Attach success is
                         ' signalled later by AttachedSession0, not here.
-                        _Nx.d.ConnectToShow(NX_NODEINDEX.DIRECTOR, show, "", location)
-                        _Nx.d.ConnectToShow(NX_NODEINDEX.TALENT, show, "", location)
+                        _Nx.ProducerControl.ConnectToShow(NX_NODEINDEX.DIRECTOR, show, "", location)
+                        _Nx.ProducerControl.ConnectToShow(NX_NODEINDEX.TALENT, show, "", location)
 
                     Case Else
                         ' Cancelling releases the waiting constructor with failure, which it
@@ -678,7 +678,7 @@ Public Class CallProviderNx
                         If String.IsNullOrEmpty(director) OrElse (director <> Core.My.Resources.Resources.NXTalent AndAlso _Nx.Directors.ContainsKey(director) = False) Then director = dlg.ListBox1.SelectedItem
                         If director <> Core.My.Resources.Resources.NXTalent Then
                             _HasHandset = True
-                            _Nx.d.AttachToDirector(NX_NODEINDEX.DIRECTOR, director)
+                            _Nx.ProducerControl.AttachToDirector(NX_NODEINDEX.DIRECTOR, director)
                             _DirectorName = director
 
                             ' A director flagged True runs in free access mode and one flagged
@@ -694,7 +694,7 @@ Public Class CallProviderNx
 
                         Else
                             _HasHandset = False
-                            _Nx.d.AttachAsTalent(NX_NODEINDEX.DIRECTOR)
+                            _Nx.ProducerControl.AttachAsTalent(NX_NODEINDEX.DIRECTOR)
                         End If
                     Case Else
                         _AttachSuccess = False
@@ -703,7 +703,7 @@ Public Class CallProviderNx
             End Using
         Else
             _HasHandset = False
-            _Nx.d.AttachAsTalent(NX_NODEINDEX.DIRECTOR)
+            _Nx.ProducerControl.AttachAsTalent(NX_NODEINDEX.DIRECTOR)
         End If
     End Sub
 
@@ -944,7 +944,7 @@ Public Class CallProviderNx
             Dim line As VirtualLine = _Lines(lineGUID)
             Dim nxLine As NxLine = Nothing
 
-            If _Nx.Lines.TryGetValue(CInt(line.LineNumber - 1), nxLine) Then
+            If _Nx.Lines.TryGetValue(line.LineNumber - 1, nxLine) Then
                 nxLine.CLI = number
 
             End If

@@ -8,7 +8,7 @@ Public Enum NX_NODEINDEX
 End Enum
 
 ''' <summary>
-''' The Nx phone system through the AldeBex producer control (d). The control is made by its ProgId,
+''' The Nx phone system through the AldeBex producer control (ProducerControl). The control is made by its ProgId,
 ''' as CreateObject makes a COM class; under Mono that finds a class of the program carrying the
 ''' ProgId. The wrapper turns the control's callbacks into shows, directors and lines, and raises
 ''' its events on the thread the control calls back on.
@@ -36,7 +36,7 @@ Public Class Nx
     Public Event DelayDump(ByVal bOn As Boolean)
     Public Event Recording(ByVal bOn As Boolean)
 
-    Private WithEvents _d As AP
+    Private WithEvents _ProducerControl As AP
     Private ReadOnly _ShowList As New Dictionary(Of String, String)
     Private ReadOnly _Directors As New Dictionary(Of String, Boolean)
     Private ReadOnly _Lines As New Dictionary(Of Integer, NxLine)
@@ -45,13 +45,13 @@ Public Class Nx
 
     ''' <summary>Connects to the Nx at ip. A missing control throws from CreateObject.</summary>
     Public Sub New(ByVal ip As IPAddress, ByVal user As String, ByVal password As String)
-        _d = CType(CreateObject("AldeBex.AP"), AP)
-        _d.Connect(ip.ToString, user, password)
+        _ProducerControl = CType(CreateObject("AldeBex.AP"), AP)
+        _ProducerControl.Connect(ip.ToString, user, password)
     End Sub
 
-    Public ReadOnly Property d As AP
+    Public ReadOnly Property ProducerControl As AP
         Get
-            Return _d
+            Return _ProducerControl
         End Get
     End Property
 
@@ -97,10 +97,10 @@ Public Class Nx
 
     Public Sub GetShows()
         _ShowList.Clear()
-        _d.EnumerateShows()
+        _ProducerControl.EnumerateShows()
     End Sub
 
-    Private Sub d_EnumerateShowsCallback(ByVal strShowName As String, ByVal bRequiresPass As Integer, ByVal bIsActive As Integer, ByVal strHostName As String, ByVal bIsLast As Integer) Handles _d.EnumerateShowsCallback
+    Private Sub ProducerControl_EnumerateShowsCallback(ByVal strShowName As String, ByVal bRequiresPass As Integer, ByVal bIsActive As Integer, ByVal strHostName As String, ByVal bIsLast As Integer) Handles _ProducerControl.EnumerateShowsCallback
         If Not String.IsNullOrEmpty(strShowName) Then
             _ShowList(strShowName) = strHostName
             SyncLock _Shows
@@ -111,13 +111,13 @@ Public Class Nx
     End Sub
 
     ''' <summary>The director session has joined a show: its directors are asked for.</summary>
-    Private Sub d_SendShowChange(ByVal nSession As Integer, ByVal strNewShowName As String, ByVal strOldShowName As String) Handles _d.SendShowChange
+    Private Sub ProducerControl_SendShowChange(ByVal nSession As Integer, ByVal strNewShowName As String, ByVal strOldShowName As String) Handles _ProducerControl.SendShowChange
         If nSession <> NX_NODEINDEX.DIRECTOR Then Return
         _Directors.Clear()
-        _d.EnumerateDirectors(nSession)
+        _ProducerControl.EnumerateDirectors(nSession)
     End Sub
 
-    Private Sub d_EnumerateDirectorsCallback(ByVal nSession As Integer, ByVal strDirectorName As String, ByVal bIsTalent As Integer, ByVal bIsFree As Integer, ByVal bIsLast As Integer) Handles _d.EnumerateDirectorsCallback
+    Private Sub ProducerControl_EnumerateDirectorsCallback(ByVal nSession As Integer, ByVal strDirectorName As String, ByVal bIsTalent As Integer, ByVal bIsFree As Integer, ByVal bIsLast As Integer) Handles _ProducerControl.EnumerateDirectorsCallback
         If bIsTalent = 0 AndAlso Not String.IsNullOrEmpty(strDirectorName) Then
             _Directors(strDirectorName) = bIsFree <> 0
             SyncLock _DirectorsAll
@@ -128,7 +128,7 @@ Public Class Nx
     End Sub
 
     ''' <summary>Show info follows an attach: it sizes the line grid. Session 0's completes the attach.</summary>
-    Private Sub d_SendShowInfo(ByVal nSession As Integer, ByVal nMaxLines As Integer, ByVal nHybrids As Integer) Handles _d.SendShowInfo
+    Private Sub ProducerControl_SendShowInfo(ByVal nSession As Integer, ByVal nMaxLines As Integer, ByVal nHybrids As Integer) Handles _ProducerControl.SendShowInfo
         _TotalLines = nMaxLines
         _Hybrids = nHybrids
         For i = 0 To nMaxLines - 1
@@ -141,60 +141,60 @@ Public Class Nx
         If nSession = NX_NODEINDEX.DIRECTOR Then RaiseEvent AttachedSession0(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub d_SendLineState(ByVal nSession As Integer, ByVal nLine As Integer, ByVal nColumn As Integer, ByVal nLineState As Integer, ByVal lElapsedTimeSec As Integer) Handles _d.SendLineState
+    Private Sub ProducerControl_SendLineState(ByVal nSession As Integer, ByVal nLine As Integer, ByVal nColumn As Integer, ByVal nLineState As Integer, ByVal lElapsedTimeSec As Integer) Handles _ProducerControl.SendLineState
         Dim line As NxLine = Nothing
         If _Lines.TryGetValue(nLine, line) AndAlso line.Update(nSession, nColumn, CType(nLineState, NxLine.LineState)) Then RaiseEvent LineState(line)
     End Sub
 
-    Private Sub d_SendRingLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer) Handles _d.SendRingLine
+    Private Sub ProducerControl_SendRingLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer) Handles _ProducerControl.SendRingLine
         Dim line As NxLine = Nothing
         If _Lines.TryGetValue(nLine, line) Then line.CLI = strCallerId
     End Sub
 
-    Private Sub d_SendSeizeLine(ByVal nSession As Integer, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _d.SendSeizeLine
+    Private Sub ProducerControl_SendSeizeLine(ByVal nSession As Integer, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _ProducerControl.SendSeizeLine
         Dim line As NxLine = Nothing
         If _Lines.TryGetValue(nLine, line) Then RaiseEvent LineSieze(line)
     End Sub
 
-    Private Sub d_SendAnswerLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _d.SendAnswerLine
+    Private Sub ProducerControl_SendAnswerLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _ProducerControl.SendAnswerLine
         Dim line As NxLine = Nothing
         If _Lines.TryGetValue(nLine, line) Then RaiseEvent LineAnswered(line)
     End Sub
 
-    Private Sub d_SendSelectLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _d.SendSelectLine
+    Private Sub ProducerControl_SendSelectLine(ByVal nSession As Integer, ByVal strCallerId As String, ByVal nLine As Integer, ByVal nColumn As Integer) Handles _ProducerControl.SendSelectLine
         Dim line As NxLine = Nothing
         If _Lines.TryGetValue(nLine, line) Then RaiseEvent LineSelect(line)
     End Sub
 
     ''' <summary>Dial keys, delay dump, record and speaker are the director's (session 0).</summary>
-    Private Sub d_SendDialKey(ByVal nSession As Integer, ByVal chKey As Integer) Handles _d.SendDialKey
+    Private Sub ProducerControl_SendDialKey(ByVal nSession As Integer, ByVal chKey As Integer) Handles _ProducerControl.SendDialKey
         If nSession = NX_NODEINDEX.DIRECTOR Then RaiseEvent DialKey(ChrW(chKey))
     End Sub
 
-    Private Sub d_SendDelayDump(ByVal nSession As Integer, ByVal bOn As Integer) Handles _d.SendDelayDump
+    Private Sub ProducerControl_SendDelayDump(ByVal nSession As Integer, ByVal bOn As Integer) Handles _ProducerControl.SendDelayDump
         If nSession = NX_NODEINDEX.DIRECTOR Then RaiseEvent DelayDump(bOn <> 0)
     End Sub
 
-    Private Sub d_SendRecord(ByVal nSession As Integer, ByVal bOn As Integer) Handles _d.SendRecord
+    Private Sub ProducerControl_SendRecord(ByVal nSession As Integer, ByVal bOn As Integer) Handles _ProducerControl.SendRecord
         If nSession = NX_NODEINDEX.DIRECTOR Then RaiseEvent Recording(bOn <> 0)
     End Sub
 
-    Private Sub d_SendSpeaker(ByVal nSession As Integer, ByVal bOn As Integer) Handles _d.SendSpeaker
+    Private Sub ProducerControl_SendSpeaker(ByVal nSession As Integer, ByVal bOn As Integer) Handles _ProducerControl.SendSpeaker
         If nSession = NX_NODEINDEX.DIRECTOR Then _Speaker = bOn <> 0
     End Sub
 
-    Private Sub d_SendError(ByVal nSession As Integer, ByVal nErrorNumber As Integer, ByVal strErrorText As String) Handles _d.SendError
+    Private Sub ProducerControl_SendError(ByVal nSession As Integer, ByVal nErrorNumber As Integer, ByVal strErrorText As String) Handles _ProducerControl.SendError
         Log.WriteError("Nx session {0} error {1} - {2}", nSession, nErrorNumber, strErrorText)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _d Is Nothing Then Return
+        If _ProducerControl Is Nothing Then Return
         Try
-            _d.Disconnect()
+            _ProducerControl.Disconnect()
         Catch ex As Exception
             Log.WriteWarning("Nx disconnect - {0}", ex.Message)
         End Try
-        _d = Nothing
+        _ProducerControl = Nothing
     End Sub
 
 End Class

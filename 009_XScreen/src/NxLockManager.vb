@@ -27,14 +27,14 @@ Public Class NxLockManager
                     If column = 0 Then node = NX_NODEINDEX.DIRECTOR
             End Select
             If node < 0 Then Continue For
-            nx.d.PostLineButton(node, line.LineNumber, column)
+            nx.ProducerControl.PostLineButton(node, line.LineNumber, column)
             _Pressed.Add(New Integer() {node, line.LineNumber, column})
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p In _Pressed
-            If _Nx.Lines(p(1)).ColumnState <> NxLine.LineState.LINE_STATE_IDLE Then _Nx.d.PostLineButton(p(0), p(1), p(2))
+            If _Nx.Lines(p(1)).ColumnState <> NxLine.LineState.LINE_STATE_IDLE Then _Nx.ProducerControl.PostLineButton(p(0), p(1), p(2))
         Next
         _Pressed.Clear()
     End Sub

@@ -167,7 +167,7 @@ Public Class VirtualDeviceBuddyHandsetNx
         ' These conversions sit outside the Try, so a non-numeric setting throws out of
         ' OnDialLine and no dial result is raised.
         Dim lengthMod As Integer = CInt(CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "dialprefixcharlength", "0"))
-        Dim buttonPause As Integer = CInt(GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", "250"))
+        Dim buttonPause As Integer = CInt(GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", Globals.POST_LINE_BUTTON_PAUSE))
 
         ' The trimmed length is compared, but the untrimmed number is dialled. With
         ' dialprefixcharlength 4, "1234" goes out without the prefix and "12345" gets it.
@@ -178,13 +178,13 @@ Public Class VirtualDeviceBuddyHandsetNx
 
             'Post the speaker Button to unhook the Handset, if value is zero already off hook, don't re-toggle it!
             If Not _Nx.Speaker Then
-                _Nx.d.PostSpeakerButton(0)
+                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
             Else
-                _Nx.d.PostSpeakerButton(0)
-                _Nx.d.PostSpeakerButton(0)
+                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+                _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
             End If
 
-            _Nx.d.PostLineButton(0, line.LineNumber - 1, 0)
+            _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
 
             Threading.Thread.Sleep(buttonPause)
 
@@ -192,7 +192,7 @@ Public Class VirtualDeviceBuddyHandsetNx
             For p As Integer = 0 To CStr(dialMod & number).Length - 1
                 Dim indDigit As String = CStr(dialMod & number).Chars(p)
                 ' Asc sends the character code, so '9' is posted as 57.
-                _Nx.d.PostDialKey(0, Asc(indDigit))
+                _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.DIRECTOR, Asc(indDigit))
             Next
 
         Catch ex As Exception
@@ -210,7 +210,7 @@ Public Class VirtualDeviceBuddyHandsetNx
     ''' Request the VirtualHandset to drop the CurrentCall.
     ''' </summary>
     Protected Overrides Sub OnDropCall(ByVal phoneCallSession As Guid)
-        _Nx.d.PostDropButton(0, 0)
+        _Nx.ProducerControl.PostDropButton(NX_NODEINDEX.DIRECTOR, 0)
     End Sub
 
     Protected Overrides Sub OnAnswer(ByVal line As VirtualLine)
@@ -228,14 +228,14 @@ Public Class VirtualDeviceBuddyHandsetNx
     Private Sub TakeLineOnHandset(ByVal line As VirtualLine)
         'Post the speaker Button to unhook the Handset, if value is zero already off hook, don't re-toggle it!
         If Not _Nx.Speaker Then
-            _Nx.d.PostSpeakerButton(0)
+            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
         Else
-            _Nx.d.PostSpeakerButton(0)
-            _Nx.d.PostSpeakerButton(0)
+            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
+            _Nx.ProducerControl.PostSpeakerButton(NX_NODEINDEX.DIRECTOR)
         End If
 
         'Then Post the Button to take the line
-        _Nx.d.PostLineButton(0, line.LineNumber - 1, 0)
+        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 0)
         line.IsOnHandsetDevice = True
         line.ActiveDevice = GUID
     End Sub
@@ -279,11 +279,11 @@ Public Class VirtualDeviceBuddyHandsetNx
 #Region "Attachment"
 
     Private Sub SelectNxShow()
-        Dim quid As String = Nothing
+        Dim hostName As String = Nothing
         ' A show name not found on the NX is treated as a cancel, so the constructor throws
         ' OperationCanceledException.
-        If _Nx.Shows.TryGetValue(_Show, quid) Then
-            _Nx.d.ConnectToShow(0, _Show, "", quid)
+        If _Nx.Shows.TryGetValue(_Show, hostName) Then
+            _Nx.ProducerControl.ConnectToShow(NX_NODEINDEX.DIRECTOR, _Show, "", hostName)
         Else
             _AttachSuccess = AttachmentState.Cancelled
             _Attached.Set()
@@ -341,7 +341,7 @@ Public Class VirtualDeviceBuddyHandsetNx
                             DeviceName = defaultDirector
                             ' Success is not set here. It comes later from the
                             ' AttachedSession0 event.
-                            _Nx.d.AttachToDirector(0, DeviceName)
+                            _Nx.ProducerControl.AttachToDirector(NX_NODEINDEX.DIRECTOR, DeviceName)
 
                             Dim mode As CallProvider.HandsetOperationMode
                             ' A director flagged True in Directors gets the screen-aware mode.
@@ -507,31 +507,31 @@ Public Class VirtualDeviceBuddyHandsetNx
     End Sub
 
     Public Overrides Sub LocalPark()
-        _Nx.d.PostHoldButton(0, 0)
+        _Nx.ProducerControl.PostHoldButton(NX_NODEINDEX.DIRECTOR, 0)
     End Sub
 
     Public Overrides Sub LocalDrop()
-        _Nx.d.PostDropButton(0, 0)
+        _Nx.ProducerControl.PostDropButton(NX_NODEINDEX.DIRECTOR, 0)
     End Sub
 
     Public Overrides Sub LocalSendDTMF(ByVal key As Char, ByVal line As Integer)
-        _Nx.d.PostDialKey(0, Convert.ToInt32(key))
+        _Nx.ProducerControl.PostDialKey(NX_NODEINDEX.DIRECTOR, Convert.ToInt32(key))
     End Sub
 
     Public Sub Screencall(ByVal line As VirtualLine)
-        _Nx.d.PostLineButton(0, line.LineNumber - 1, 1)    '1 : Sreen call request
+        _Nx.ProducerControl.PostLineButton(NX_NODEINDEX.DIRECTOR, line.LineNumber - 1, 1)    '1 : Sreen call request
     End Sub
 
     Public Sub PushDirectorButton(ByVal type As NxDirectorButtonType, ByVal btnDown As Boolean)
         Select Case type
             Case NxDirectorButtonType.NXNext
-                _Nx.d.PostNextButton(0)
+                _Nx.ProducerControl.PostNextButton(NX_NODEINDEX.DIRECTOR)
             Case NxDirectorButtonType.DelayDump
                 ' CInt(True) is -1 in Visual Basic, so a pressed button posts -1 and a
                 ' released one posts 0.
-                _Nx.d.PostDelayDumpButton(0, CInt(btnDown))
+                _Nx.ProducerControl.PostDelayDumpButton(NX_NODEINDEX.DIRECTOR, CInt(btnDown))
             Case NxDirectorButtonType.Recording
-                _Nx.d.PostRecordButton(0)
+                _Nx.ProducerControl.PostRecordButton(NX_NODEINDEX.DIRECTOR)
         End Select
     End Sub
 
