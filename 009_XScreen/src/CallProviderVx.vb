@@ -232,14 +232,14 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
             Dim clientGuid As Guid = Guid.NewGuid
             Dim softPhoneLineId As String = String.Format("SoftPhone {0}", client.BinaryClient.RemoteEndPoint.Address.ToString)
-            Dim SS = New VelroTo.VX.VxStudio(_Vx.VxIpAddress, _Vx.VxUser, _Vx.VxPassword, _VxStudio.VxStudio.StudioID, softPhoneLineId, TimeSpan.FromSeconds(3))
-            SS.ServerLineStart = _VxStudio.VxStudio.ServerLineStart
+            Dim buddyStudio = New VelroTo.VX.VxStudio(_Vx.VxIpAddress, _Vx.VxUser, _Vx.VxPassword, _VxStudio.VxStudio.StudioID, softPhoneLineId, TimeSpan.FromSeconds(3))
+            buddyStudio.ServerLineStart = _VxStudio.VxStudio.ServerLineStart
 
             Dim audioDevice = New AudioDeviceVxHandset(_Vx, softPhoneLineId, client)
-            audioDevice.SetDevice(SS, device)
+            audioDevice.SetDevice(buddyStudio, device)
 
             ' Create the buddy voip phone
-            Dim voipClient = New BuddyVoipPhone(SS, audioDevice)
+            Dim voipClient = New BuddyVoipPhone(buddyStudio, audioDevice)
             voipClient.Device = device
             voipClient.BuddyHandsetIp = client.BinaryClient.RemoteEndPoint.Address.ToString
             voipClient.Client = client
@@ -728,8 +728,8 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
         Dim vxDestDevice As VirtualDevice = Nothing
         Dim sourceVirtualDevice As VirtualDevice = Nothing
-        Dim sourceVxLine = _Lines(sourceLineGuid)
-        sourceVirtualDevice = FindVxVoipDevice(sourceVxLine.PhonecallSession)  ' @ Device
+        Dim sourceLine = _Lines(sourceLineGuid)
+        sourceVirtualDevice = FindVxVoipDevice(sourceLine.PhonecallSession)  ' @ Device
         vxDestDevice = FindVxVoipDeviceByGuid(destinationDeviceGuid) ' Target Device
         Dim vxVoipDevice As BuddyVoipPhone = Nothing
 
@@ -745,10 +745,10 @@ Public Class CallProviderVx : Inherits CallProviderServer
         If Not vxVoipDevice Is Nothing AndAlso Not vxDestDevice Is Nothing Then
 
             ' If the line number is unknown, TryGetValue still writes Nothing into CurrentVxLine.
-            If _Vx.Studio.Lines.TryGetValue(sourceVxLine.LineNumber, vxVoipDevice.CurrentVxLine) Then
+            If _Vx.Studio.Lines.TryGetValue(sourceLine.LineNumber, vxVoipDevice.CurrentVxLine) Then
 
                 LockConferenceDeviceLines(vxDestDevice, True)
-                vxVoipDevice.VxStudio.TakeLine(sourceVxLine.LineNumber, vxVoipDevice.BuddyHandsetIp)
+                vxVoipDevice.VxStudio.TakeLine(sourceLine.LineNumber, vxVoipDevice.BuddyHandsetIp)
                 LockConferenceDeviceLines(vxDestDevice, False)
 
             Else
@@ -770,28 +770,28 @@ Public Class CallProviderVx : Inherits CallProviderServer
                     ' Every device is scanned. If several hold this line number, the last one
                     ' found becomes the source.
                     For Each session In vDevice.PhonecallSessions.Values
-                        If session.LineNumber = sourceVxLine.LineNumber Then
+                        If session.LineNumber = sourceLine.LineNumber Then
                             sourceVirtualDevice = vDevice
                         End If
                     Next
                 Next
 
-                sourceVirtualDevice.RemoveSession(sourceVxLine.PhonecallSession.GUID)
+                sourceVirtualDevice.RemoveSession(sourceLine.PhonecallSession.GUID)
                 If sourceVirtualDevice.IsVSet Then
                     ' A vSet source hands the call over itself, given the destination's
                     ' OwnerIndex. The caller's name is then written as the line comment.
-                    vSetHook.ConnectedClient(sourceVirtualDevice.DeviceIPAddress).LineCommand(LineCommandType.OnTakeLine, sourceVxLine, vxDestDevice.OwnerIndex.ToString)
-                    If Not sourceVxLine.PhonecallSession.Phonecall Is Nothing Then
-                        _VxStudio.CommentLine(sourceVxLine.LineNumber, sourceVxLine.PhonecallSession.Phonecall.Name)
+                    vSetHook.ConnectedClient(sourceVirtualDevice.DeviceIPAddress).LineCommand(LineCommandType.OnTakeLine, sourceLine, vxDestDevice.OwnerIndex.ToString)
+                    If Not sourceLine.PhonecallSession.Phonecall Is Nothing Then
+                        _VxStudio.CommentLine(sourceLine.LineNumber, sourceLine.PhonecallSession.Phonecall.Name)
                     End If
                 Else
                     If vxDestDevice.IsVSet Then
-                        vSetHook.ConnectedClient(vxDestDevice.DeviceIPAddress).LineCommand(LineCommandType.OnTakeLine, sourceVxLine)
-                        If Not sourceVxLine.PhonecallSession.Phonecall Is Nothing Then
-                            _VxStudio.CommentLine(sourceVxLine.LineNumber, sourceVxLine.PhonecallSession.Phonecall.Name)
+                        vSetHook.ConnectedClient(vxDestDevice.DeviceIPAddress).LineCommand(LineCommandType.OnTakeLine, sourceLine)
+                        If Not sourceLine.PhonecallSession.Phonecall Is Nothing Then
+                            _VxStudio.CommentLine(sourceLine.LineNumber, sourceLine.PhonecallSession.Phonecall.Name)
                         End If
                     Else
-                        _VxStudio.TakeLine(sourceVxLine.LineNumber, vxDestDevice.OwnerIndex)
+                        _VxStudio.TakeLine(sourceLine.LineNumber, vxDestDevice.OwnerIndex)
                     End If
                 End If
 
@@ -1663,18 +1663,18 @@ Public Class CallProviderVx : Inherits CallProviderServer
     ''' Matches by reference. Nothing is returned if no buddy phone belongs to the device.
     ''' </summary>
     Private Function FindVoipByDevice(ByVal dvc As VirtualDevice) As BuddyVoipPhone
-        For Each vxHanset In _VoipPhones.Values
-            If vxHanset.Device Is dvc Then
-                Return vxHanset
+        For Each vxHandset In _VoipPhones.Values
+            If vxHandset.Device Is dvc Then
+                Return vxHandset
             End If
         Next
         Return Nothing
     End Function
 
     Private Function FindVxVoipDeviceByGuid(ByVal dvcGuid As Guid) As VirtualDevice
-        For Each vxHnadsetClient In _VoipPhones.Values
-            If vxHnadsetClient.Device.GUID = dvcGuid Then
-                Return vxHnadsetClient.Device
+        For Each vxHandsetClient In _VoipPhones.Values
+            If vxHandsetClient.Device.GUID = dvcGuid Then
+                Return vxHandsetClient.Device
             End If
         Next
         Return Nothing
@@ -1685,10 +1685,10 @@ Public Class CallProviderVx : Inherits CallProviderServer
     ''' softphone is not searched.
     ''' </summary>
     Private Function FindVxVoipDevice(ByVal pcs As PhonecallSession) As VirtualDevice
-        For Each vxHnadsetClient In _VoipPhones.Values
-            If vxHnadsetClient.CurrentVxLine IsNot Nothing Then
-                If vxHnadsetClient.CurrentVxLine.Line.PhonecallSession Is pcs Then
-                    Return vxHnadsetClient.Device
+        For Each vxHandsetClient In _VoipPhones.Values
+            If vxHandsetClient.CurrentVxLine IsNot Nothing Then
+                If vxHandsetClient.CurrentVxLine.Line.PhonecallSession Is pcs Then
+                    Return vxHandsetClient.Device
                 End If
             End If
         Next

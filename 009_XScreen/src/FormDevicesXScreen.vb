@@ -111,7 +111,7 @@ Public Class FormDevicesXScreen
                         ' match its hybrid's position. params(0) is the caller channel, params(1)
                         ' the air channel, and params(2) is only logged.
                         For Each hybrid In hybrids
-                            Dim params = CType(vxProvider.VxStudio.VxStudio, VelroTo.VX.VxTcpClient).SplitList(hybrid)
+                            Dim params = vxProvider.VxStudio.VxStudio.SplitList(hybrid)
                             Dim callerAddress As IPAddress = vxProvider.VxStudio.ConvertChannelNumberToLivewireAddress(CInt(params(0)))
                             Dim airAddress As IPAddress = vxProvider.VxStudio.ConvertChannelNumberToLivewireAddress(CInt(params(1)))
 

@@ -7,8 +7,8 @@ Public Class vSetClientVX
 
     Private Property VXConnector As vSetVXConnection
 
-    Public Sub New(ByVal parent As vSetListener, ByVal ipAddressOfBuddy As String, ByVal ipAddressOfDevice As String, ByVal ipAddressOfVX As String)
-        MyBase.New(parent, ipAddressOfBuddy, ipAddressOfDevice, ipAddressOfVX)
+    Public Sub New(ByVal parent As vSetListener, ByVal ipAddressOfDevice As String, ByVal ipAddressOfClient As String, ByVal ipAddressOfVX As String)
+        MyBase.New(parent, ipAddressOfDevice, ipAddressOfClient, ipAddressOfVX)
         VXConnector = New vSetVXConnection
         AddHandler VXConnector.OnSendCommandToVSET, AddressOf SendCommandToVSET
         AddHandler VXConnector.OnLineStateChanged, AddressOf LineStateChanged

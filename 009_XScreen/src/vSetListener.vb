@@ -20,7 +20,7 @@ Public Class vSetListener
 
         listOfClientsConnected = New Dictionary(Of String, vSetClient)()
         ' Handsets must connect on fixed port 20518.
-        Server = New Core.TcpServer(20518)
+        Server = New Core.TcpServer(VelroTo.VX.VxTcpClient.VX_SERVER_PORT)
         LogInfo.WriteLine("Listener open 20518")
     End Sub
 

@@ -49,9 +49,7 @@ Public Class vSetVXConnection
             ' arrives through OnDataReceived.
             If waitFor > 0 Then
 
-                Dim command As String = commandRequest
-                Dim id As Integer = waitFor
-                Dim response As String = VXConnection.SendMessagePassThrough(command, TimeSpan.FromMilliseconds(id))
+                Dim response As String = VXConnection.SendMessagePassThrough(commandRequest, TimeSpan.FromMilliseconds(waitFor))
                 If Not String.IsNullOrEmpty(response) Then
                     RaiseEvent OnSendCommandToVSET(FormatCommandResponse(response))
                 End If
@@ -169,9 +167,9 @@ Public Class vSetVXConnection
         ' or the end of the string, e.g. "ok $trxi=42 done" gives "$trxi=42".
         Dim index As Integer = command.IndexOf("$trxi=")
         If index > -1 Then
-            Dim count As Integer = command.IndexOf(" ", index)
-            If count = -1 Then count = command.Length
-            transactionID = command.Substring(index, (count - index))
+            Dim endIndex As Integer = command.IndexOf(" ", index)
+            If endIndex = -1 Then endIndex = command.Length
+            transactionID = command.Substring(index, (endIndex - index))
         End If
 
         Return transactionID
