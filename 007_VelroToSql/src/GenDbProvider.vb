@@ -501,19 +501,19 @@ Public Class GenDbProvider
 
       ' The cast makes the indexer look up by key. IOrderedDictionary also has an Integer indexer
       ' that works by position.
-      Dim key1 As Object = DirectCast(oldValues, IDictionary)(key)
-      Dim key2 As Object = DirectCast(newValues, IDictionary)(key)
+      Dim oldValue As Object = DirectCast(oldValues, IDictionary)(key)
+      Dim newValue As Object = DirectCast(newValues, IDictionary)(key)
 
-      If key1 Is Nothing AndAlso key2 IsNot Nothing Then
+      If oldValue Is Nothing AndAlso newValue IsNot Nothing Then
         Return True
       End If
-      If key1 IsNot Nothing AndAlso key2 Is Nothing Then
+      If oldValue IsNot Nothing AndAlso newValue Is Nothing Then
         Return True
       End If
 
-      If (key1 Is Nothing) AndAlso (key2 Is Nothing) Then
+      If (oldValue Is Nothing) AndAlso (newValue Is Nothing) Then
         ' Both equal nothing - no change
-      ElseIf key1.ToString() <> key2.ToString() Then
+      ElseIf oldValue.ToString() <> newValue.ToString() Then
         Return True
       End If
 

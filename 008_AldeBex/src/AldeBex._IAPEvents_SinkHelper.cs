@@ -45,103 +45,103 @@ namespace AldeBex {
         /// Every forwarding method follows this pattern: a null check, then a call with arguments
         /// in the same order as received.
         /// </summary>
-        public void EnumerateShowsCallback(string a, int b, int c, string d, int e) {
+        public void EnumerateShowsCallback(string strShowName, int bRequiresPass, int bIsActive, string strHostName, int bIsLast) {
             // Without this check an event with no handler would throw NullReferenceException back
             // into the COM caller.
             if ((this.m_EnumerateShowsCallbackDelegate != null)) {
                 // Exceptions from the handler are not caught here and propagate to the COM source.
-                this.m_EnumerateShowsCallbackDelegate(a, b, c, d, e);
+                this.m_EnumerateShowsCallbackDelegate(strShowName, bRequiresPass, bIsActive, strHostName, bIsLast);
                 return;
             }
         }
 
-        public void EnumerateHostsCallback(string a, int b) {
+        public void EnumerateHostsCallback(string strHostName, int bIsLast) {
             if ((this.m_EnumerateHostsCallbackDelegate != null)) {
-                this.m_EnumerateHostsCallbackDelegate(a, b);
+                this.m_EnumerateHostsCallbackDelegate(strHostName, bIsLast);
                 return;
             }
         }
 
-        public void EnumerateDirectorsCallback(int a, string b, int c, int d, int e) {
+        public void EnumerateDirectorsCallback(int nSession, string strDirectorName, int bIsTalent, int bIsFree, int bIsLast) {
             if ((this.m_EnumerateDirectorsCallbackDelegate != null)) {
-                this.m_EnumerateDirectorsCallbackDelegate(a, b, c, d, e);
+                this.m_EnumerateDirectorsCallbackDelegate(nSession, strDirectorName, bIsTalent, bIsFree, bIsLast);
                 return;
             }
         }
 
-        public void SendShowInfo(int a, int b, int c) {
+        public void SendShowInfo(int nSession, int nMaxLines, int nHybrids) {
             if ((this.m_SendShowInfoDelegate != null)) {
-                this.m_SendShowInfoDelegate(a, b, c);
+                this.m_SendShowInfoDelegate(nSession, nMaxLines, nHybrids);
                 return;
             }
         }
 
-        public void SendMode(int a, int b) {
+        public void SendMode(int nSession, int bTalent) {
             if ((this.m_SendModeDelegate != null)) {
-                this.m_SendModeDelegate(a, b);
+                this.m_SendModeDelegate(nSession, bTalent);
                 return;
             }
         }
 
-        public void SendShowChange(int a, string b, string c) {
+        public void SendShowChange(int nSession, string strNewShowName, string strOldShowName) {
             if ((this.m_SendShowChangeDelegate != null)) {
-                this.m_SendShowChangeDelegate(a, b, c);
+                this.m_SendShowChangeDelegate(nSession, strNewShowName, strOldShowName);
                 return;
             }
         }
 
-        public void SendRecord(int a, int b) {
+        public void SendRecord(int nSession, int bOn) {
             if ((this.m_SendRecordDelegate != null)) {
-                this.m_SendRecordDelegate(a, b);
+                this.m_SendRecordDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendBusyAll(int a, int b) {
+        public void SendBusyAll(int nSession, int bOn) {
             if ((this.m_SendBusyAllDelegate != null)) {
-                this.m_SendBusyAllDelegate(a, b);
+                this.m_SendBusyAllDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendTransfer(int a, int b) {
+        public void SendTransfer(int nSession, int bOn) {
             if ((this.m_SendTransferDelegate != null)) {
-                this.m_SendTransferDelegate(a, b);
+                this.m_SendTransferDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendMute(int a, int b) {
+        public void SendMute(int nSession, int bOn) {
             if ((this.m_SendMuteDelegate != null)) {
-                this.m_SendMuteDelegate(a, b);
+                this.m_SendMuteDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendRingMute(int a, int b) {
+        public void SendRingMute(int nSession, int bOn) {
             if ((this.m_SendRingMuteDelegate != null)) {
-                this.m_SendRingMuteDelegate(a, b);
+                this.m_SendRingMuteDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendDelayDump(int a, int b) {
+        public void SendDelayDump(int nSession, int bOn) {
             if ((this.m_SendDelayDumpDelegate != null)) {
-                this.m_SendDelayDumpDelegate(a, b);
+                this.m_SendDelayDumpDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendHandset(int a, int b) {
+        public void SendHandset(int nSession, int bOn) {
             if ((this.m_SendHandsetDelegate != null)) {
-                this.m_SendHandsetDelegate(a, b);
+                this.m_SendHandsetDelegate(nSession, bOn);
                 return;
             }
         }
 
-        public void SendSpeaker(int a, int b) {
+        public void SendSpeaker(int nSession, int bOn) {
             if ((this.m_SendSpeakerDelegate != null)) {
-                this.m_SendSpeakerDelegate(a, b);
+                this.m_SendSpeakerDelegate(nSession, bOn);
                 return;
             }
         }
@@ -150,30 +150,30 @@ namespace AldeBex {
         /// Argument order must match the delegate exactly, since the five ints are only told apart
         /// by position.
         /// </summary>
-        public void SendLineState(int a, int b, int c, int d, int e) {
+        public void SendLineState(int nSession, int nLine, int nColumn, int nLineState, int lElapsedTimeSec) {
             if ((this.m_SendLineStateDelegate != null)) {
-                this.m_SendLineStateDelegate(a, b, c, d, e);
+                this.m_SendLineStateDelegate(nSession, nLine, nColumn, nLineState, lElapsedTimeSec);
                 return;
             }
         }
 
-        public void SendSeizeLine(int a, int b, int c) {
+        public void SendSeizeLine(int nSession, int nLine, int nColumn) {
             if ((this.m_SendSeizeLineDelegate != null)) {
-                this.m_SendSeizeLineDelegate(a, b, c);
+                this.m_SendSeizeLineDelegate(nSession, nLine, nColumn);
                 return;
             }
         }
 
-        public void SendRingLine(int a, string b, int c) {
+        public void SendRingLine(int nSession, string strCallerId, int nLine) {
             if ((this.m_SendRingLineDelegate != null)) {
-                this.m_SendRingLineDelegate(a, b, c);
+                this.m_SendRingLineDelegate(nSession, strCallerId, nLine);
                 return;
             }
         }
 
-        public void SendDropLine(int a, string b, int c) {
+        public void SendDropLine(int nSession, string strCallerId, int nLine) {
             if ((this.m_SendDropLineDelegate != null)) {
-                this.m_SendDropLineDelegate(a, b, c);
+                this.m_SendDropLineDelegate(nSession, strCallerId, nLine);
                 return;
             }
         }
@@ -182,23 +182,23 @@ namespace AldeBex {
         /// Device string and line number are passed straight through; null or empty device strings
         /// are not checked.
         /// </summary>
-        public void SendAnswerLine(int a, string b, int c, int d) {
+        public void SendAnswerLine(int nSession, string strCallerId, int nLine, int nColumn) {
             if ((this.m_SendAnswerLineDelegate != null)) {
-                this.m_SendAnswerLineDelegate(a, b, c, d);
+                this.m_SendAnswerLineDelegate(nSession, strCallerId, nLine, nColumn);
                 return;
             }
         }
 
-        public void SendSelectLine(int a, string b, int c, int d) {
+        public void SendSelectLine(int nSession, string strCallerId, int nLine, int nColumn) {
             if ((this.m_SendSelectLineDelegate != null)) {
-                this.m_SendSelectLineDelegate(a, b, c, d);
+                this.m_SendSelectLineDelegate(nSession, strCallerId, nLine, nColumn);
                 return;
             }
         }
 
-        public void SendDialKey(int a, int b) {
+        public void SendDialKey(int nSession, int chKey) {
             if ((this.m_SendDialKeyDelegate != null)) {
-                this.m_SendDialKeyDelegate(a, b);
+                this.m_SendDialKeyDelegate(nSession, chKey);
                 return;
             }
         }
@@ -206,9 +206,9 @@ namespace AldeBex {
         /// <summary>
         /// The text is forwarded as received, including null, with no length or content checks.
         /// </summary>
-        public void SendText(int a, int b, string c, int d) {
+        public void SendText(int nSession, int nTextType, string strText, int nLine) {
             if ((this.m_SendTextDelegate != null)) {
-                this.m_SendTextDelegate(a, b, c, d);
+                this.m_SendTextDelegate(nSession, nTextType, strText, nLine);
                 return;
             }
         }
@@ -216,16 +216,16 @@ namespace AldeBex {
         /// <summary>
         /// Error codes are forwarded without interpretation; the handler decides what each means.
         /// </summary>
-        public void SendError(int a, int b, string c) {
+        public void SendError(int nSession, int nErrorNumber, string strErrorText) {
             if ((this.m_SendErrorDelegate != null)) {
-                this.m_SendErrorDelegate(a, b, c);
+                this.m_SendErrorDelegate(nSession, nErrorNumber, strErrorText);
                 return;
             }
         }
 
-        public void EnumerateShowsForHostCallback(string a, int b) {
+        public void EnumerateShowsForHostCallback(string strShowName, int bIsLast) {
             if ((this.m_EnumerateShowsForHostCallbackDelegate != null)) {
-                this.m_EnumerateShowsForHostCallbackDelegate(a, b);
+                this.m_EnumerateShowsForHostCallbackDelegate(strShowName, bIsLast);
                 return;
             }
         }

@@ -54,7 +54,7 @@ namespace AldeBex {
             // If the container has no connection point for this IID, the interop call throws.
             // m_ConnectionPoint then stays null, so the next add calls Init again.
             this.m_ConnectionPointContainer.FindConnectionPoint(ref IID__IAPEvents, out pCPLocal);
-            this.m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCPLocal));
+            this.m_ConnectionPoint = pCPLocal;
             // The list is created only after a connection point is found. This keeps the rule that
             // the two fields are either both set or both null.
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
