@@ -253,7 +253,6 @@ Public Class DialogAudioIO
             Dim devDialog As New DialogAudioIOEdit(CStr(mohRows.IndexOf(currentRow) + 1), True, _GetDeviceParameters, _GetMohParameters, wids, wods)
             If devDialog.ShowDialog() = DialogResult.OK Then
                 itemsModified = True
-                Dim index As Integer = currentRow.Index
                 ' Rebuilds every row, so currentRow and the row lists refer to discarded rows
                 ' afterwards.
                 LoadDevices()
@@ -263,7 +262,6 @@ Public Class DialogAudioIO
             Dim devDialog As New DialogAudioIOEdit(CStr(deviceRows.IndexOf(currentRow) + 1), False, _GetDeviceParameters, _GetMohParameters, wids, wods)
             If devDialog.ShowDialog() = DialogResult.OK Then
                 itemsModified = True
-                Dim index As Integer = currentRow.Index
                 LoadDevices()
                 ShowErrorLabels()
             End If
@@ -382,7 +380,7 @@ Public Class DialogAudioIO
         End Try
     End Sub
 
-    Private Sub DialogAudioIOEdit_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub DialogAudioIO_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
 
 

@@ -10,7 +10,7 @@ Friend Class FormCallAlertLevel
             AddHandler B.Click, AddressOf AlertLevel_Selected
         Next
     End Sub
-    Private Sub GenIconSelector_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
+    Private Sub FormCallAlertLevel_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         Me.Hide()
     End Sub
     Public Property Selection() As PhonecallRecord.AlertType

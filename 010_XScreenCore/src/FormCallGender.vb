@@ -10,7 +10,7 @@ Friend Class FormCallGender
             AddHandler Command.Click, AddressOf Gender_Selected
         Next
     End Sub
-    Private Sub GenIconSelector_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
+    Private Sub FormCallGender_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         Me.Hide()
     End Sub
     Private _Selection As PhonecallRecord.GenderType

@@ -93,9 +93,9 @@ Public MustInherit Class FormDevices
         End If
     End Sub
 
-    Private Sub SetDeviceHandlers(ByVal sipDevice As VisualDevice, ByVal handle As Boolean)
+    Private Sub SetDeviceHandlers(ByVal device As VisualDevice, ByVal handle As Boolean)
         ' With this overload the device is treated as unavailable.
-        SetDeviceHandlers(sipDevice, handle, False)
+        SetDeviceHandlers(device, handle, False)
     End Sub
 
     Private Sub Device_RecordingAvailableChange(ByVal sender As Object, ByVal e As RecordingAvailableEventArgs)

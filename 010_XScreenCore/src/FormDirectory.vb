@@ -34,7 +34,7 @@ Public Class FormDirectory
         ' Clicking the column that is already sorted reverses its order; clicking any other column
         ' starts ascending.
         If Not comparer Is Nothing AndAlso comparer.Column = column Then
-            If CType(Me.ListViewDirectory.ListViewItemSorter, ListViewItemComparer).Order = _
+            If comparer.Order = _
             SortOrder.Ascending Then
                 newOrder = SortOrder.Descending
             Else
@@ -46,7 +46,7 @@ Public Class FormDirectory
         Me.ListViewDirectory.Refresh()
     End Sub
 
-    Private Sub ListViewCallLog_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListViewDirectory.DoubleClick
+    Private Sub ListViewDirectory_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListViewDirectory.DoubleClick
         If Me.ListViewDirectory.SelectedItems.Count = 1 Then
             EditEntry(CType(Me.ListViewDirectory.SelectedItems(0), ListViewItemDirectory))
         End If
@@ -259,7 +259,7 @@ Public Class FormDirectory
         End Try
     End Sub
 
-    Private Sub ListViewCallLog_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListViewDirectory.MouseClick
+    Private Sub ListViewDirectory_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListViewDirectory.MouseClick
         If Me.ListViewDirectory.SelectedItems.Count = 1 Then
             Dim li As ListViewItemDirectory = CType(Me.ListViewDirectory.SelectedItems(0), ListViewItemDirectory)
             ' The menu opens on a right click anywhere on a row, or on a left click inside the
@@ -478,7 +478,7 @@ Public Class FormDirectory
         ButtonDelete.Enabled = Me.ListViewDirectory.SelectedIndices.Count > 0
     End Sub
 
-    Private Sub _CallProvider_CallProviderDirectoryRecieved(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _CallProvider.CallProviderDirectoryRefreshed
+    Private Sub _CallProvider_CallProviderDirectoryRefreshed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _CallProvider.CallProviderDirectoryRefreshed
         ' The refresh event may arrive on another thread, so the handler moves onto the form's
         ' thread.
         If Me.InvokeRequired Then

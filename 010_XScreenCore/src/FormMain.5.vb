@@ -443,7 +443,7 @@ Partial Public MustInherit Class FormMain
            End Try
        End Sub
 
-       Private Sub _SettingsDialog_ButtonSpacingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _SettingsDialog.MainButtonRightPaddingChanged
+       Private Sub _SettingsDialog_MainButtonRightPaddingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _SettingsDialog.MainButtonRightPaddingChanged
            SetMainButtonRightPadding(CType(e, GenericEventArgs(Of Byte)).AdjustmentValue)
        End Sub
        Private Sub SetMainButtonRightPadding(ByVal adjVal As Byte)
@@ -511,7 +511,7 @@ Partial Public MustInherit Class FormMain
            Log.General.WriteLine("Arrange dock forms")
            ' Use the saved default layout, or "(Default)" when none is set. The dock panel is
            ' shown only after the layout is arranged.
-           LoadDockForms(IniFile.GetIniSetting(Globals.SettingsInifile, "layout", "defaultLayout", "(Default)"), numLines)
+           LoadDockForms(IniFile.GetIniSetting(Globals.SettingsInifile, "layout", "defaultLayout", Globals.DEFAULTLAYOUTNAME), numLines)
            DockPanelMain.Visible = True
        End Sub
 

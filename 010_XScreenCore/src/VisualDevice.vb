@@ -103,7 +103,7 @@ Public Partial Class VisualDevice
             Dim h As DragSourceHandler = DragSourceHandler.Handle(Me)
             AddHandler ControlMouseMove, AddressOf h.MouseMove
 
-            Dim g As DragTargetHandler = DragTargetHandler.Handle(Me)
+            DragTargetHandler.Handle(Me)
         End If
 
         If audioDevice Is Nothing Then
@@ -656,7 +656,7 @@ Public Partial Class VisualDevice
     ''' <summary>
     ''' The audio device is disposed together with this control.
     ''' </summary>
-    Private Sub SIPDevice_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub VisualDevice_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         If _AudioDevice IsNot Nothing Then
             _AudioDevice.Dispose()
             _AudioDevice = Nothing

@@ -402,7 +402,7 @@ Public Class VisualLine
     ''' <summary>
     ''' This handles ProviderStatusChanged, which changes the idle colour as well as the text.
     ''' </summary>
-    Public Sub _VirtualLine_IdleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _VirtualLine.ProviderStatusChanged
+    Public Sub _VirtualLine_ProviderStatusChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _VirtualLine.ProviderStatusChanged
         If InvokeRequired Then
             Me.BeginInvoke(_UpdateIdleText)
         Else
