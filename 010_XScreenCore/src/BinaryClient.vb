@@ -240,7 +240,6 @@ Public Class BinaryClient
         Static SendLock As New Object
         If NetStrm Is Nothing Then Throw New ApplicationException("Not connected")
 
-        Dim bySend As Byte()
         Dim byPacketLength() As Byte
 
         ' Only allow 1 thread to send data at a time

@@ -157,7 +157,7 @@ Public MustInherit Class CallProvider
         If numLines > Licensing.MaxLines Then
             VelroTo.Common.BBMessageBox.Show(String.Format(My.Resources.Resources.LicensingMaxLinesExceeded, numLines, Licensing.MaxLines), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
-        RaiseEvent LinesAdded(CInt(numLines))
+        RaiseEvent LinesAdded(numLines)
     End Sub
 
     Public Overridable Sub OnBuddyRequestingLinesAndDevices()

@@ -195,15 +195,15 @@ Public Class ClockDock
     End Function
 
     Public Function EndOfTimeSpan(ByVal text As String) As Integer
-        Dim intValue As Integer = 0
-        Dim fFinished As Boolean = True
-        While fFinished And intValue < text.Length
-            If Char.IsLetter(text(intValue)) Then
-                fFinished = False
+        Dim index As Integer = 0
+        Dim searching As Boolean = True
+        While searching And index < text.Length
+            If Char.IsLetter(text(index)) Then
+                searching = False
             End If
-            intValue += 1
+            index += 1
         End While
-        Return intValue
+        Return index
     End Function
 
 

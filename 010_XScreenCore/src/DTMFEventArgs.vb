@@ -7,9 +7,9 @@ Public Class DTMFEventArgs
     Public ReadOnly deviceGUID As Guid
     Public ReadOnly key As Char
 
-    Public Sub New(ByVal lineGUID As Integer, ByVal deviceGUID As Guid, ByVal key As Char)
+    Public Sub New(ByVal line As Integer, ByVal deviceGUID As Guid, ByVal key As Char)
         MyBase.New()
-        Me.linenumber = lineGUID
+        Me.linenumber = line
         Me.deviceGUID = deviceGUID
         Me.key = key
     End Sub

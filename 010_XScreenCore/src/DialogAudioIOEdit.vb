@@ -138,7 +138,6 @@ Public Class DialogAudioIOEdit
         combo.ValueMember = "Value"
         combo.DisplayMember = "Text"
 
-        Dim index As Integer
         For Each key As String In devices.Keys
             Dim info As WaveInDeviceInfo = devices(key)
 
@@ -153,8 +152,6 @@ Public Class DialogAudioIOEdit
                 If selectedDevice = key AndAlso selectedChannel = channel Then
                     combo.SelectedItem = item
                 End If
-
-                index += 1
             Next
         Next
     End Sub
@@ -164,7 +161,6 @@ Public Class DialogAudioIOEdit
         combo.ValueMember = "Value"
         combo.DisplayMember = "Text"
 
-        Dim index As Integer
         For Each key As String In devices.Keys
             Dim info As WaveOutDeviceInfo = devices(key)
 
@@ -178,8 +174,6 @@ Public Class DialogAudioIOEdit
                 If selectedDevice = key AndAlso selectedChannel = channel Then
                     combo.SelectedItem = item
                 End If
-
-                index += 1
             Next
         Next
     End Sub

@@ -106,18 +106,18 @@ Public Class DialogFirstTimeLocationSettings
         End If
         ' Reset so the waiting loop keeps polling until this run succeeds.
         _Done = False
-        Dim WebService As New WebClient
+        Dim client As New WebClient
         Dim address As String = IniFile.GetIniSetting(Globals.SettingsInifile, "regional", "ipLookupUrl", "http://automation.whatismyip.com/n09230945.asp")
         Dim encoding As New UTF8Encoding()
         Try
             Log.General.WriteLine("Looking up external facing IP address from {0}", address)
-            Dim myip As String = encoding.GetString(WebService.DownloadData(address))
+            Dim myip As String = encoding.GetString(client.DownloadData(address))
             If myip.Trim() <> String.Empty Then
                 address = String.Format(IniFile.GetIniSetting(Globals.SettingsInifile, "regional", "geoLookupUrl", "http://api.ipinfodb.com/v2/ip_query.php?key=YOUR_IPINFODB_API_KEY&ip={0}&timezone"), myip.Trim())
                 ' Only the part before '?' is logged, so the query string with the key stays out
                 ' of the log.
                 Log.General.WriteLine("Looking up geographical information for IP address {0} from {1}", myip.Trim(), address.Split("?"c)(0))
-                Dim result As String = encoding.GetString(WebService.DownloadData(address))
+                Dim result As String = encoding.GetString(client.DownloadData(address))
                 Log.General.WriteLine("Found  geographical info:{0},{1}", Environment.NewLine, result)
 
                 'put geo details into local variable

@@ -38,7 +38,7 @@ Public Class FormCallDetails : Inherits DockContent
     Private WithEvents _FormCallRating As New FormCallRating
     Private WithEvents _FormCallAlertLevel As New FormCallAlertLevel
     Private WithEvents _FormCallGender As New FormCallGender
-    Private WithEvents _FormAgeRating As New FormAgeCategory
+    Private WithEvents _FormAgeCategory As New FormAgeCategory
     Private WithEvents _DialogCallerHistory As New DialogCallerHistory
     Private focusControl As Control = Nothing
     Private buttonToolTip As New ToolTip
@@ -87,7 +87,7 @@ Public Class FormCallDetails : Inherits DockContent
         FocusBug = _FormCallRating.Handle
         FocusBug = _FormCallAlertLevel.Handle
         FocusBug = _FormCallGender.Handle
-        FocusBug = _FormAgeRating.Handle
+        FocusBug = _FormAgeCategory.Handle
     End Sub
 
     Private Sub StopEditingCall()
@@ -379,8 +379,8 @@ Public Class FormCallDetails : Inherits DockContent
         LoadCategoryImage()
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Category, _Phonecall.Category)
     End Sub
-    Private Sub _FormAgeCategory_SelectionMade(ByVal sender As Object, ByVal e As EventArgs) Handles _FormAgeRating.SelectionMade
-        _Phonecall.AgeRating = _FormAgeRating.Selection
+    Private Sub _FormAgeCategory_SelectionMade(ByVal sender As Object, ByVal e As EventArgs) Handles _FormAgeCategory.SelectionMade
+        _Phonecall.AgeRating = _FormAgeCategory.Selection
         LoadAgeImage()
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.AgeCategory, _Phonecall.AgeRating)
     End Sub
@@ -433,11 +433,11 @@ Public Class FormCallDetails : Inherits DockContent
     End Sub
 
     Private Sub ButtonAge_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAge.Click
-        _FormAgeRating.Selection = _Phonecall.AgeRating
+        _FormAgeCategory.Selection = _Phonecall.AgeRating
         Dim themLocation As Point = PointToScreen(New Point(ButtonAge.Left, ButtonAge.Bottom))
-        Log.General.WriteLine("_FormAgeRating location will be {0}, {1}", themLocation.X, themLocation.Y)
-        _FormAgeRating.Location = themLocation
-        _FormAgeRating.ShowRatingSelection()
+        Log.General.WriteLine("_FormAgeCategory location will be {0}, {1}", themLocation.X, themLocation.Y)
+        _FormAgeCategory.Location = themLocation
+        _FormAgeCategory.ShowRatingSelection()
     End Sub
 
     Private Sub LoadCategoryImage()

@@ -79,7 +79,7 @@ Public Class FormCallLog
         ' Determine whether the column is the same as the last column clicked.
         If Not lvwColumnSorter Is Nothing AndAlso lvwColumnSorter.column = e.Column Then
             ' Reverse the current sort direction for this column.
-            If CType(Me.ListViewCallLog.ListViewItemSorter, ListViewItemComparer).order = Windows.Forms.SortOrder.Ascending Then
+            If lvwColumnSorter.order = Windows.Forms.SortOrder.Ascending Then
                 newOrder = Windows.Forms.SortOrder.Descending
             Else
                 newOrder = Windows.Forms.SortOrder.Ascending
@@ -439,8 +439,7 @@ Public Class FormCallLog
             If Me.CheckBoxRecentCalls.Checked Then
                 Return Now
             End If
-            Dim tmp As DateTime = Me.DateTimePickerDay.Value
-            Return tmp.Date.AddDays(1)
+            Return Me.DateTimePickerDay.Value.Date.AddDays(1)
         End Get
     End Property
 

@@ -170,20 +170,20 @@ Public Class FormLines
     Private Sub Timer_LineRing_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_LineRing.Tick
         Try
 
-            Dim deepSkyBlue As Color = Color.DeepSkyBlue
+            Dim ringColour As Color = Color.DeepSkyBlue
             Select Case RingInTick
                 Case 0, 1
-                    deepSkyBlue = Color.DeepSkyBlue
+                    ringColour = Color.DeepSkyBlue
                 Case 2
-                    deepSkyBlue = Color.Yellow
+                    ringColour = Color.Yellow
                 Case 3, 4
-                    deepSkyBlue = Color.DeepSkyBlue
+                    ringColour = Color.DeepSkyBlue
                 Case Else
-                    deepSkyBlue = Color.Yellow
+                    ringColour = Color.Yellow
             End Select
 
             For Each visualLine As VisualLine In Me._Lines
-                visualLine.RingingInColour = deepSkyBlue
+                visualLine.RingingInColour = ringColour
             Next
 
             RingInTick += 1

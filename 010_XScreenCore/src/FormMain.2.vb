@@ -70,7 +70,7 @@ Partial Public MustInherit Class FormMain
             ' An unset "master" falls back to the "solo" address, so either key can select buddy
             ' mode.
             Dim BuddyMasterIp As String = Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "buddy", "master", SoloServerIp)
-            Dim BuddyMasterPort As Integer = Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "buddy", "port", 5050)
+            Dim BuddyMasterPort As Integer = Settings.IniFile.GetIniSetting(Globals.SettingsInifile, "buddy", "port", Globals.BuddyPort)
             ' /SERVER forces server mode even when a master address is configured.
             If String.IsNullOrEmpty(BuddyMasterIp) OrElse Settings.CommandLine.HasArgument("/SERVER") Then
                 Globals.IsBuddy = False

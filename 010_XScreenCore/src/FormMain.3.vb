@@ -14,8 +14,6 @@ Imports XScreen.Core.Data.CallCharge
 Partial Public MustInherit Class FormMain
     Inherits Form
 
-    Private r As Boolean
-
     Private Sub FormMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Once a close has been accepted, further FormClosing events return at once without
         ' prompting.
@@ -179,7 +177,6 @@ Partial Public MustInherit Class FormMain
             If _DockableBar IsNot Nothing Then _DockableBar.Close()
             ' Items are taken from index 0 until the collection is empty.
             While ToolStripButtonEditor.DropDownItems.Count > 0
-                Dim item As ToolStripItem = ToolStripButtonEditor.DropDownItems.Item(0)
                 ToolStripButtonEditor.DropDownItems.RemoveAt(0)
             End While
 
@@ -678,8 +675,8 @@ Partial Public MustInherit Class FormMain
     Private Sub LoadLayoutToolStripMenuItem_SubItemClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim menuItem As ToolStripItem = CType(sender, ToolStripItem)
         ' "(Default)" is passed on as a name, not turned into a file path.
-        If menuItem.Text = "(Default)" Then
-            LoadDockForms("(Default)", 0)
+        If menuItem.Text = Globals.DEFAULTLAYOUTNAME Then
+            LoadDockForms(Globals.DEFAULTLAYOUTNAME, 0)
         Else
             LoadDockForms(Path.Combine(Log.CommonApplicationData, menuItem.Text & ".soloLayout"), 0)
         End If

@@ -84,8 +84,7 @@ Partial Public MustInherit Class FormMain
                         Case IApplicationType.FunctionalityFlavour.XScreenFlavour
                             Dim deviceindex As Integer = 0
                             For Each device As VisualDevice In Me._DevicesDock.Devices.Values
-                                Dim audioDeviceB As AudioDevice = device.AudioDevice
-                                Dim lwDevice As AudioRecordLWDeviceMediaSuite = TryCast(audioDeviceB, AudioRecordLWDeviceMediaSuite)
+                                Dim lwDevice As AudioRecordLWDeviceMediaSuite = TryCast(device.AudioDevice, AudioRecordLWDeviceMediaSuite)
                                 If Not (lwDevice Is Nothing) Then
                                     elementRemoteInterface.AddChannelDeviceMap(AudioRecordLWDeviceMediaSuite.GetLivewireStream(lwDevice.CallerIp), deviceindex)
                                 End If
@@ -119,7 +118,7 @@ Partial Public MustInherit Class FormMain
         If Globals.AudioControl.Type = AudioControl.AudioControlType.TypeSilentMode Then
             ' The warning is skipped only for a Buddy licence with MaxDevices = 0.
             If Not Licensing.Buddy OrElse Not Licensing.MaxDevices = 0 Then
-                BBMessageBox.Show(Me, (My.Resources.AudioSilentMode.Replace("Solo", Globals.ApplicationTitle)).ToString, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                BBMessageBox.Show(Me, (My.Resources.AudioSilentMode.Replace("Solo", Globals.ApplicationTitle)), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
     End Sub
@@ -172,7 +171,7 @@ Partial Public MustInherit Class FormMain
                 boundForm.DockPanel = Nothing
             Next
 
-            If (filename <> "(Default)") AndAlso (File.Exists(filename)) Then
+            If (filename <> Globals.DEFAULTLAYOUTNAME) AndAlso (File.Exists(filename)) Then
                 Dim fInfo As New FileInfo(filename)
 
                 'Load the layout from file
@@ -383,7 +382,7 @@ Partial Public MustInherit Class FormMain
     Private Sub BuddyConnectToMaster()
         Try
             ' The master port defaults to 5050.
-            Dim mainPort As Integer = IniFile.GetIniSetting(Globals.SettingsInifile, "buddy", "port", 5050)
+            Dim mainPort As Integer = IniFile.GetIniSetting(Globals.SettingsInifile, "buddy", "port", Globals.BuddyPort)
             ShowSplash()
 
             Do

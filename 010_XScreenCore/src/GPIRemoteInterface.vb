@@ -163,9 +163,8 @@ End Sub
 ''' </summary>
 Private Sub CheckLineStates( _
 ByVal removingCall As PhonecallSession)
-Dim p As ProviderState
-For Each p In _Providers.Values
-p.RingingCalls = 0
+For Each provider As ProviderState In _Providers.Values
+provider.RingingCalls = 0
 Next
 Dim virtualLine As VirtualLine
 For Each virtualLine In _Lines
@@ -178,20 +177,18 @@ If (virtualLine.PhonecallSession IsNot Nothing) Then
 If ((Not virtualLine.PhonecallSession.Established) _
 AndAlso _
 (virtualLine.PhonecallSession.Received)) Then
-Dim t As ProviderState = _Providers(virtualLine.ProviderName)
-t.RingingCalls += 1
+_Providers(virtualLine.ProviderName).RingingCalls += 1
 End If
 End If
 End If
 Next
-Dim u As ProviderState
-For Each u In _Providers.Values
-If ((u.RingingCalls = 0) AndAlso (u.Ringing)) Then
-SetServiceNotRinging(u.ProviderIndex)
-u.Ringing = False
-ElseIf ((u.RingingCalls > 0) AndAlso (Not u.Ringing)) Then
-SetServiceRinging(u.ProviderIndex)
-u.Ringing = True
+For Each provider As ProviderState In _Providers.Values
+If ((provider.RingingCalls = 0) AndAlso (provider.Ringing)) Then
+SetServiceNotRinging(provider.ProviderIndex)
+provider.Ringing = False
+ElseIf ((provider.RingingCalls > 0) AndAlso (Not provider.Ringing)) Then
+SetServiceRinging(provider.ProviderIndex)
+provider.Ringing = True
 End If
 Next
 End Sub

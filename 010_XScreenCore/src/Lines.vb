@@ -584,14 +584,12 @@ Public Class VirtualLine
 
     Private _Restrictions As Generic.Dictionary(Of String, String)
     Public Function GetRestrictionPassword(ByVal number As String) As String
-        Dim pw As String
         ' The first key that is a prefix of the number wins. Dictionary enumeration order is not
         ' defined, so overlapping prefixes give no guaranteed result. Returns Nothing when no
         ' prefix matches.
         For Each pattern As String In _Restrictions.Keys
             If number.StartsWith(pattern) Then
-                pw = _Restrictions(pattern)
-                Return pw
+                Return _Restrictions(pattern)
 
             End If
         Next

@@ -63,7 +63,7 @@ Public Class SettingsXScreen
             ' Value is held to 0–50 here and 0–4000 for the delay; a value outside, or non-numeric
             ' text, throws.
             NumericUpDownDialPrefixCharLength.Value = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "dialprefixcharlength", "0")
-            NumericUpDownDialDelay.Value = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "postlinebuttonpause", "250")
+            NumericUpDownDialDelay.Value = CoreDataProvider.CoreClientDataConnection.CoreClientData.GetIniSetting("xscreen", "postlinebuttonpause", Globals.POST_LINE_BUTTON_PAUSE)
 
             GroupBoxCallProvider.Enabled = False
             comboBoxDefaultShow.Enabled = False
@@ -74,7 +74,7 @@ Public Class SettingsXScreen
         Else
             TextBoxOutboundDialPrefix.Text = IniFile.GetIniSetting(SettingsInifile, "xscreen", "outbounddialprefix", String.Empty)
             NumericUpDownDialPrefixCharLength.Value = IniFile.GetIniSetting(SettingsInifile, "xscreen", "dialprefixcharlength", "0")
-            NumericUpDownDialDelay.Value = IniFile.GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", "250")
+            NumericUpDownDialDelay.Value = IniFile.GetIniSetting(SettingsInifile, "xscreen", "postlinebuttonpause", Globals.POST_LINE_BUTTON_PAUSE)
         End If
 
 
@@ -153,15 +153,15 @@ Public Class SettingsXScreen
                 Exit Sub
             End If
 
-            Dim d As Dictionary(Of String, WaveInDeviceInfo) = PhoneBOX.Audio.MediaSuite.Helper.GetWaveInDeviceChannels(Nothing)
-            Dim a As Dictionary(Of String, WaveOutDeviceInfo) = PhoneBOX.Audio.MediaSuite.Helper.GetWaveOutDeviceChannels(Nothing)
+            Dim waveInDevices As Dictionary(Of String, WaveInDeviceInfo) = PhoneBOX.Audio.MediaSuite.Helper.GetWaveInDeviceChannels(Nothing)
+            Dim waveOutDevices As Dictionary(Of String, WaveOutDeviceInfo) = PhoneBOX.Audio.MediaSuite.Helper.GetWaveOutDeviceChannels(Nothing)
 
 
             ComboBoxVOIPIn.Items.Clear()
             ' The upper bound is Count - 1, so three devices give iL(0..2); no devices give an
             ' empty array.
-            Dim iL(d.Count - 1) As String
-            d.Keys.CopyTo(iL, 0)
+            Dim iL(waveInDevices.Count - 1) As String
+            waveInDevices.Keys.CopyTo(iL, 0)
             ComboBoxVOIPIn.Items.AddRange(iL)
 
             ' In a DropDownList a saved device name that is no longer present leaves nothing
@@ -169,8 +169,8 @@ Public Class SettingsXScreen
             ComboBoxVOIPIn.SelectedItem = IniFile.GetIniSetting(SettingsInifile, "xscreen", "softphonein", String.Empty)
 
             ComboBoxVOIPOut.Items.Clear()
-            Dim oL(a.Count - 1) As String
-            a.Keys.CopyTo(oL, 0)
+            Dim oL(waveOutDevices.Count - 1) As String
+            waveOutDevices.Keys.CopyTo(oL, 0)
             ComboBoxVOIPOut.Items.AddRange(oL)
 
 
