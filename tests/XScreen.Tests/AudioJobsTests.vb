@@ -8,7 +8,7 @@ Imports VelroTo.Common.Settings
 Imports XScreen.Core
 
 ''' <summary>
-''' The audio-side jobs (issue 16) through the program's own classes, from where FormMain_Load is after
+''' The audio-side jobs through the program's own classes, from where FormMain_Load is after
 ''' its licence check: the softphone handset over SIP (a UdpClient peer in the test plays the VX's SIP
 ''' side), vSet handsets through vSetListener, recordings in the Editor menu and the wave editor, the
 ''' daily purge; and the codec and HD rules (Globals.SetCodecs, GetBestFitCodecDefinition, Lines.vb).
