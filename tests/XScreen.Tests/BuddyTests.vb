@@ -54,6 +54,12 @@ Public Class BuddyTests
             Return Provider.Lines.Values.Single(Function(l) l.LineNumber = number).State.ToString
         End Function
 
+        ''' <summary>True once the master's own VX connection for a buddy's softphone has selected the studio, so that a line can be taken onto it.</summary>
+        Public Function BuddySoftphoneReady() As Boolean
+            Dim phones As IDictionary = CType(GetType(CallProviderVx).GetField("_VoipPhones", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Provider), IDictionary)
+            Return phones.Values.Cast(Of Object).Any(Function(phone) phone.VxStudio.m_ConnectedToSelectedStudio)
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
             Licensing.BuddiesAllowed = 0
             Server.CloseChannel()
@@ -134,6 +140,7 @@ Public Class BuddyTests
                 WithBuddy(Sub(buddy)
                               master.Vx.Execute("ring studio.line#3 number=""5551234"", caller_id=""Jane""")
                               Eventually("3:ringing", Function() buddy.Lines()(2))
+                              Eventually(True, Function() master.BuddySoftphoneReady())   ' the buddy sees its softphone device before the master has connected it
                               buddy.Answer(3, Nothing)
                               Eventually("active", Function() master.LineState(3))
                               Eventually("ON_HANDSET", Function() master.Vx.Model.Studios(0).Lines(2).State)
