@@ -21,7 +21,7 @@ Public MustInherit Class CallProviderServer
   ''' itself is not cleared here.
   ''' </summary>
   Public Overridable Sub Close()
-    For Each b As CallProviderClientProxy In _Buddies
+    For Each b As CallProviderClientProxy In _Buddies.ToArray()
       Try
         Log.General.WriteLine("Buddy {0} disconnecting", b.Name)
         b.Dispose()
