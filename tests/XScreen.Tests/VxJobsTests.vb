@@ -268,7 +268,7 @@ Public Class VxJobsTests
         WithMaster(
             Sub(m)
                 m.Provider.SetAcceptCalls(New AcceptCallsChangedEventArgs("ALL", False))
-                m.WaitFor(Function() m.Server.Model.Studios(1).BusyAll AndAlso m.Provider.Lines.Values.All(Function(l) Not l.AcceptCalls), "closed")
+                m.WaitFor(Function() m.Server.Model.Studios(1).BusyAll AndAlso m.Provider.Lines.Values.All(Function(l) Not l.AcceptCalls) AndAlso m.Provider.Providers.Values.All(Function(p) Not p.AcceptCalls), "closed")   ' the VX's busy_all reached the master, which opens only a studio it knows closed
                 Assert.Contains("$status=ERR", m.Ring(1))
                 m.Provider.SetAcceptCalls(New AcceptCallsChangedEventArgs("ALL", True))
                 m.WaitFor(Function() Not m.Server.Model.Studios(1).BusyAll AndAlso m.Provider.Lines.Values.All(Function(l) l.AcceptCalls), "open")
