@@ -485,7 +485,7 @@ Public NotInheritable Class Events
     Public Const UnderCompareCnt3Name As String = "ADS_EVT_UNDERCOMPARE_CNT3"
 
     Public Const Evt5500 As Integer = 21760
-    Public Const InterruptTimerBase As Integer = 20992
+    Public Const InterruptTimerBase As Integer = 21760
 
     Public Const InterruptTimer0Name As String = "ADS_EVT_INTERRUPT_TIMER0"
     Public Const InterruptTimer1Name As String = "ADS_EVT_INTERRUPT_TIMER1"
