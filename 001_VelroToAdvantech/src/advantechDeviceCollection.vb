@@ -27,6 +27,7 @@ Public Class DAQNaviDevices
             result.Add(i, deviceName)
         Next
 
+        instantDoCtrl.Dispose()
         Return result
 
     End Function
@@ -95,6 +96,7 @@ Public Class DAQNaviDevice
         ' overlap. The period is 100 ms plus the read time.
         RefreshTimer.AutoReset = False
         AddHandler RefreshTimer.Elapsed, AddressOf RefreshTimer_Elapsed
+        Running = True
         RefreshTimer.Start()
 
     End Sub
@@ -102,20 +104,31 @@ Public Class DAQNaviDevice
     ' stop the device and release it
     Public Sub StopDevice()
         DAQNaviDevices.Log.WriteLine("Device {0} Stopping...", ToString())
-        RefreshTimer.Stop()
-        DeviceInputs.Cleanup()
-        ' Clearing the lists lets a later StartDevice rebuild them from zero instead of appending.
-        Outputs.Clear()
-        Inputs.Clear()
+        SyncLock RefreshLock
+            Running = False
+            RefreshTimer.Stop()
+            RemoveHandler RefreshTimer.Elapsed, AddressOf RefreshTimer_Elapsed
+            RefreshTimer.Dispose()
+            DeviceInputs.Cleanup()
+            DeviceOutputs.Cleanup()
+            ' Clearing the lists lets a later StartDevice rebuild them from zero instead of appending.
+            Outputs.Clear()
+            Inputs.Clear()
+        End SyncLock
     End Sub
 
     Private Sub RefreshTimer_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs)
-        RefreshInputStates()
-        ' If RefreshInputStates throws, this line is skipped and polling stops.
-        RefreshTimer.Start()
+        SyncLock RefreshLock
+            If Not Running Then Return
+            RefreshInputStates()
+            ' If RefreshInputStates throws, this line is skipped and polling stops.
+            If Running Then RefreshTimer.Start()
+        End SyncLock
     End Sub
 
     Private Property RefreshTimer As Timers.Timer
+    Private ReadOnly RefreshLock As New Object
+    Private Running As Boolean
 
     Public Sub RefreshInputStates()
         ' Read inuts, avoid reading too often
@@ -144,12 +157,15 @@ Public Class DAQNaviDevice
         Dim _portValues As New List(Of Byte)
         ' Self-defined status code of the invoked function.
         Dim retErrorCode As ErrorCode = ErrorCode.Success
-        For Index As Integer = portStart To portStart + portCount
-            retErrorCode = DeviceInputs.Read((Index + portStart), tmpValue)
-            ' A failed port read is left out of the array, so the bytes after it map to lower
+        For Index As Integer = portStart To portStart + portCount - 1
+            retErrorCode = DeviceInputs.Read(Index, tmpValue)
+            ' A failed port read ends the read, so no later byte maps to the wrong
             ' input numbers.
             If (retErrorCode = ErrorCode.Success) Then
                 _portValues.Add(tmpValue)
+            Else
+                DAQNaviDevices.Log.WriteError("{0} - reading port {1} failed - {2}", ToString(), Index, retErrorCode)
+                Exit For
             End If
         Next
         Return _portValues.ToArray
@@ -173,31 +189,31 @@ Public Class DAQNaviDevice
             value = value Or CByte(1)
         End If
 
-        If Outputs(index + 1) = True Then
+        If index + 1 < Outputs.Count AndAlso Outputs(index + 1) = True Then
             value = value Or CByte(2)
         End If
 
-        If Outputs(index + 2) = True Then
+        If index + 2 < Outputs.Count AndAlso Outputs(index + 2) = True Then
             value = value Or CByte(4)
         End If
 
-        If Outputs(index + 3) = True Then
+        If index + 3 < Outputs.Count AndAlso Outputs(index + 3) = True Then
             value = value Or CByte(8)
         End If
 
-        If Outputs(index + 4) = True Then
+        If index + 4 < Outputs.Count AndAlso Outputs(index + 4) = True Then
             value = value Or CByte(16)
         End If
 
-        If Outputs(index + 5) = True Then
+        If index + 5 < Outputs.Count AndAlso Outputs(index + 5) = True Then
             value = value Or CByte(32)
         End If
 
-        If Outputs(index + 6) = True Then
+        If index + 6 < Outputs.Count AndAlso Outputs(index + 6) = True Then
             value = value Or CByte(64)
         End If
 
-        If Outputs(index + 7) = True Then
+        If index + 7 < Outputs.Count AndAlso Outputs(index + 7) = True Then
             value = value Or CByte(128)
         End If
 
@@ -210,7 +226,10 @@ Public Class DAQNaviDevice
     Public Sub SetOutputState(ByVal port As Integer,
                               ByVal value As Byte)
 
-        DeviceOutputs.Write(port, value)
+        Dim retErrorCode As ErrorCode = DeviceOutputs.Write(port, value)
+        If (retErrorCode <> ErrorCode.Success) Then
+            Throw New InvalidOperationException(String.Format("{0} - writing port {1} failed - {2}", ToString(), port, retErrorCode))
+        End If
 
     End Sub
 
@@ -219,6 +238,7 @@ Public Class DAQNaviDevice
 
         ' Runs on a thread-pool thread from the timer. Handler exceptions are logged and
         ' swallowed, so the timer is still restarted.
+        If bit >= Inputs.Count Then Return
         If Inputs(bit) <> state Then
             Inputs.Item(bit) = state
             DAQNaviDevices.Log.WriteLine("{0} - input {1} changed to {2}", ToString(), bit, state)

@@ -43,6 +43,14 @@ Namespace Global.Automation.BDaq
                 Return New DioFeatures With {.PortCount = Ports.Length, .ChannelCountMax = Ports.Length * 8}
             End Get
         End Property
+
+        Public Sub Cleanup()
+            SelectedDevice = Nothing
+        End Sub
+
+        Public Sub Dispose()
+            Cleanup()
+        End Sub
     End Class
 
     Public Class InstantDiCtrl
@@ -61,10 +69,6 @@ Namespace Global.Automation.BDaq
             End SyncLock
             Return ErrorCode.Success
         End Function
-
-        Public Sub Cleanup()
-            SelectedDevice = Nothing
-        End Sub
     End Class
 
     Public Class InstantDoCtrl
