@@ -125,16 +125,16 @@ Public Class AxiaAudioDriver
         'INPUT STREAM are broken up by \r - Lets buffer it and output when a full line has been read
         ReadLine.Append(line)
 
-        'Output the buffered lines once a \r (0xD) has been received
-        If line.Contains(ControlChars.Cr) Then
+        'Output the buffered lines once a \r\n (0xD 0xA) has been received
+        If ReadLine.ToString.Contains(vbCrLf) Then
 
             Dim lines() As String = Split(ReadLine.ToString, vbCrLf) 'Result adds \r but not \n, hence use of vbCrLf (\r\n)
-            For Each l As String In lines
-                If Not String.IsNullOrEmpty(l) Then HandleLine(l)
+            For i As Integer = 0 To lines.Length - 2
+                If Not String.IsNullOrEmpty(lines(i)) Then HandleLine(lines(i))
             Next
 
-            'Reset the line buffer
-            ReadLine = New StringBuilder
+            'Keep the unfinished trailing fragment in the line buffer
+            ReadLine = New StringBuilder(lines(lines.Length - 1))
 
         End If
 
