@@ -243,12 +243,12 @@ Friend Class CMsgPacket
         ElseIf TypeOf value Is String Then
             bin.Write(CByte(DataTypes.String))
             Dim s As String = CStr(value)
-            ' The prefix is the character count, so it matches the written byte count only when
-            ' each character encodes to one byte. Above 65535 characters, CUShort throws
+            ' The prefix is the encoded byte count. Above 65535 bytes, CUShort throws
             ' OverflowException.
-            Dim length As UInt16 = CUShort(s.Length)
+            Dim strBytes() As Byte = System.Text.Encoding.Default.GetBytes(s)
+            Dim length As UInt16 = CUShort(strBytes.Length)
             Write(bin, length)
-            bin.Write(System.Text.Encoding.Default.GetBytes(s))
+            bin.Write(strBytes)
 
         ElseIf TypeOf value Is Byte() Then
             bin.Write(CByte(DataTypes.Bytes))
