@@ -60,10 +60,10 @@ Friend Class RUDPPacket
 				bin.Write(_messageType)
 				bin.Write(_payload)
 				bin.Write(_version)
-				bin.Write(_messageTid)
-				bin.Write(_resultPort)
-				bin.Write(_lockId)
-				bin.Write(_lockTid)
+				WriteUInt32(bin, _messageTid)
+				WriteUInt16(bin, _resultPort)
+				WriteUInt16(bin, _lockId)
+				WriteUInt32(bin, _lockTid)
 				' Data must not be Nothing; BinaryWriter.Write throws ArgumentNullException on it.
 				bin.Write(Data)
 
@@ -98,4 +98,16 @@ Friend Class RUDPPacket
 		System.Array.Reverse(bytes)
 		Return System.BitConverter.ToUInt64(bytes, 0)
 	End Function
+
+	Private Shared Sub WriteUInt16(ByVal bin As System.IO.BinaryWriter, ByVal value As UInt16)
+		Dim bytes() As Byte = System.BitConverter.GetBytes(value)
+		System.Array.Reverse(bytes)
+		bin.Write(bytes)
+	End Sub
+
+	Private Shared Sub WriteUInt32(ByVal bin As System.IO.BinaryWriter, ByVal value As UInt32)
+		Dim bytes() As Byte = System.BitConverter.GetBytes(value)
+		System.Array.Reverse(bytes)
+		bin.Write(bytes)
+	End Sub
 End Class
