@@ -115,20 +115,7 @@ Public Class GenDbProvider
       Throw New ArgumentNullException("cmd")
     End If
 
-    Dim startTime As DateTime = Now
-
-
-    Dim dt As DataTable = Nothing
-
-
-    Try
-      dt = Me.GetDataTable(cmd)
-    Catch ex As Exception
-      LogException(cmd, ex)
-    Finally
-      Dim timeTaken As TimeSpan = Now - startTime
-      LogTime(cmd, timeTaken)
-    End Try
+    Dim dt As DataTable = Me.GetDataTable(cmd)
 
 
     ' dt is always set here, because GetDataTable failures are rethrown by LogException. Zero rows
@@ -324,9 +311,10 @@ Public Class GenDbProvider
       End Try
 
       ' Get the identity back
-      Using cmd2 As New OleDbCommand("SELECT @@IDENTITY", DirectCast(connection, OleDbConnection))
+      Using cmd2 As DbCommand = connection.CreateCommand()
+        cmd2.CommandText = "SELECT @@IDENTITY"
         ' @@IDENTITY is scoped to the connection, so it must be read on the same open connection
-        ' before the Using closes it. The DirectCast only succeeds for the OleDb provider.
+        ' before the Using closes it.
         Return CInt(cmd2.ExecuteScalar())
       End Using
 
@@ -353,13 +341,12 @@ Public Class GenDbProvider
 
       FixCommandTimeout(cmd)
 
-      Dim connTime As TimeSpan = Now - startTime
       Try
         result = cmd.ExecuteScalar()
       Catch ex As Exception
         LogException(cmd, ex)
       Finally
-        LogTime(cmd, connTime)
+        LogTime(cmd, Now - startTime)
       End Try
       Return result
     End Using
@@ -375,9 +362,9 @@ Public Class GenDbProvider
       ' set the field to null string
       Return ""
     Else
-      ' CStr turns the field into text first, so numeric format specifiers have no effect. For
-      ' example, "{0:N2}" with 3.5 gives "3.5".
-      Return String.Format(format, CStr(field))
+      ' The field keeps its type, so numeric format specifiers apply. For example, "{0:N2}"
+      ' with 3.5 gives "3.50".
+      Return String.Format(format, field)
     End If
   End Function
 
@@ -399,14 +386,15 @@ Public Class GenDbProvider
   End Function
 
   Public Shared Function ShortenNullWebString(ByVal field As Object, ByVal maxLength As Integer) As String
-    Dim s As String = GetNullWebString(field, "<BR>")
+    Dim s As String = GetNullString(field)
+    ' Length is measured before HTML encoding, so the cut never splits an entity or "<BR>".
     ' Zero returns an empty string rather than an ellipsis alone.
     If (maxLength = 0) Then
       Return ""
     ElseIf (s.Length > maxLength) Then
-      Return s.Substring(0, maxLength) & trunc
+      Return GetNullWebString(s.Substring(0, maxLength), "<BR>") & trunc
     Else
-      Return s
+      Return GetNullWebString(field, "<BR>")
     End If
   End Function
 
@@ -461,13 +449,15 @@ Public Class GenDbProvider
   Public Function TableExists(ByVal tableName As String) As Boolean
     Dim conn As DbConnection = GetConnection()
     If Not conn Is Nothing Then
-      conn.Open()
-      ' This array has four slots (catalog, schema, table name, table type). Only the table name
-      ' is restricted.
-      Dim restrictions(3) As String
-      restrictions(2) = tableName
-      Dim tableSchema As DataTable = conn.GetSchema("Tables", restrictions)
-      Return tableSchema.Rows.Count > 0
+      Using conn
+        conn.Open()
+        ' This array has four slots (catalog, schema, table name, table type). Only the table name
+        ' is restricted.
+        Dim restrictions(3) As String
+        restrictions(2) = tableName
+        Dim tableSchema As DataTable = conn.GetSchema("Tables", restrictions)
+        Return tableSchema.Rows.Count > 0
+      End Using
     Else
       Throw New ArgumentOutOfRangeException("Unknown database type")
     End If
