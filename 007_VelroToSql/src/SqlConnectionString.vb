@@ -84,7 +84,7 @@ Public Class SqlConnectionString
             Dim s As String = GetParameter("Trusted_Connection")
             If s Is Nothing Then s = GetParameter("Integrated Security")
             If s Is Nothing Then Return False
-            Dim ss As String = s.ToLower(CultureInfo.InvariantCulture)
+            Dim ss As String = s.Trim.ToLower(CultureInfo.InvariantCulture)
             ' Compared case-insensitively, so "SSPI" or "True" count; any other value,
             ' including "false" or "no", gives False.
             If ss = "sspi" OrElse ss = "yes" OrElse ss = "true" Then Return True
@@ -106,7 +106,7 @@ Public Class SqlConnectionString
         parameterName = parameterName.ToLower(CultureInfo.InvariantCulture)
 
         For Each parameter In parameters
-            items = parameter.Split("="c)
+            items = parameter.Split(New Char() {"="c}, 2)
             ' Names match ignoring case and surrounding spaces, the first matching entry wins,
             ' and its value comes back untrimmed, e.g. "Server = db1" yields " db1".
             If items(0).Trim.ToLower(CultureInfo.InvariantCulture) = parameterName Then Return items(1)
