@@ -63,17 +63,7 @@ Public Class SqlDataProvider
 
         If cmd Is Nothing Then Throw New ArgumentNullException("cmd")
 
-        ' Initialise execution timer & flag
-        Dim startTime As Date = Now
-
-        Dim dt As DataTable = Nothing
-        Try
-            dt = Me.GetDataTable(cmd)
-        Catch ex As Exception
-            LogError(cmd, ex)
-        Finally
-            LogExecutionTime(cmd, Now - startTime)
-        End Try
+        Dim dt As DataTable = Me.GetDataTable(cmd)
 
         ' dt is set here because LogError always rethrows, so a failed query never reaches
         ' this check. Zero rows gives Nothing, and more than one throws rather than picking
@@ -219,13 +209,12 @@ Public Class SqlDataProvider
             cmd.Connection = conn
             SetTimeout(cmd)
 
-            Dim timeToConnect As TimeSpan = Now - startTime
             Try
                 result = cmd.ExecuteScalar()
             Catch ex As Exception
                 LogError(cmd, ex)
             Finally
-                LogExecutionTime(cmd, timeToConnect)
+                LogExecutionTime(cmd, Now - startTime)
             End Try
             Return result
         End Using
@@ -237,10 +226,9 @@ Public Class SqlDataProvider
     ''' </summary>
     Public Shared Function FormatNullString(ByVal field As Object, ByVal format As String) As String
         If IsDBNull(field) Then Return ""
-        ' The value is converted to a string before formatting, so numeric or date format
-        ' specifiers such as {0:N2} have no effect. Only the placeholder position and
-        ' alignment apply.
-        Return String.Format(format, CStr(field))
+        ' The value keeps its type when formatted, so numeric or date format specifiers such
+        ' as {0:N2} apply along with the placeholder position and alignment.
+        Return String.Format(format, field)
     End Function
 
 
@@ -257,13 +245,13 @@ Public Class SqlDataProvider
     End Function
 
     Public Shared Function ShortenNullWebString(ByVal field As Object, ByVal maxLength As Integer) As String
-        Dim s As String = GetNullWebString(field, "<BR>")
-        ' Length is measured after HTML encoding, so entities and "<BR>" count toward
-        ' maxLength, e.g. "abcdefgh" with maxLength 5 gives "abcde…". A maxLength of 0 returns
+        Dim s As String = GetNullString(field)
+        ' Length is measured before HTML encoding, so the text is cut before any entity or
+        ' "<BR>" is added, e.g. "abcdefgh" with maxLength 5 gives "abcde…". A maxLength of 0 returns
         ' an empty string with no ellipsis.
         If maxLength = 0 Then Return ""
-        If s.Length > maxLength Then Return s.Substring(0, maxLength) & strEllipsis
-        Return s
+        If s.Length > maxLength Then Return GetNullWebString(s.Substring(0, maxLength), "<BR>") & strEllipsis
+        Return GetNullWebString(field, "<BR>")
     End Function
 
     Public Shared Function GetNullWebString(ByVal field As Object, ByVal lineBreak As String) As String
@@ -300,9 +288,9 @@ Public Class SqlDataProvider
             ' The type is passed with its own single quotes because sp_tables takes a quoted,
             ' comma-separated list of types.
             SqlCommand.Parameters.Add(New SqlParameter("@TABLE_TYPE", "'TABLE'"))
-            ' This goes through GetDataRow, so a name found in more than one schema throws
-            ' InvalidConstraintException instead of returning True.
-            Return Not (Me.GetDataRow(SqlCommand) Is Nothing)
+            ' This counts every row returned, so a name found in more than one schema also
+            ' returns True.
+            Return Me.GetDataTable(SqlCommand).Rows.Count > 0
         End Using
     End Function
 
