@@ -63,14 +63,15 @@ Public NotInheritable Class SqlTableSync
                 _sqlTransaction.Commit()
 
             Catch e As SqlTableSyncException
-                ' Only SqlTableSyncException is caught and rolled back here; any other
-                ' exception propagates from this method without Commit.
+                ' Only SqlTableSyncException is caught, rolled back and rethrown here; any
+                ' other exception propagates from this method without Commit.
                 OutputProgress(e.ToString())
                 Try
                     _sqlTransaction.Rollback()
                 Catch se As SqlException
                     OutputProgress(se.ToString())
                 End Try
+                Throw
             End Try
 
             ' Cleared so that Dispose only touches a transaction left behind by an escaping
@@ -257,7 +258,7 @@ Public NotInheritable Class SqlTableSync
             sql.Append("[int]")
 
         ElseIf column.DataType Is GetType(String) Then
-            If column.MaxLength > 8000 Then
+            If column.MaxLength > 4000 OrElse column.MaxLength < 0 Then
                 sql.Append("[ntext]")
             Else
                 sql.AppendFormat("[nvarchar]({0})", column.MaxLength)
@@ -299,9 +300,15 @@ Public NotInheritable Class SqlTableSync
 
         ' write out the default value
         If Not IsDBNull(column.DefaultValue) Then
-            ' A default of 0 gives " DEFAULT ((0))"; the value's own text is placed between
-            ' the parentheses.
-            sql.AppendFormat(" DEFAULT (({0}))", column.DefaultValue)
+            ' A default of 0 gives " DEFAULT ((0))"; strings are quoted and booleans written
+            ' as 1 or 0, other values place their own text between the parentheses.
+            If TypeOf column.DefaultValue Is String Then
+                sql.AppendFormat(" DEFAULT ('{0}')", CStr(column.DefaultValue).Replace("'", "''"))
+            ElseIf TypeOf column.DefaultValue Is Boolean Then
+                sql.AppendFormat(" DEFAULT (({0}))", IIf(CBool(column.DefaultValue), 1, 0))
+            Else
+                sql.AppendFormat(" DEFAULT (({0}))", column.DefaultValue)
+            End If
         End If
 
         ' set the nullability of the column
@@ -411,8 +418,14 @@ Public NotInheritable Class SqlTableSync
             sqlAdapter.Fill(sqlTable)
 
             ' sp_fkeys returns one row per column pair for keys from this table to the related
-            ' one; e.g. a two-column key is treated as present when exactly 2 rows come back.
-            Return sqlTable.Rows.Count = constraint.RelatedColumns.Length
+            ' one; the key is treated as present when a row carries the constraint name.
+            Dim fkRow As DataRow
+            For Each fkRow In sqlTable.Rows
+                If CStr(fkRow("FK_NAME")) = constraint.ConstraintName Then
+                    Return True
+                End If
+            Next
+            Return False
         Finally
             sqlCommand.Dispose()
         End Try
@@ -458,8 +471,7 @@ Public NotInheritable Class SqlTableSync
     ''' Ensures that the connection and transaction are closed
     ''' </summary>
     Public Sub Dispose() Implements System.IDisposable.Dispose
-        ' The transaction is only non-null here if CheckTables was left by an exception it did
-        ' not catch.
+        ' The transaction is only non-null here if CheckTables was left by an exception.
         If _sqlTransaction IsNot Nothing Then
             _sqlTransaction.Dispose()
         End If
