@@ -81,6 +81,8 @@ Public Class CallProviderClientVx
             End If
 
         Catch e As Exception
+            ' Logged, not rethrown: OnConnected runs this on a pool thread.
+            Log.General.WriteError("InitLocalDevices - {0}", e.ToString)
         End Try
     End Sub
 
