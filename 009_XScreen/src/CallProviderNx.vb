@@ -60,8 +60,13 @@ Public Class CallProviderNx
             If Not SelectTalentOrProducerMode(Core.My.Resources.Resources.NxIcon) Then Throw New OperationCanceledException
 
         Catch nxComException As COMException
+            If _Nx IsNot Nothing Then _Nx.Dispose()
             _Nx = Nothing
             Throw New CallProviderException(String.Format(My.Resources.XScreenCallProvConnFailMessage, "NX", address))
+        Catch
+            If _Nx IsNot Nothing Then _Nx.Dispose()
+            _Nx = Nothing
+            Throw
         End Try
 
     End Sub
