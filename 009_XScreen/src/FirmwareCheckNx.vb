@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports VelroTo.Common
 
 Public Class FirmwareCheckNx
@@ -36,12 +37,11 @@ Public Class FirmwareCheckNx
                     ' splits into "V1", "7" and "3".
                     Dim verNo() As String = line.Substring(5, line.Length - 5).Split(",".ToCharArray)(0).Split(".".ToCharArray)
                     ' Only major and minor are kept, and the "V" is stripped: "V1" and "7" become
-                    ' 1.7. A missing minor part throws and is logged below.
-                    Dim version As Decimal = Decimal.Parse(String.Format("{0}.{1}",
-                                                                      verNo(0).Replace("V", String.Empty),
-                                                                      verNo(1)))
+                    ' major 1 and minor 7. A missing minor part throws and is logged below.
+                    Dim major As Integer = Integer.Parse(verNo(0).Replace("V", String.Empty), CultureInfo.InvariantCulture)
+                    Dim minor As Integer = Integer.Parse(verNo(1), CultureInfo.InvariantCulture)
                     ' The minimum accepted version is 1.6, so 1.7 passes and 1.5 fails.
-                    Return version >= 1.6
+                    Return major > 1 OrElse (major = 1 AndAlso minor >= 6)
                 End If
             Next
         Catch ex As Exception
