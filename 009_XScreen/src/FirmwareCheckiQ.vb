@@ -26,8 +26,9 @@ Public Class FirmwareCheckiQ
                 If v.StartsWith(FirmwareWaitFor) Then
                     ' The five skipped characters are the prefix and the two after it.
                     Dim parts = v.Substring(5, v.Length - 5).Split(","c)(0).Split("."c)
-                    Dim d = Decimal.Parse(String.Format("{0}.{1}", parts(0).Replace("V", String.Empty), parts(1)), System.Globalization.CultureInfo.InvariantCulture)
-                    Return Convert.ToDouble(d) >= 1.6
+                    Dim major = Integer.Parse(parts(0).Replace("V", String.Empty), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim minor = Integer.Parse(parts(1), System.Globalization.CultureInfo.InvariantCulture)
+                    Return major > 1 OrElse (major = 1 AndAlso minor >= 6)
                 End If
             Next
         Catch ex As Exception
