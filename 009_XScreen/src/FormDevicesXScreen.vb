@@ -77,10 +77,13 @@ Public Class FormDevicesXScreen
                     ' An empty or malformed address from the ini file throws here and leaves both
                     ' tables empty.
                     Dim telnet As New TelnetClient(IPAddress.Parse(_CallProviderIp), 93, 3000)
-                    telnet.Connect()
-                    telnet.SendAndWait("SRC", "END", vbCrLf)
-                    telnet.SendAndWait("DST", "END", vbCrLf)
-                    telnet.Disconnect()
+                    Try
+                        telnet.Connect()
+                        telnet.SendAndWait("SRC", "END", vbCrLf)
+                        telnet.SendAndWait("DST", "END", vbCrLf)
+                    Finally
+                        telnet.Disconnect()
+                    End Try
                     Log.General.WriteVerbose(telnet.SessionLog)
                     ' Splitting on CR and LF separately leaves empty strings between them, and
                     ' these match neither prefix.
@@ -123,6 +126,7 @@ Public Class FormDevicesXScreen
                     End If
 
                 Catch ex As Exception
+                    Log.General.WriteError("Retrieving LWCP hybrids - {0}", ex.ToString)
                 End Try
 
             Case Else
