@@ -80,8 +80,9 @@ Public Class VirtualDeviceBuddyHandsetNx
 
         Dim failCount As Integer = 0
 
-        ' Up to five attempts, one second apart. After the fifth failure the loop ends without
-        ' throwing and _Nx is left Nothing.
+        ' Up to five attempts, one second apart. After the fifth failure _Nx is Nothing and
+        ' InvalidOperationException goes to the caller, which goes on without the handset as when
+        ' none is available.
         While failCount < 5
             Try
                 _Nx = New Nx(ip, nxUser, nxPass)
@@ -110,6 +111,7 @@ Public Class VirtualDeviceBuddyHandsetNx
             Catch ex As Exception
                 Log.General.WriteError("Unable to connect to the NX at {0} - {1}", nxIp, ex.Message)
                 ' Cleared so the next pass starts with a new connection.
+                If _Nx IsNot Nothing Then _Nx.Dispose()
                 _Nx = Nothing
                 failCount += 1
                 Threading.Thread.Sleep(1000)
@@ -119,6 +121,8 @@ Public Class VirtualDeviceBuddyHandsetNx
                 Handset = True
             End Try
         End While
+
+        If _Nx Is Nothing Then Throw New InvalidOperationException(String.Format("Unable to connect to the NX at {0}", nxIp))
 
     End Sub
 
