@@ -69,6 +69,8 @@ Public Class VirtualDeviceBuddyHandsetVx
                  ByVal deviceType As VirtualDevice.DeviceTypes)
 
     MyBase.New(activeColour, ownerGuid, ownerIndex, displayPrefix, 1, deviceType)
+    _Owner = owner
+    _CallProvider = callProvider
 
   End Sub
 
@@ -181,6 +183,9 @@ Public Class VirtualDeviceBuddyHandsetVx
   ' IDisposable
   Protected Overridable Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposedValue Then
+      If disposing AndAlso _Attached IsNot Nothing Then
+        _Attached.Close()
+      End If
     End If
     Me.disposedValue = True
   End Sub
