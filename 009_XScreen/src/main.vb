@@ -7,9 +7,9 @@ Module main
 
     <STAThread()>
     Public Sub Main()
-        ' The Global prefix makes the mutex span all user sessions. Requesting initial ownership
-        ' means a first instance already holds it when WaitOne runs.
-        Dim appMutex As New Mutex(True, "Global\XScreen")
+        ' The Global prefix makes the mutex span all user sessions. No initial ownership is
+        ' requested, so WaitOne is the single acquisition that ReleaseMutex undoes.
+        Dim appMutex As New Mutex(False, "Global\XScreen")
         Try
             ' Another instance holds the mutex; this one waits up to three seconds, then brings
             ' that instance forward and quits.
