@@ -53,6 +53,7 @@ Public Class vSetClientVX
                 Case VelroTo.VX.VxStudioLineStateChangedEventArgs.VxLineState.Complete
                     SeizedLineNumber = -1
             End Select
+            RaiseEvent OnLineStateChanged(Me, e)
         End If
     End Sub
 
