@@ -151,9 +151,11 @@ Public Class vSetVXConnection
         'select studio = 127
 
         Dim index As Integer = command.IndexOf("=")
-        ' Takes everything after the first "=", e.g. "select studio = 127" gives " 127", which
-        ' trims to 127. Non-numeric text makes Convert.ToInt32 throw.
+        ' Takes everything after the first "=" less any "$trxi=" marker, e.g. "select studio = 127"
+        ' gives " 127", which trims to 127. Non-numeric text makes Convert.ToInt32 throw.
         Dim studio As String = command.Substring(index + 1, (command.Length - index) - 1)
+        Dim transactionID As String = GetTransactionIDFromCommand(studio)
+        If Not String.IsNullOrEmpty(transactionID) Then studio = studio.Replace(transactionID, "")
 
         Dim studioID As Integer = Convert.ToInt32(studio.Trim())
         Return studioID
