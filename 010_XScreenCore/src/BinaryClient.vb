@@ -265,6 +265,7 @@ Public Class BinaryClient
                                 Select Case socketEx.SocketErrorCode
                                     Case SocketError.WouldBlock
                                         ' It's a case of the port being busy to fluctuations in the network - try again
+                                        If Iteration = 10 Then Throw
                                     Case Else
                                         Throw
                                 End Select
