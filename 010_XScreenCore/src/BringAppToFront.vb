@@ -16,7 +16,7 @@ Public Class BringAppToFront
 
 			' Get the other instance of the application that is running.
 			For Each p As Process In Process.GetProcessesByName(ourselves.ProcessName.Replace(".vshost", ""))
-				If p IsNot ourselves Then
+				If p.Id <> ourselves.Id Then
 					Return BringWindowToTop(p.MainWindowHandle)
 				End If
 			Next p
