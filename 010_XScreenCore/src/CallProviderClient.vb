@@ -428,6 +428,9 @@ Public MustInherit Class CallProviderClient
 
     Public Overrides Sub DropCall(ByVal phoneCallSession As Guid)
         Dim line As VirtualLine = FindLine(phoneCallSession)
+        If line Is Nothing Then
+            Exit Sub
+        End If
         Dim device As VirtualDevice = FindDevice(line.PhonecallSession)
 
         If device IsNot Nothing Then
@@ -475,6 +478,10 @@ Public MustInherit Class CallProviderClient
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            _KeepAlive.Stop()
+            _KeepAlive.Dispose()
+        End If
         MyBase.Dispose(disposing)
     End Sub
 
@@ -929,7 +936,7 @@ Public MustInherit Class CallProviderClient
 
     Public Overrides Sub DropCallAsync(ByVal phonecallSessionGuid As Guid)
         Dim line As VirtualLine = FindLine(phonecallSessionGuid)
-        Dim device As VirtualDevice = FindDevice(line.PhonecallSession)
+        Dim device As VirtualDevice = If(line IsNot Nothing, FindDevice(line.PhonecallSession), Nothing)
 
         If device IsNot Nothing AndAlso device.LocalCommands Then
             device.LocalDrop()
@@ -941,7 +948,7 @@ Public MustInherit Class CallProviderClient
     Public Overrides Sub SendDTMF(ByVal key As Char, ByVal line As Integer, ByVal device As VirtualDevice)
         If device IsNot Nothing AndAlso device.LocalCommands Then
             device.LocalSendDTMF(key, line)
-        Else
+        ElseIf device IsNot Nothing Then
             SendAsyncCommand(New CtoSDeviceCommand(device.GUID, CtoSDeviceCommand.MethodType.SendDTMF, New DTMFEventArgs(line, device.GUID, key)))
         End If
     End Sub
