@@ -140,8 +140,10 @@ Public Class CallProviderClientProxy
             _Client.close()
             _Server = Nothing
 
+            Me.disposedValue = True
+            _SignalMessageWaiting.Set()
+
         End If
-        Me.disposedValue = True
     End Sub
 
 #Region " IDisposable Support "
@@ -159,7 +161,7 @@ Public Class CallProviderClientProxy
         Dim signaled As Boolean
 
         Try
-            While True
+            While Not Me.disposedValue
                 Try
                     While True
                         Dim cmd As CtoSBaseCommand = Nothing
@@ -206,6 +208,8 @@ SignalWaiting:
             End While
         Catch e As Exception
 
+        Finally
+            _SignalMessageWaiting.Close()
         End Try
     End Sub
 
@@ -304,8 +308,33 @@ SignalWaiting:
             Throw New ApplicationException("Client is null")
         End If
 
-        ThreadPool.QueueUserWorkItem(AddressOf SendCommand, command)
+        SyncLock _OutgoingCommandQueue
+            _OutgoingCommandQueue.Enqueue(command)
+            If _OutgoingCommandSending Then
+                Return
+            End If
+            _OutgoingCommandSending = True
+        End SyncLock
 
+        ThreadPool.QueueUserWorkItem(AddressOf SendOutgoingCommands)
+
+    End Sub
+
+    Private _OutgoingCommandQueue As New Queue(Of StoCBaseCommand)
+    Private _OutgoingCommandSending As Boolean
+
+    Private Sub SendOutgoingCommands(ByVal state As Object)
+        While True
+            Dim command As StoCBaseCommand
+            SyncLock _OutgoingCommandQueue
+                If _OutgoingCommandQueue.Count = 0 Then
+                    _OutgoingCommandSending = False
+                    Return
+                End If
+                command = _OutgoingCommandQueue.Dequeue()
+            End SyncLock
+            SendCommand(command)
+        End While
     End Sub
 
     Private Sub OnConnectionError()
