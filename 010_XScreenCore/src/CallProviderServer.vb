@@ -150,7 +150,9 @@ Public MustInherit Class CallProviderServer
             For Each psn As PhonecallSession In d.PhonecallSessions.Values
               Dim l As VirtualLine
               l = FindLine(psn.PhonecallSessionGuid)
-              client.OnDeviceSessionAdded(d, New SessionAddedEventArgs(l.GUID, psn.Established, psn.LocalAudioEndpoint, psn.PhonecallSessionGuid))
+              If l IsNot Nothing Then
+                client.OnDeviceSessionAdded(d, New SessionAddedEventArgs(l.GUID, psn.Established, psn.LocalAudioEndpoint, psn.PhonecallSessionGuid))
+              End If
             Next
           End If
         Next
@@ -262,14 +264,18 @@ Public MustInherit Class CallProviderServer
   End Sub
 
   ''' <summary>
-  ''' The new device number is the count plus one, taken under the lock. With 4 devices indexed,
-  ''' the new one becomes number 5. Adding it throws if that number is already in use.
+  ''' The new device number is the count plus one, or the next free number above it, taken under
+  ''' the lock. With 4 devices indexed, the new one becomes number 5 unless 5 is in use. A number
+  ''' already in use is skipped.
   ''' </summary>
   Public Overridable Sub AddBuddyVoipDevice(ByVal client As CallProviderClientProxy, ByVal device As VirtualDevice)
     _Devices.Add(device.GUID, device)
     Dim i As Integer
     SyncLock _DevicesByIndex
       i = _DevicesByIndex.Count + 1
+      Do While _DevicesByIndex.ContainsKey(i)
+        i += 1
+      Loop
       _DevicesByIndex.Add(i, device)
       device.DeviceNumber = i
     End SyncLock
@@ -512,6 +518,12 @@ Public MustInherit Class CallProviderServer
         For Each d As VirtualDevice In aryDevices
           If d.OwnerId = buddy.ClientGuid Then
             _Devices.Remove(d.GUID)
+            SyncLock _DevicesByIndex
+              Dim indexed As VirtualDevice = Nothing
+              If _DevicesByIndex.TryGetValue(d.DeviceNumber, indexed) AndAlso indexed Is d Then
+                _DevicesByIndex.Remove(d.DeviceNumber)
+              End If
+            End SyncLock
             OnDeviceRemoved(New DeviceEventArgs(d, Nothing, True))
           End If
         Next
@@ -519,6 +531,15 @@ Public MustInherit Class CallProviderServer
         ' Remove the use of this device for the specified buddy from this line
         For Each l As VirtualLine In _Lines.Values
           l.RemoveClientHandlers(buddy)
+        Next
+
+        For Each d As VirtualDevice In aryDevices
+          If d.OwnerId = Globals.ClientGuid Then
+            RemoveHandler d.SessionAdded, AddressOf buddy.OnDeviceSessionAdded
+            RemoveHandler d.SessionRemoved, AddressOf buddy.OnDeviceSessionRemoved
+            RemoveHandler d.FaderStateChanged, AddressOf buddy.OnDeviceFaderStateChanged
+            RemoveHandler d.CallRecordingAvailable, AddressOf buddy.CallRecordingAvailable
+          End If
         Next
 
         Try
