@@ -146,6 +146,7 @@ Public Class KiteCommandProvider
 	Protected Overridable Sub Dispose(ByVal disposing As Boolean)
 		If Not Me.disposedValue Then
 			If disposing Then
+				If _instance IsNot Nothing Then _instance.Dispose()
 				Me.Close()
 			End If
 		End If
