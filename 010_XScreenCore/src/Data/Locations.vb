@@ -32,7 +32,7 @@ Public NotInheritable Class Locations
 	''' Shared fields initialise in textual order. This line must stay below the three settings it
 	''' reads, or it would receive Nothing.
 	''' </summary>
-	Public Shared ReadOnly InternationalAreaCode As String = GetInternationalAreaCode(InternationalCode, LongDistanceCode, AreaCode)
+	Public Shared ReadOnly InternationalAreaCode As String = GetInternationalAreaCode(CountryCode, LongDistanceCode, AreaCode)
 
 	Private Sub New()
 	End Sub
@@ -391,6 +391,7 @@ Public NotInheritable Class Locations
 		Else
 			Dim command As KiteCommandProvider
 			Dim result As DataRow = Nothing
+			Try
 			If Globals.DataProvider = IApplicationType.DataProvider.OleDb Then
 				' Longest-prefix match over the first 11 down to 1 characters. Descending order
 				' puts a longer prefix before its own shorter prefix, so for "4420794" the row
@@ -422,6 +423,9 @@ Public NotInheritable Class Locations
 
 				result = CoreDataProvider.Instance.GetDataRow(command.Instance)
 			End If
+			Finally
+				If command IsNot Nothing Then command.Dispose()
+			End Try
 
 			If result Is Nothing Then
 				Return ""
