@@ -73,6 +73,13 @@ Public Class DialogAudioIO
     Private Sub DevicesLoaded(ByVal sender As Object, ByVal result As AsyncCompletedEventArgs)
         Me.Enabled = True
         LabelLoadingAudio.Visible = False
+        If result.Error IsNot Nothing Then
+            Log.General.WriteError("DialogAudioIo.Load - {0}", result.Error.ToString)
+            BBMessageBox.Show(My.Resources.AudioIOErrorListing, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            DialogResult = DialogResult.Cancel
+            Close()
+            Return
+        End If
         LoadDevices()
         ShowErrorLabels()
     End Sub
@@ -235,9 +242,9 @@ Public Class DialogAudioIO
 
     Private Sub DataGridViewIO_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles DataGridViewIO.CellMouseClick
         Try
-            If e.ColumnIndex >= 0 Then
-                ' Column -1 is the row header. The row and column acted on come from the first
-                ' selected cell, not from e.
+            If e.ColumnIndex >= 0 AndAlso e.RowIndex >= 0 Then
+                ' Column -1 is the row header and row -1 the column header. The row and column
+                ' acted on come from the first selected cell, not from e.
                 Dim row As DataGridViewRow = DataGridViewIO.Rows(DataGridViewIO.SelectedCells(0).RowIndex)
                 If DataGridViewIO.Columns(DataGridViewIO.SelectedCells(0).ColumnIndex).Name = "ColumnEdit" Then EditRow(row)
             End If
