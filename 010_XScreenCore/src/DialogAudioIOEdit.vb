@@ -90,6 +90,7 @@ Public Class DialogAudioIOEdit
             ' Each entry is written as quoted device, channel, mode, an empty field, quoted level,
             ' then a trailing comma.
             If _Moh Then
+                level = levelIn
                 ' Save MOH input parameters.
                 VelroTo.Common.Settings.IniFile.SaveIniSetting(Globals.SettingsInifile, "audio", "moh" & _DeviceNumber, String.Format("""{0}"",{1},{2},,""{3}"",", inItem.Device, inItem.Channel, inputMode, level))
             Else
