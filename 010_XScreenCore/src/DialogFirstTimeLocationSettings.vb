@@ -47,8 +47,8 @@ Public Class DialogFirstTimeLocationSettings
         ''' </summary>
         Public Function InternationalCode() As String
             Select Case CountryCode
-                Case "GB", "UK"   '001 is the international code for the UK, 
-                    Return "001"
+                Case "GB", "UK"   '00 is the international code for the UK, 
+                    Return "00"
                 Case "US"  '011 is the international code for the USA
                     Return "011"
                 Case "AU" ' 0011 is the international code for Australia
@@ -72,7 +72,7 @@ Public Class DialogFirstTimeLocationSettings
     End Sub
 
     ''' <summary>
-    ''' Blocks the calling thread, polling until SetDefaults sets _Done or 10 seconds have passed
+    ''' Blocks the calling thread, polling until SetDefaults sets _Done or timeoutMs milliseconds have passed
     ''' since start, then aborts the lookup thread. The DoUpdates call queued with BeginInvoke can
     ''' only run after this loop ends and the Shown handler returns.
     ''' </summary>
@@ -82,9 +82,9 @@ Public Class DialogFirstTimeLocationSettings
         _ThreadSetDefaults.Start()
         While True
             ' _Done becomes True only after a full successful lookup. If the lookup fails or
-            ' IsBuddy is set, the loop runs for the full 10 seconds.
+            ' IsBuddy is set, the loop runs for the full timeout.
             If _Done Then Exit While
-            If (Now - start).TotalSeconds >= 10 Then
+            If (Now - start).TotalMilliseconds >= timeoutMs Then
                 ' Any exception from aborting is swallowed, so the dialog still opens with empty
                 ' boxes.
                 Try
@@ -154,11 +154,11 @@ Public Class DialogFirstTimeLocationSettings
                 Dim d As Dictionary(Of String, String) = GetCountryCodes()
                 ' The table is keyed by country name, so the name is tried first and the
                 ' two-letter code only as a fallback.
-                If d.ContainsKey(_GeoDetails.CountryName) Then
+                If _GeoDetails.CountryName IsNot Nothing AndAlso d.ContainsKey(_GeoDetails.CountryName) Then
                     _GeoDetails.DialingCountryCode = d(_GeoDetails.CountryName)
                 End If
                 If _GeoDetails.DialingCountryCode Is Nothing Then
-                    If d.ContainsKey(_GeoDetails.CountryCode) Then
+                    If _GeoDetails.CountryCode IsNot Nothing AndAlso d.ContainsKey(_GeoDetails.CountryCode) Then
                         _GeoDetails.DialingCountryCode = d(_GeoDetails.CountryCode)
                     End If
                 End If
@@ -193,8 +193,8 @@ Public Class DialogFirstTimeLocationSettings
                 _GeoDetails.DialingAreaCode = row("AreaCode").ToString
                 ' Removes a leading country code from the stored area code. For example, with
                 ' DialingCountryCode "44", an AreaCode of "44161" becomes "161". If no dialing
-                ' code was found, this call throws into the catch below.
-                If _GeoDetails.DialingAreaCode.StartsWith(_GeoDetails.DialingCountryCode) Then
+                ' code was found, the area code is kept as it is.
+                If _GeoDetails.DialingCountryCode IsNot Nothing AndAlso _GeoDetails.DialingAreaCode.StartsWith(_GeoDetails.DialingCountryCode) Then
                     _GeoDetails.DialingAreaCode = _GeoDetails.DialingAreaCode.Substring(_GeoDetails.DialingCountryCode.Length)
                 End If
                 ' Set before BeginInvoke so the waiting loop exits and frees the UI thread to run
@@ -208,6 +208,8 @@ Public Class DialogFirstTimeLocationSettings
             End If
         Catch ex As Exception
             Log.General.WriteError("Error autopopulating first time location settings - {0}", ex.Message)
+        Finally
+            client.Dispose()
         End Try
     End Sub
 

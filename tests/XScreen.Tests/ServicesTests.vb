@@ -111,7 +111,7 @@ Public Class ServicesTests
             End Using
             Assert.Equal("44", VelroTo.Common.Settings.IniFile.GetIniSetting(ini, "regional", "CountryCode", ""))
             Assert.Equal("161", VelroTo.Common.Settings.IniFile.GetIniSetting(ini, "regional", "AreaCode", ""))
-            Assert.Equal("001", VelroTo.Common.Settings.IniFile.GetIniSetting(ini, "regional", "InternationalCode", ""))
+            Assert.Equal("00", VelroTo.Common.Settings.IniFile.GetIniSetting(ini, "regional", "InternationalCode", ""))
             Assert.Equal("9", VelroTo.Common.Settings.IniFile.GetIniSetting(ini, "xscreen", "outbounddialprefix", ""))
         Finally
             geo.Stop()
