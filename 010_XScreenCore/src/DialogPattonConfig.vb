@@ -85,10 +85,12 @@ Public Class DialogPattonConfig
                 LabelProgress.Text = String.Format(My.Resources.PattonPinging, ip)
                 Application.DoEvents()
 
-                Dim p As New Ping
-                ' Each address waits up to 100 ms for a reply. An unanswered address also pauses
-                ' 100 ms, so a full range of 1 to 254 that all time out takes about 51 seconds.
-                Dim r As PingReply = p.Send(ip, 100)
+                Dim r As PingReply
+                Using p As New Ping
+                    ' Each address waits up to 100 ms for a reply. An unanswered address also pauses
+                    ' 100 ms, so a full range of 1 to 254 that all time out takes about 51 seconds.
+                    r = p.Send(ip, 100)
+                End Using
 
                 Select Case r.Status
                     Case IPStatus.Success
@@ -167,39 +169,44 @@ Public Class DialogPattonConfig
         Application.DoEvents()
 
         telnetClient.Connect()
-        'wordt aangeboden
-        Select Case telnetClient.WaitFor("Lockout for ", "login: ")
-            Case 0
-                Dim lvi As ListViewItem = ListViewScan.Items.Add(ip.ToString)
-                lvi.ToolTipText = telnetClient.SessionLog
-                lvi.SubItems.Add(My.Resources.PattonLockedOut)
-                lvi.BackColor = Drawing.Color.Red
-                lvi.ForeColor = Drawing.Color.White
-                telnetClient.Disconnect()
-                Return Nothing
-            Case 1
-                telnetClient.SendMessage(TextBoxUsername.Text)
-                telnetClient.WaitAndSend("password: ", TextBoxPassword.Text)
-                Select Case telnetClient.WaitFor("Authentication failed!", prompt)
-                    Case 0
-                        Dim lvi As ListViewItem = ListViewScan.Items.Add(ip.ToString)
-                        lvi.ToolTipText = telnetClient.SessionLog
-                        lvi.SubItems.Add(My.Resources.PattonInvalidUserPassword)
-                        lvi.BackColor = Drawing.Color.Red
-                        lvi.ForeColor = Drawing.Color.White
-                        telnetClient.Disconnect()
-                        Return Nothing
-                    Case 1
-                        'in the CLI
-                        telnetClient.ClearSessionLog()
-                        Return telnetClient
-                    Case Else
-                        Throw New NotImplementedException
+        Try
+            'wordt aangeboden
+            Select Case telnetClient.WaitFor("Lockout for ", "login: ")
+                Case 0
+                    Dim lvi As ListViewItem = ListViewScan.Items.Add(ip.ToString)
+                    lvi.ToolTipText = telnetClient.SessionLog
+                    lvi.SubItems.Add(My.Resources.PattonLockedOut)
+                    lvi.BackColor = Drawing.Color.Red
+                    lvi.ForeColor = Drawing.Color.White
+                    telnetClient.Disconnect()
+                    Return Nothing
+                Case 1
+                    telnetClient.SendMessage(TextBoxUsername.Text)
+                    telnetClient.WaitAndSend("password: ", TextBoxPassword.Text)
+                    Select Case telnetClient.WaitFor("Authentication failed!", prompt)
+                        Case 0
+                            Dim lvi As ListViewItem = ListViewScan.Items.Add(ip.ToString)
+                            lvi.ToolTipText = telnetClient.SessionLog
+                            lvi.SubItems.Add(My.Resources.PattonInvalidUserPassword)
+                            lvi.BackColor = Drawing.Color.Red
+                            lvi.ForeColor = Drawing.Color.White
+                            telnetClient.Disconnect()
+                            Return Nothing
+                        Case 1
+                            'in the CLI
+                            telnetClient.ClearSessionLog()
+                            Return telnetClient
+                        Case Else
+                            Throw New NotImplementedException
 
-                End Select
-            Case Else
-                Throw New NotImplementedException
-        End Select
+                    End Select
+                Case Else
+                    Throw New NotImplementedException
+            End Select
+        Catch
+            telnetClient.Disconnect()
+            Throw
+        End Try
     End Function
 
     Private Sub ButtonStatus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonStatus.Click
@@ -225,12 +232,6 @@ Public Class DialogPattonConfig
 
 
             If Not Byte.TryParse(MaskedTextBoxStatus4.Text, d) Then
-                BBMessageBox.Show(My.Resources.PattonIPInvalid, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Exit Sub
-            End If
-
-            Dim max As Byte
-            If Not Byte.TryParse(MaskedTextBox5.Text, max) Then
                 BBMessageBox.Show(My.Resources.PattonIPInvalid, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -321,12 +322,6 @@ Public Class DialogPattonConfig
 
 
             If Not Byte.TryParse(MaskedTextBoxStatus4.Text, d) Then
-                BBMessageBox.Show(My.Resources.PattonIPInvalid, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Exit Sub
-            End If
-
-            Dim max As Byte
-            If Not Byte.TryParse(MaskedTextBox5.Text, max) Then
                 BBMessageBox.Show(My.Resources.PattonIPInvalid, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
