@@ -17,9 +17,9 @@ Public Class DialogSaveLayout
 
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        If ListBoxLayouts.SelectedIndex >= 0 Then
-            ' A selection exists only when the typed name matches a saved layout. Answering No
-            ' keeps the dialog open.
+        If ListBoxLayouts.FindStringExact(TextBoxLayoutname.Text) >= 0 Then
+            ' The typed name matches a saved layout, in any letter case. Answering No keeps the
+            ' dialog open.
             If BBMessageBox.Show(String.Format(My.Resources.LayoutReplace, TextBoxLayoutname.Text), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then Return
         End If
         Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -40,7 +40,13 @@ Public Class DialogSaveLayout
     End Sub
 
     Private Sub TextBoxLayoutname_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxLayoutname.TextChanged
-        ' Selecting the match marks the save as an overwrite, which OK then asks about.
+        ' Characters not allowed in Windows file names are also removed when pasted.
+        If TextBoxLayoutname.Text.IndexOfAny("\/:*?""<>|".ToCharArray()) >= 0 Then
+            TextBoxLayoutname.Text = String.Join("", TextBoxLayoutname.Text.Split("\/:*?""<>|".ToCharArray()))
+            TextBoxLayoutname.SelectionStart = TextBoxLayoutname.Text.Length
+            Return
+        End If
+        ' An exact match is selected in the list; OK asks about any match, in any letter case.
         If ListBoxLayouts.Items.Contains(TextBoxLayoutname.Text) Then
             ListBoxLayouts.Text = TextBoxLayoutname.Text
         Else
