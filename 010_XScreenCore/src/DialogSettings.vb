@@ -528,7 +528,7 @@ Public Class DialogSettings
       'data prefs
       SaveIniSetting(SettingsInifile, "data", "SoloGroup", _Data.TextBoxSoloGroup.Text)
       SaveIniSetting(SettingsInifile, "data", "purgeCallsDays", CStr(_Data.NumericUpDownPurgeCalls.Value))
-      SaveIniSetting(SettingsInifile, "data", "ShowTimeout", CStr(_Data.NumericUpShowTimeout.Value))
+      If _Data.NumericUpShowTimeout.Enabled Then SaveIniSetting(SettingsInifile, "data", "ShowTimeout", CStr(_Data.NumericUpShowTimeout.Value))
       SaveIniSetting(SettingsInifile, "data", "ShowHighlight", CStr(IIf(_Data.checkBoxHighlight.Checked, "1", "0")))
 
       SaveIniSetting(SettingsInifile, "smtp", "server", _Data.TextBoxSmtpServer.Text)
