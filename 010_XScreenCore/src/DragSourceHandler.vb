@@ -62,9 +62,9 @@ Partial Public Class DragSourceHandler
 					Dim de As DragDropEffects
 					' Start the drag drop loop.
 					If TypeOf _Component Is Control Then
-						CType(_Component, Control).DoDragDrop(_DragData, DragDropEffects.All)
+						de = CType(_Component, Control).DoDragDrop(_DragData, DragDropEffects.All)
 					ElseIf TypeOf _Component Is ToolStripItem Then
-						CType(_Component, ToolStripItem).DoDragDrop(_DragData, DragDropEffects.All)
+						de = CType(_Component, ToolStripItem).DoDragDrop(_DragData, DragDropEffects.All)
 					End If
 					' Check that the drag was completed.
 					If (de <> DragDropEffects.None) Then
@@ -92,7 +92,15 @@ Partial Public Class DragSourceHandler
 			e.UseDefaultCursors = False
 
 			' set cursor state
-			If ((e.Effect And DragDropEffects.Move) = DragDropEffects.Move) Then
+			If ((e.Effect And DragDropEffects.All) = DragDropEffects.All) Then
+				If (TypeOf _DragData Is PhonecallRecord) Then
+					Cursor.Current = Globals.dialCursor
+				ElseIf (TypeOf _DragData Is ListViewItemDirectory) Then
+					Cursor.Current = Globals.dialCursor
+				Else
+					Cursor.Current = Cursors.No
+				End If
+			ElseIf ((e.Effect And DragDropEffects.Move) = DragDropEffects.Move) Then
 				Cursor.Current = Globals.routeCursor
 			ElseIf ((e.Effect And DragDropEffects.Copy) = DragDropEffects.Copy) Then
 				Cursor.Current = Globals.routeCursor
@@ -107,14 +115,6 @@ Partial Public Class DragSourceHandler
 					Cursor.Current = Globals.lockCursor
 			Else
 					Cursor.Current = Globals.hangUpCursor
-				End If
-			ElseIf ((e.Effect And DragDropEffects.All) = DragDropEffects.All) Then
-				If (TypeOf _DragData Is PhonecallRecord) Then
-					Cursor.Current = Globals.dialCursor
-				ElseIf (TypeOf _DragData Is ListViewItemDirectory) Then
-					Cursor.Current = Globals.dialCursor
-				Else
-					Cursor.Current = Cursors.No
 				End If
 			ElseIf ((e.Effect And DragDropEffects.Link) = DragDropEffects.Link) Then
 				Cursor.Current = Globals.routeCursor
