@@ -29,6 +29,8 @@ Friend Class FormCallAge
         If CStr(e.KeyChar) = vbCr Then
             If TextBoxAge.Text.Trim = String.Empty Then
                 Me.Selection = 0
+                Me.Hide()
+                RaiseEvent SelectionMade(Me, EventArgs.Empty)
             Else
                 If IsNumeric(TextBoxAge.Text) Then
                     ' MaxLength 3 allows up to 999. Anything over 150 is stored as 255, so CByte
