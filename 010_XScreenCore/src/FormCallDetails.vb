@@ -42,6 +42,9 @@ Public Class FormCallDetails : Inherits DockContent
     Private WithEvents _DialogCallerHistory As New DialogCallerHistory
     Private focusControl As Control = Nothing
     Private buttonToolTip As New ToolTip
+    Private _ButtonNormalFont As New System.Drawing.Font("Arial", 9.75!)
+    Private _RatingBoldFont As New System.Drawing.Font("Arial", 16.0!, System.Drawing.FontStyle.Bold)
+    Private _AgeBoldFont As New System.Drawing.Font("Arial", 12.0!, System.Drawing.FontStyle.Bold)
 
     Public Sub New()
 
@@ -294,34 +297,34 @@ Public Class FormCallDetails : Inherits DockContent
     End Sub
 
     Private Sub TextBoxLocation_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxLocation.TextChanged
-        If _Updating Then Exit Sub
-        ' This is reached only for user typing, since RefreshCallDetails sets _Updating. It needs
-        ' a current call in _Phonecall. The new value is stored and then signalled to other
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
+        ' This is reached only for user typing, since RefreshCallDetails sets _Updating, and only
+        ' with a current call in _Phonecall. The new value is stored and then signalled to other
         ' clients.
         _Phonecall.Location = TextBoxLocation.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Location, _Phonecall.Location)
     End Sub
 
     Private Sub TextBoxName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxName.TextChanged
-        If _Updating Then Exit Sub
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
         _Phonecall.Name = TextBoxName.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Name, _Phonecall.Name)
     End Sub
 
     Private Sub TextBoxNumber_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxNumber.TextChanged
-        If _Updating Then Exit Sub
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
         _Phonecall.Number = TextBoxNumber.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Number, _Phonecall.Number)
     End Sub
 
     Private Sub TextBoxPoint_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxPoint.TextChanged
-        If _Updating Then Exit Sub
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
         _Phonecall.Point = TextBoxPoint.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Point, _Phonecall.Point)
     End Sub
 
     Private Sub CheckBoxScreened_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBoxScreened.CheckedChanged
-        If Not _Updating Then
+        If Not _Updating AndAlso _Phonecall IsNot Nothing Then
             _Phonecall.Screened = CheckBoxScreened.Checked
             _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Screened, _Phonecall.Screened)
         End If
@@ -339,9 +342,9 @@ Public Class FormCallDetails : Inherits DockContent
             If _PhonecallSesssion IsNot Nothing Then
                 Dim line As VirtualLine = _CallProvider.FindLine(_PhonecallSesssion.PhonecallSessionGuid)
                 Dim device As VirtualDevice = Nothing
-                ' TryGetValue leaves device as Nothing when there is no entry; the test below
+                ' With no line, or no entry for its device, device stays Nothing; the test below
                 ' covers that case.
-                _CallProvider.Devices.TryGetValue(line.ActiveDevice, device)
+                If line IsNot Nothing Then _CallProvider.Devices.TryGetValue(line.ActiveDevice, device)
                 CheckBoxScreened.Image = Nothing
                 If CheckBoxScreened.Checked _
                 OrElse device Is Nothing _
@@ -408,11 +411,13 @@ Public Class FormCallDetails : Inherits DockContent
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.Gender, _Phonecall.Gender)
     End Sub
     Private Sub ButtonCategory_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCategory.Click
+        If _Phonecall Is Nothing Then Exit Sub
         _FormCallCategory.Selection = _Phonecall.Category
         _FormCallCategory.Location = PointToScreen(New Point(ButtonCategory.Left, ButtonCategory.Bottom))
         _FormCallCategory.ShowCategorySelection()
     End Sub
     Private Sub ButtonRating_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRating.Click
+        If _Phonecall Is Nothing Then Exit Sub
         ' This is the reverse of the mapping in _FormCallRating_SelectionMade: None is shown in
         ' the popup as "-".
         _FormCallRating.Selection = IIf(_Phonecall.Rating = PhonecallRecord.RatingType.None, "-", _Phonecall.Rating.ToString).ToString
@@ -421,18 +426,21 @@ Public Class FormCallDetails : Inherits DockContent
     End Sub
 
     Private Sub ButtonAlertLevel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAlertLevel.Click
+        If _Phonecall Is Nothing Then Exit Sub
         _FormCallAlertLevel.Selection = _Phonecall.AlertLevel
         _FormCallAlertLevel.Location = PointToScreen(New Point(ButtonAlertLevel.Left, ButtonAlertLevel.Bottom))
         _FormCallAlertLevel.ShowAlertLevelSelection()
     End Sub
 
     Private Sub ButtonGender_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonGender.Click
+        If _Phonecall Is Nothing Then Exit Sub
         _FormCallGender.Selection = _Phonecall.Gender
         _FormCallGender.Location = PointToScreen(New Point(ButtonGender.Left, ButtonGender.Bottom))
         _FormCallGender.ShowGenderSelection()
     End Sub
 
     Private Sub ButtonAge_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAge.Click
+        If _Phonecall Is Nothing Then Exit Sub
         _FormAgeCategory.Selection = _Phonecall.AgeRating
         Dim themLocation As Point = PointToScreen(New Point(ButtonAge.Left, ButtonAge.Bottom))
         Log.General.WriteLine("_FormAgeCategory location will be {0}, {1}", themLocation.X, themLocation.Y)
@@ -461,10 +469,10 @@ Public Class FormCallDetails : Inherits DockContent
             ' No rating shows "..." in the normal font. A set rating shows its numeric value,
             ' large and bold.
             If _Phonecall.Rating = PhonecallRecord.RatingType.None OrElse _Phonecall.Rating = PhonecallRecord.RatingType.None Then
-                ButtonRating.Font = New System.Drawing.Font("Arial", 9.75!)
+                ButtonRating.Font = _ButtonNormalFont
                 ButtonRating.Text = "..."
             Else
-                ButtonRating.Font = New System.Drawing.Font("Arial", 16.0!, System.Drawing.FontStyle.Bold)
+                ButtonRating.Font = _RatingBoldFont
                 ButtonRating.Text = CType(_Phonecall.Rating, Byte).ToString
             End If
         Catch ex As Exception
@@ -492,7 +500,7 @@ Public Class FormCallDetails : Inherits DockContent
 
         Catch ex As Exception
             Log.General.WriteError("LoadAlertLevelImage - {0}", ex.ToString)
-            ButtonCategory.Image = My.Resources.category_none
+            ButtonAlertLevel.Image = My.Resources.category_none
         End Try
     End Sub
 
@@ -513,7 +521,7 @@ Public Class FormCallDetails : Inherits DockContent
             End If
         Catch ex As Exception
             Log.General.WriteError("LoadGenderImage - {0}", ex.ToString)
-            ButtonCategory.Image = My.Resources.category_none
+            ButtonGender.Image = My.Resources.category_none
         End Try
     End Sub
 
@@ -534,10 +542,10 @@ Public Class FormCallDetails : Inherits DockContent
         Try
             If _Phonecall.AgeRating = PhonecallRecord.AgeCategory.NotSpecified _
             OrElse _Phonecall.AgeRating = PhonecallRecord.AgeCategory.NotSpecified Then
-                ButtonAge.Font = New System.Drawing.Font("Arial", 9.75!)
+                ButtonAge.Font = _ButtonNormalFont
                 ButtonAge.Text = "..."
             Else
-                ButtonAge.Font = New System.Drawing.Font("Arial", 12.0!, System.Drawing.FontStyle.Bold)
+                ButtonAge.Font = _AgeBoldFont
                 ' An age value not listed here keeps the previous text, but in the bold font.
                 Select Case _Phonecall.AgeRating
                     Case PhonecallRecord.AgeCategory.LessThan18
@@ -597,13 +605,13 @@ Public Class FormCallDetails : Inherits DockContent
     End Function
 
     Private Sub TextBoxPostalAddress_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxPostalAddress.TextChanged
-        If _Updating Then Exit Sub
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
         _Phonecall.PostalAddress = TextBoxPostalAddress.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.PostalAddress, _Phonecall.PostalAddress)
     End Sub
 
     Private Sub TextBoxPrizeDetails_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxPrizeDetails.TextChanged
-        If _Updating Then Exit Sub
+        If _Updating OrElse _Phonecall Is Nothing Then Exit Sub
         _Phonecall.PrizeDetails = TextBoxPrizeDetails.Text
         _Phonecall.SignalPropertyChanged(CallLogEventArgs.PropertyType.PrizeDetails, _Phonecall.PrizeDetails)
     End Sub
@@ -621,9 +629,7 @@ Public Class FormCallDetails : Inherits DockContent
             ' button is enabled in the constructor.
             If Not String.IsNullOrEmpty(_SmtpServer) AndAlso Not String.IsNullOrEmpty(_PrizeWinnerEmail) Then
                 ' With only a host given, SmtpClient uses its default port.
-                Dim smtp As New System.Net.Mail.SmtpClient(_SmtpServer)
-
-                Using message As New System.Net.Mail.MailMessage(_EmailFrom, _PrizeWinnerEmail)
+                Using smtp As New System.Net.Mail.SmtpClient(_SmtpServer), message As New System.Net.Mail.MailMessage(_EmailFrom, _PrizeWinnerEmail)
                     message.Subject = String.Format(My.Resources.PrizeWinnerSubject, _Phonecall.Name)
 
                     ' A template file in the common application data folder overrides the built-in
@@ -652,10 +658,12 @@ Public Class FormCallDetails : Inherits DockContent
     End Sub
 
     Private Sub ButtonRating_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonRating.MouseHover
+        If _Phonecall Is Nothing Then Exit Sub
         buttonToolTip.SetToolTip(ButtonRating, _Phonecall.RatingText)
     End Sub
 
     Private Sub ButtonAlertLevel_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonAlertLevel.MouseHover
+        If _Phonecall Is Nothing Then Exit Sub
         buttonToolTip.SetToolTip(ButtonAlertLevel, _Phonecall.AlertLevelText)
     End Sub
 
