@@ -36,7 +36,7 @@ Partial Class FormCallGender
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 33.33333!))
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 33.33333!))
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 33.33333!))
-        Me.TableLayoutPanel1.Controls.Add(Me.ButtonFemale, 0, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.ButtonFemale, 1, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.ButtonMale, 0, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.ButtonClear, 2, 0)
         Me.TableLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Fill
