@@ -11,6 +11,7 @@ Public Class FormCallLog
     Friend Delegate Sub ShowEditIconDelegate(ByVal e As PhoneBOX.Audio.RecordingAvailableEventArgs)
     Private Delegate Sub AddCallLogEntryDelegate(ByVal logEntry As DataRow, ByVal checkExpired As Boolean, ByVal callRecs As Dictionary(Of String, CallRecordingRecord))
     Private Delegate Sub AddCallLogEntryOldDelegate(ByVal logEntry As DataRow, ByVal checkExpired As Boolean)
+    Private Delegate Sub CallLogEntryDelegate(ByVal sender As Object, ByVal e As CallLogEventArgs)
 
     Private WithEvents _CallProvider As CallProvider
     Private _LogEntries As New Dictionary(Of Guid, ListViewItemCallLog)
@@ -292,13 +293,23 @@ Public Class FormCallLog
 
 
             Dim logEntry As DataRow = Nothing
+            Dim firstEntry As DataRow = Nothing
             Dim oldcallguid As Guid
             Dim callRecordings As Dictionary(Of String, CallRecordingRecord) = New Dictionary(Of String, CallRecordingRecord)()
             Dim callRecordingString As String = String.Empty
             Dim cr As CallRecordingRecord
             ' A list item is created only for the first row of each run of rows with the same
-            ' CallGuid. oldcallguid starts as Guid.Empty, so the first row always creates one.
+            ' CallGuid, once the run has ended, with all of the run's recordings. oldcallguid
+            ' starts as Guid.Empty, so the first row always starts a run.
             For Each logEntry In calls.Rows
+                If oldcallguid <> logEntry("CallGuid") Then
+                    If firstEntry IsNot Nothing Then
+                        AddCallLogEntry(firstEntry, False, callRecordings)
+                    End If
+                    callRecordings = New Dictionary(Of String, CallRecordingRecord)()
+                    firstEntry = logEntry
+                End If
+
                 If Not DBNull.Value.Equals(logEntry("RecordingGuid")) Then
                     cr = New CallRecordingRecord(logEntry("CallGuid"), logEntry("RecordingGuid"), logEntry("RecordingTime"), logEntry("RecordingLength"), logEntry("BitRate"), logEntry("SampleRate"), logEntry("Channels"), False)
                     callRecordingString = String.Format("{0:HH:mm:ss} ({1:0}s) - {2}, {3}", CDate(logEntry("RecordingTime")), logEntry("RecordingLength").ToString(), IIf(String.IsNullOrEmpty(logEntry("Name").ToString()), logEntry("Number").ToString(), logEntry("Name").ToString()), logEntry("Location").ToString())
@@ -309,13 +320,11 @@ Public Class FormCallLog
                     End If
                 End If
 
-                If oldcallguid <> logEntry("CallGuid") Then
-                    AddCallLogEntry(logEntry, False, callRecordings)
-                    callRecordings = New Dictionary(Of String, CallRecordingRecord)()
-                End If
-
                 oldcallguid = logEntry("CallGuid")
             Next
+            If firstEntry IsNot Nothing Then
+                AddCallLogEntry(firstEntry, False, callRecordings)
+            End If
 
             Me.SelectLast()
             ' The purge timer is restarted only after a successful load; if the load fails, Clear
@@ -380,7 +389,7 @@ Public Class FormCallLog
                                 For Each crRow As DataRow In callRecordTable.Rows
                                     cr = New CallRecordingRecord(crRow("CallGuid"), crRow("RecordingGuid"), crRow("RecordingTime"), crRow("RecordingLength"), crRow("BitRate"), crRow("SampleRate"), crRow("Channels"), False)
                                     callRecordingString = String.Format("{0:HH:mm:ss} ({1:0}s) - {2}, {3}", CType(crRow("RecordingTime"), DateTime), crRow("RecordingLength").ToString(), IIf(String.IsNullOrEmpty(crRow("Name").ToString()), crRow("Number").ToString(), crRow("Name").ToString()), crRow("Location").ToString())
-                                    callRecordings.Add(callRecordingString, cr)
+                                    If Not callRecordings.ContainsKey(callRecordingString) Then callRecordings.Add(callRecordingString, cr)
                                 Next
                             End If
                             If Me.InvokeRequired Then
@@ -396,6 +405,10 @@ Public Class FormCallLog
                 Case CallLogEventArgs.Change.modified
                     'simple modification changes are received here - they have to be transmitted to the view
                     If e.SendingGuid <> Globals.ClientGuid Then
+                        If Me.InvokeRequired Then
+                            Me.Invoke(New CallLogEntryDelegate(AddressOf _CallProvider_CallLogEntry), New Object() {sender, e})
+                            Return
+                        End If
                         ' The indexer throws for a call that is not listed; the Catch below logs
                         ' it.
                         Dim v As ListViewItemCallLog = Me._LogEntries(e.DbCallGuid)
