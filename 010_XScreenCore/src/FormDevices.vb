@@ -109,27 +109,37 @@ Public MustInherit Class FormDevices
         Dim visualDevice As VisualDevice = Nothing
         If _Devices.TryGetValue(virtualDevice, visualDevice) Then
             FlowLayoutPanelDevices.Controls.Remove(visualDevice)
-            visualDevice.Dispose()
+            SetDeviceHandlers(visualDevice, False)
             _Devices.Remove(virtualDevice)
+            _DockableBar.Clear()
+            For Each remaining As VisualDevice In _Devices.Values
+                _DockableBar.AddDevice(remaining)
+            Next
             ' When the selected device is removed, the selection moves to the first remaining
-            ' device in dictionary order.
+            ' device in dictionary order, or is cleared when none remain.
             If SelectedDevice Is Nothing OrElse virtualDevice Is SelectedDevice.VirtualDevice Then
+                SelectedVirtualDevice = Nothing
                 For Each device As VirtualDevice In _Devices.Keys
                     SelectedVirtualDevice = device
                     Exit For
                 Next
             End If
+            visualDevice.Dispose()
         End If
     End Sub
 
     Public Sub RemoveDevices()
-        For Each visualDevice As VisualDevice In _Devices.Values
+        Dim removed As New List(Of VisualDevice)(_Devices.Values)
+        For Each visualDevice As VisualDevice In removed
             FlowLayoutPanelDevices.Controls.Remove(visualDevice)
             SetDeviceHandlers(visualDevice, False)
         Next
         _Devices.Clear()
         _DockableBar.Clear()
         SelectedVirtualDevice = Nothing
+        For Each visualDevice As VisualDevice In removed
+            visualDevice.Dispose()
+        Next
     End Sub
 
     Public ReadOnly Property SelectedDevice() As VisualDevice
@@ -140,6 +150,7 @@ Public MustInherit Class FormDevices
 
     Public Property SelectedVirtualDevice() As VirtualDevice
         Get
+            If _SelectedDevice Is Nothing Then Return Nothing
             Return _SelectedDevice.VirtualDevice
         End Get
         Set(ByVal value As VirtualDevice)
