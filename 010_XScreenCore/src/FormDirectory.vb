@@ -109,7 +109,8 @@ Public Class FormDirectory
     Public Sub Clear(ByVal selectDirectory As String)
         Try
             Me.ListViewDirectory.Items.Clear()
-            _DirectoryEntries.Clear()
+            ' A fill that is still running fills its own new dictionary, so it is left alone.
+            If _fillDirectoryWorker Is Nothing OrElse Not _fillDirectoryWorker.IsBusy Then _DirectoryEntries.Clear()
 
             Me.ComboBoxGroup.Items.Clear()
             ' "General" is always added first so that index 0 is a valid fallback.
@@ -175,10 +176,17 @@ Public Class FormDirectory
     Private _DirectoryEntries As New Dictionary(Of Guid, ListViewItemDirectory)
     Private _UniqueDirectoryNumbers As New List(Of String) ' Used with acceptDuplicate()
     Private _fillDirectoryWorker As BackgroundWorker
+    Private _refillPending As Boolean
     Private Sub ComboBoxGroup_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxGroup.SelectedIndexChanged
         Try
             Me.ListViewDirectory.SelectedIndices.Clear()
             Me.ListViewDirectory.Items.Clear()
+            ' A fill that is still running finishes first; the shown group is loaded after it.
+            If _fillDirectoryWorker IsNot Nothing AndAlso _fillDirectoryWorker.IsBusy Then
+                _refillPending = True
+                Exit Sub
+            End If
+            _UniqueDirectoryNumbers.Clear()
 
             _fillDirectoryWorker = New BackgroundWorker
             _fillDirectoryWorker.WorkerSupportsCancellation = True
@@ -203,15 +211,21 @@ Public Class FormDirectory
         Try
             ' The array holds exactly Count items. For 0 entries the upper bound is -1, which
             ' gives an empty array, and AddRange then adds nothing.
-            Dim entries(_DirectoryEntries.Count - 1) As ListViewItemDirectory
-            _DirectoryEntries.Values.CopyTo(entries, 0)
-            Me.ListViewDirectory.Items.AddRange(entries)
-            ' Setting ListViewItemSorter makes the list view sort again, so assigning the current
-            ' comparer to itself re-sorts the items just added by AddRange.
-            Me.ListViewDirectory.ListViewItemSorter = Me.ListViewDirectory.ListViewItemSorter
+            If Not _refillPending Then
+                Dim entries(_DirectoryEntries.Count - 1) As ListViewItemDirectory
+                _DirectoryEntries.Values.CopyTo(entries, 0)
+                Me.ListViewDirectory.Items.AddRange(entries)
+                ' Setting ListViewItemSorter makes the list view sort again, so assigning the current
+                ' comparer to itself re-sorts the items just added by AddRange.
+                Me.ListViewDirectory.ListViewItemSorter = Me.ListViewDirectory.ListViewItemSorter
+            End If
             Me.Enabled = True
             Me.labelPopulating.Visible = False
             _fillDirectoryWorker.Dispose()
+            If _refillPending Then
+                _refillPending = False
+                ComboBoxGroup_SelectedIndexChanged(Me.ComboBoxGroup, EventArgs.Empty)
+            End If
 
             Cursor.Current = Cursors.Default
         Catch ex As Exception
@@ -321,7 +335,7 @@ Public Class FormDirectory
     End Function
 
     Public Sub CreateEntry(ByVal name As String, ByVal location As String, ByVal number As String)
-        If Not Me.AcceptDuplicate(number) Then Exit Sub
+        If Not String.IsNullOrEmpty(number) AndAlso Not Me.AcceptDuplicate(number) Then Exit Sub
 
         Using FormAdd As New DialogDirectory(_CallProvider)
             ' The check is left to the dialog only when the starting number is blank; a number
@@ -423,6 +437,12 @@ Public Class FormDirectory
             dirType = DirectoryEntryEventArgs.DirectoryType.Database
         End If
         _DirectoryEntries.Remove(li.EntryGuid)
+        Dim num As String = li.Number.Replace(" ", String.Empty).Trim
+        Dim stillUsed As Boolean = False
+        For Each other As ListViewItemDirectory In _DirectoryEntries.Values
+            If other.Number.Replace(" ", String.Empty).Trim = num Then stillUsed = True
+        Next
+        If Not stillUsed Then _UniqueDirectoryNumbers.Remove(num)
         li.Remove()
         ' After the last item is removed, the list reloads and falls back to "General".
         If Me.ListViewDirectory.Items.Count = 0 Then
@@ -459,6 +479,7 @@ Public Class FormDirectory
                 e.Graphics.DrawImage(My.Resources.arrow_down_blue, e.Bounds.X, e.Bounds.Y + CInt((e.Bounds.Height - 10) / 2), 10, 10)
                 e.Graphics.DrawString(Me.ListViewDirectory.Columns(e.ColumnIndex).Text, Me.ListViewDirectory.Font, Brushes.Black, r, format)
             End If
+            format.Dispose()
         Else
             ' Headers of columns that are not sorted use the default drawing.
             e.DrawDefault = True
@@ -506,11 +527,9 @@ Public Class FormDirectory
                         ' Only database entries are applied one at a time here; the call provider
                         ' list reloads through the CallProviderDirectoryRefreshed handler below.
                         If e.Directory = DirectoryEntryEventArgs.DirectoryType.Database Then
-                            ' The delegate type picks the DataRow overload of AddDirectoryEntry,
-                            ' and Invoke runs it on the form's thread so the entry dictionary is
-                            ' only changed there.
-                            newEntry = Me.Invoke(New DirectoryEntryRowDelegate(AddressOf AddDirectoryEntry), Data.Directory.GetDirectoryRecord(e.EntryGuid))
-                            Me.ListViewDirectory.Items.Add(newEntry)
+                            ' Invoke runs AddRemoteEntry on the form's thread so the entry
+                            ' dictionary and the list view are only changed there.
+                            newEntry = Me.Invoke(New DirectoryEntryRowDelegate(AddressOf AddRemoteEntry), Data.Directory.GetDirectoryRecord(e.EntryGuid))
 
                         End If
                     Case DirectoryEntryEventArgs.Change.modified
@@ -532,6 +551,14 @@ Public Class FormDirectory
             Log.General.WriteError(ex.ToString)
         End Try
     End Sub
+
+    Private Function AddRemoteEntry(ByVal row As DataRow) As ListViewItemDirectory
+        ' Entries saved to a group other than the shown one are not listed.
+        If Not String.Equals(CType(row.Item("directoryGroup"), String), Me.ComboBoxGroup.Text, StringComparison.CurrentCultureIgnoreCase) Then Return Nothing
+        Dim newEntry As ListViewItemDirectory = AddDirectoryEntry(row)
+        If newEntry IsNot Nothing Then Me.ListViewDirectory.Items.Add(newEntry)
+        Return newEntry
+    End Function
 
     Private Function RefreshEntry(ByVal row As DataRow) As ListViewItemDirectory
         Try
