@@ -358,7 +358,7 @@ Partial Public MustInherit Class FormMain
 
         Try
 
-            If _startScreen IsNot Screen.FromControl(Me) Then
+            If Not _startScreen.Equals(Screen.FromControl(Me)) Then
                 Log.General.WriteLine("Attempting application to display on {0}", _startScreen.DeviceName)
                 Dim h As Int32
                 h = Me.Handle.ToInt32
@@ -380,12 +380,13 @@ Partial Public MustInherit Class FormMain
     End Sub
     Private Sub ConfirmConnectionSettings(ByVal msg As String)
         BBMessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-        Dim dlg As New DialogSettings
-        dlg.radioBtnXScreen.Checked = True
-        CType(dlg.SettingsControls(SettingsPageType.XScreen), SettingsXScreen).TextBoxCallProviderIP.Focus()
-        If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Globals.SignalRestart = True
-        End If
+        Using dlg As New DialogSettings
+            dlg.radioBtnXScreen.Checked = True
+            CType(dlg.SettingsControls(SettingsPageType.XScreen), SettingsXScreen).TextBoxCallProviderIP.Focus()
+            If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                Globals.SignalRestart = True
+            End If
+        End Using
         ApplicationExit()
     End Sub
 
