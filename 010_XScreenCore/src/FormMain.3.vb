@@ -31,9 +31,14 @@ Partial Public MustInherit Class FormMain
         If _Client IsNot Nothing Then
             If CallExistsOnLocalDevice() Then
                 ' The prompt appears only when a remoting client exists and a local device has a
-                ' call. Answering No cancels the close.
+                ' call. Answering No cancels the close at once, without the quit or reconnect
+                ' dialog.
                 e.Cancel = Not (BBMessageBox.Show(String.Format(My.Resources.CloseConfirm4, ProductName), _
                     ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes)
+                If e.Cancel Then
+                    _Closing = False
+                    Exit Sub
+                End If
             End If
         End If
 
@@ -83,7 +88,7 @@ Partial Public MustInherit Class FormMain
                             Me.BeginInvoke(New MethodInvoker(AddressOf RestartApplication))
                         Case DialogResult.OK
                             _DockableBar.Hide()
-                            ' OK hides the form and leaves e.Cancel as the earlier prompt set it.
+                            ' OK hides the form and lets the close go on.
                             Me.Hide()
                             Log.General.WriteLine("Hidden")
                         Case Else
@@ -604,7 +609,7 @@ Partial Public MustInherit Class FormMain
     End Sub
 
     Private Sub _PhonebookDock_DialSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CallLogDock.DialSelected
-        If _CallLogDock.SelectedEntry IsNot Nothing Then
+        If _CallLogDock.SelectedEntry IsNot Nothing AndAlso _DevicesDock.SelectedDevice IsNot Nothing Then
             _DevicesDock.SelectedDevice.VirtualDevice.Dial(_CallLogDock.SelectedEntry.Phonecall.Number, _
                 Globals.AudioControl.DefaultCodec)
         End If
@@ -644,6 +649,7 @@ Partial Public MustInherit Class FormMain
                 SaveIniSetting(Globals.SettingsInifile, "layout", "defaultLayout", layoutFileName)
             End If
         End If
+        dialogSaveLayout.Dispose()
 
     End Sub
 
