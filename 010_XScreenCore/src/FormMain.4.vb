@@ -361,7 +361,7 @@ Partial Public MustInherit Class FormMain
 
     Private Sub ShowSplash(ByVal cancelVisible As Boolean)
         ShowSplash()
-        Globals.SplashScreen.CancelVisible = True
+        Globals.SplashScreen.CancelVisible = cancelVisible
     End Sub
 
     Private Sub ShowSplash()
