@@ -187,7 +187,7 @@ Partial Public MustInherit Class FormMain
 		Dim retVal As String = ""
 		' A missing file gives an empty string.
 		If My.Computer.FileSystem.FileExists(fileName) Then
-			Using fs As New IO.FileStream(fileName, IO.FileMode.Open)
+			Using fs As New IO.FileStream(fileName, IO.FileMode.Open, IO.FileAccess.Read)
 				Dim br As New IO.BinaryReader(fs)
 				Dim Bytes() As Byte
 				Bytes = br.ReadBytes(CInt(fs.Length))
@@ -203,7 +203,9 @@ Partial Public MustInherit Class FormMain
 			' Only the first touched call is handled. The Exit For at the end of the body
 			' stops the loop after one pass.
 			For Each callGuid As Guid In e.TouchedCalls.Values
-				Dim record As DataRow = Data.Call.GetCallRecord(callGuid).Rows(0)
+				Dim callTable As DataTable = Data.Call.GetCallRecord(callGuid)
+				Dim record As DataRow = Nothing
+				If callTable.Rows.Count > 0 Then record = callTable.Rows(0)
 				If record Is Nothing Then
 					Exit For
 				End If
