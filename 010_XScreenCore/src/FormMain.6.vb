@@ -62,10 +62,11 @@ Partial Public MustInherit Class FormMain
 
 #Region "export"
     Private Sub ToolStripButtonExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonExport.Click
-        Dim dlg As New DialogExport
+        Using dlg As New DialogExport
 
-        ' Modal, so the main form is blocked until the export dialog closes.
-        dlg.ShowDialog()
+            ' Modal, so the main form is blocked until the export dialog closes.
+            dlg.ShowDialog()
+        End Using
 
     End Sub
 
