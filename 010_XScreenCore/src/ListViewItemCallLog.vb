@@ -146,20 +146,20 @@ Friend Class ListViewItemComparer
 
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
         ' This dispatches on the type name of x only, and y is assumed to be the same row
-        ' type. Call-log columns 1 and 4 compare StartTime and Number. Other call-log columns
+        ' type. Call-log columns 2 and 5 compare StartTime and Number. Other call-log columns
         ' and all directory columns fall through to the sub-item text below. Any other item
         ' type throws.
         Select Case TypeName(x)
             Case GetType(ListViewItemCallLog).Name
                 Select Case Me.column
-                    Case 1  'Time
+                    Case 2  'Time
                         If Me.order = SortOrder.Ascending Then
                             Return Date.Compare(CType(x, ListViewItemCallLog).Phonecall.StartTime, CType(y, ListViewItemCallLog).Phonecall.StartTime)
                         Else
                             Return Date.Compare(CType(y, ListViewItemCallLog).Phonecall.StartTime, CType(x, ListViewItemCallLog).Phonecall.StartTime)
                         End If
 
-                    Case 4  'Number
+                    Case 5  'Number
                         If Me.order = SortOrder.Ascending Then
                             Return String.Compare(CType(x, ListViewItemCallLog).Phonecall.Number, CType(y, ListViewItemCallLog).Phonecall.Number, True)
                         Else
