@@ -81,8 +81,8 @@ Partial Public MustInherit Class PhonecallSession
     ''' <summary>
     ''' For example, "sip:0123456789@host" becomes "0123456789". A pipe-separated
     ''' CLIWithheldExceptions entry marks the call withheld if found anywhere in the number, and
-    ''' every occurrence of it is removed. An empty entry, such as from a trailing "|", matches
-    ''' every number and makes String.Replace throw.
+    ''' every occurrence of it is removed. An empty entry, such as from a trailing "|", is
+    ''' ignored.
     ''' </summary>
     Public Sub SetCLI(ByVal cli As String)
         If String.IsNullOrEmpty(cli) Then
@@ -95,7 +95,7 @@ Partial Public MustInherit Class PhonecallSession
         withheldExceptions = VelroTo.Common.Settings.IniFile.GetIniSetting(SettingsInifile, "regional", "CLIWithheldExceptions", "")
 
         If Not String.IsNullOrEmpty(withheldExceptions) Then
-            For Each withheldPrefix As String In withheldExceptions.Split("|"c)
+            For Each withheldPrefix As String In withheldExceptions.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 If cli.IndexOf(withheldPrefix) > -1 Then
                     withheld = True
                 End If
@@ -148,10 +148,10 @@ Partial Public MustInherit Class PhonecallSession
                 dialPrefix = String.Empty
             End If
 
-            ' Replace removes every occurrence of the prefix, but Substring removes only the
-            ' leading one. With prefix "9" and length 4, "90123456" becomes "0123456". "91234"
+            ' Only the leading occurrence of the prefix is counted and removed. With prefix
+            ' "9" and length 4, "90123456" becomes "0123456". "91234"
             ' is kept, because "1234" is not longer than 4.
-            If Not String.IsNullOrEmpty(dialPrefix) AndAlso number.StartsWith(dialPrefix) AndAlso number.Replace(dialPrefix, String.Empty).Length > dialPrefixLength Then
+            If Not String.IsNullOrEmpty(dialPrefix) AndAlso number.StartsWith(dialPrefix) AndAlso number.Length - dialPrefix.Length > dialPrefixLength Then
                 Return number.Substring(dialPrefix.Length, number.Length - dialPrefix.Length)
             End If
         End If
