@@ -98,6 +98,7 @@ Partial Class SettingsGPIO
         'NumericUpDownElementChannel2
         '
         Me.NumericUpDownElementChannel2.Location = New System.Drawing.Point(149, 72)
+        Me.NumericUpDownElementChannel2.Maximum = New Decimal(New Integer() {32000, 0, 0, 0})
         Me.NumericUpDownElementChannel2.Name = "NumericUpDownElementChannel2"
         Me.NumericUpDownElementChannel2.Size = New System.Drawing.Size(100, 20)
         Me.NumericUpDownElementChannel2.TabIndex = 8

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Channel 1 ranges 0–32000; channel 2 keeps the default 0–100.
+''' Channels 1 and 2 range 0–32000.
 ''' </summary>
 Public Class SettingsGPIO
 
