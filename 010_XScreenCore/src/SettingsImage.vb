@@ -35,6 +35,7 @@ Public Class SettingsImage
         oPreviewImageDock.PreviewImage = TextBoxImageLocation.Text
         oPreviewImageDock.PreviewMode = True
         oPreviewImageDock.ShowDialog()
+        oPreviewImageDock.Dispose()
 
     End Sub
 
