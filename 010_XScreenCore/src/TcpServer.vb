@@ -34,9 +34,19 @@ Public Class TcpServer : Implements IDisposable
                 Log.General.WriteError("TcpServer.AcceptTcpClient - NewClient - {0}", ex.ToString)
             End Try
             ' Only one accept is pending at a time, and the next starts only after handlers
-            ' return. Any exception before this line ends accepting for good.
+            ' return. Any exception before this line, other than a socket error, ends
+            ' accepting for good.
             _Listener.BeginAcceptTcpClient(New AsyncCallback(AddressOf AcceptTcpClient), Nothing)
         Catch ex As ObjectDisposedException
+        Catch ex As SocketException
+            Log.General.WriteError("TcpServer.ConnectClient - {0}", ex.ToString)
+            Try
+                Dim listener As TcpListener = _Listener
+                If listener IsNot Nothing Then listener.BeginAcceptTcpClient(New AsyncCallback(AddressOf AcceptTcpClient), Nothing)
+            Catch ex2 As ObjectDisposedException
+            Catch ex2 As Exception
+                Log.General.WriteError("TcpServer.ConnectClient - {0}", ex2.ToString)
+            End Try
         Catch ex As Exception
             Log.General.WriteError("TcpServer.ConnectClient - {0}", ex.ToString)
         End Try
