@@ -53,10 +53,18 @@ Friend Class TcpServerRemoteInterface
 
 
 	Private Sub _CallProvider_DeviceAdded(ByVal sender As Object, ByVal e As DeviceEventArgs) Handles _CallProvider.DeviceAdded
-		SendToClients(ServerMessage.AddDevice, e.VirtualDevice.GUID, e.VirtualDevice.DeviceTitle, e.VirtualDevice.ActiveColourFaderClosed)
+		Dim index As Integer = 0
+		For Each device As VirtualDevice In _CallProvider.Devices.Values
+			If device Is e.VirtualDevice Then Exit For
+			index += 1
+		Next
+
+		SendToClients(ServerMessage.AddDevice, e.VirtualDevice.GUID.ToString(), index, e.VirtualDevice.DeviceTitle.ToString, e.VirtualDevice.ActiveColourFaderClosed.ToArgb)
+		HandleDevice(e.VirtualDevice, True)
 	End Sub
 
 	Private Sub _CallProvider_DeviceRemoved(ByVal sender As Object, ByVal e As DeviceEventArgs) Handles _CallProvider.DeviceRemoved
+		HandleDevice(e.VirtualDevice, False)
 		SendToClients(ServerMessage.RemoveDevice, e.VirtualDevice.GUID)
 	End Sub
 
@@ -328,6 +336,9 @@ Friend Class TcpServerRemoteInterface
 	Protected Overrides Sub CleanUp()
 		For Each line In _CallProvider.Lines.Values
 			HandleLine(line, False)
+		Next
+		For Each device As VirtualDevice In _CallProvider.Devices.Values
+			HandleDevice(device, False)
 		Next
 		_Server.Close()
 	End Sub
