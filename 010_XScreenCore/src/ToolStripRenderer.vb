@@ -9,6 +9,8 @@ Public Class ToolStripRenderer
     ''' separator line is not drawn.
     ''' </summary>
     Protected Overrides Sub OnRenderSeparator(ByVal e As ToolStripSeparatorRenderEventArgs)
-        e.Graphics.DrawImage(My.Resources.toolbar_separator, 0, 0)
+        Using separatorImage As System.Drawing.Image = My.Resources.toolbar_separator
+            e.Graphics.DrawImage(separatorImage, 0, 0)
+        End Using
     End Sub
 End Class
