@@ -956,7 +956,7 @@ Public Partial Class VisualDevice
                 Dim draggedCall As VisualDevice.CallOnDevice = e.Data.GetData(GetType(VisualDevice.CallOnDevice))
                 ' Dropping a call back onto the device it came from is refused.
                 If Not draggedCall.VirtualDevice Is Me._VirtualDevice Then
-                    If draggedCall.Phonecall.Established AndAlso Me._VirtualDevice.HasMaxSessions = False Then
+                    If draggedCall.Phonecall IsNot Nothing AndAlso draggedCall.Phonecall.Established AndAlso Me._VirtualDevice.HasMaxSessions = False Then
                         Return DragDropEffects.Move
                     Else
                         Return DragDropEffects.None
