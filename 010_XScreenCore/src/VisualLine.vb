@@ -304,6 +304,7 @@ Public Class VisualLine
                             End If
                         End If
                         LabelStatus.Text = ""
+                        LabelLocked.Visible = False
                     Case VirtualLine.LineState.ringing
                         If _VirtualLine.PhonecallSession.Received Then
                             Me.BackColor = RingingInColour
@@ -311,6 +312,7 @@ Public Class VisualLine
                             Me.BackColor = _RingingOutColour
                         End If
                         LabelStatus.Text = My.Resources.LineStatusRinging
+                        LabelLocked.Visible = False
                     Case VirtualLine.LineState.active, VirtualLine.LineState.active_locked
                         ' LineActive is raised on every refresh while the line is active or
                         ' locked, not only on entering that state. Refreshes also come from
@@ -354,11 +356,13 @@ Public Class VisualLine
                         If LabelLinenumber.Image Is Nothing Then
                             LabelLinenumber.Text = _VirtualLine.LineNumber.ToString
                         End If
+                        LabelLocked.Visible = False
                     Case Else
                         ' Unlisted states are shown in orange with the enum name as the status
                         ' text.
                         Me.BackColor = Color.Orange
                         LabelStatus.Text = _VirtualLineCachedState.ToString
+                        LabelLocked.Visible = False
                 End Select
 
                 UpdateTime()
@@ -380,7 +384,7 @@ Public Class VisualLine
     End Sub
 
     Sub UpdateTime()
-        If (_SessionStartTime.Year > 0) Then
+        If (_SessionStartTime <> DateTime.MinValue) Then
             Dim overall As TimeSpan = Now - _SessionStartTime
             Dim time As TimeSpan = Now - _SessionStateChangeTime
             ' The first figure is time in the current state and the second is time since the
