@@ -79,6 +79,7 @@ Public Class WaveEdit
                 dlg.ShowDialog()
             End If
             dlg.UseWaitCursor = False
+            dlg.Dispose()
         Finally
             If deleteAtEnd Then File.Delete(tempFn)
         End Try
@@ -94,12 +95,13 @@ Public Class WaveEdit
         Dim editParams As EditParams = DirectCast(state, EditParams)
         Try
             Cursor.Current = Cursors.WaitCursor
-            Dim editorApp As New Process
-            editorApp.StartInfo.FileName = ExternalEditor
-            editorApp.StartInfo.Arguments = String.Format(ExternalEditorArguments, editParams.FileName)
-            Log.General.WriteLine("External editing App:'{0}' Args:'{1}'", editorApp.StartInfo.FileName, editorApp.StartInfo.Arguments)
-            editorApp.Start()
-            editorApp.WaitForExit()
+            Using editorApp As New Process
+                editorApp.StartInfo.FileName = ExternalEditor
+                editorApp.StartInfo.Arguments = String.Format(ExternalEditorArguments, editParams.FileName)
+                Log.General.WriteLine("External editing App:'{0}' Args:'{1}'", editorApp.StartInfo.FileName, editorApp.StartInfo.Arguments)
+                editorApp.Start()
+                editorApp.WaitForExit()
+            End Using
         Catch ex As Exception
             BBMessageBox.Show(ex.Message, My.Resources.EditorFailedToOpenErrorTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Log.General.WriteError(ex.ToString())
