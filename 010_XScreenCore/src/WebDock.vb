@@ -30,7 +30,7 @@ Public Class WebDock
             ' The timer only exists when refresh is enabled. Errors here are swallowed so closing
             ' always goes on.
             If _RefreshEnabled Then
-                _TimerRefresh.Change(0, -1)
+                _TimerRefresh.Dispose()
                 _TimerRefresh = Nothing
             End If
         Catch ex As Exception
