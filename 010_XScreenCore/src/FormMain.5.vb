@@ -74,7 +74,7 @@ Partial Public MustInherit Class FormMain
 	End Sub
 
 	Private Sub _DirectoryDock_DialSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles _DirectoryDock.DialSelected
-		If _DirectoryDock.SelectedEntry IsNot Nothing Then
+		If _DirectoryDock.SelectedEntry IsNot Nothing AndAlso _DevicesDock.SelectedDevice IsNot Nothing Then
 			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_DirectoryDock.SelectedEntry.Number, Globals.AudioControl.DefaultCodec)
 		End If
 	End Sub
@@ -86,7 +86,7 @@ Partial Public MustInherit Class FormMain
 	End Sub
 
 	Private Sub _CallDetailsDock_Dial(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CallDetailsDock.Dial
-		If _CallDetailsDock.CurrentCall IsNot Nothing AndAlso Not String.IsNullOrEmpty(_CallDetailsDock.CurrentCall.Number) Then
+		If _CallDetailsDock.CurrentCall IsNot Nothing AndAlso Not String.IsNullOrEmpty(_CallDetailsDock.CurrentCall.Number) AndAlso _DevicesDock.SelectedDevice IsNot Nothing Then
 			_DevicesDock.SelectedDevice.VirtualDevice.Dial(_CallDetailsDock.CurrentCall.Number, Globals.AudioControl.DefaultCodec)
 		End If
 	End Sub
