@@ -570,7 +570,7 @@ Public Class FormCallDetails : Inherits DockContent
 
     Public Sub DragDropped(ByVal e As System.Windows.Forms.DragEventArgs) Implements IDragTarget.DragDropped
         ' The drop rules must match GetDragEffect. A line is accepted only with a controllable
-        ' session; a call on a device is always accepted.
+        ' session; a call on a device is accepted when it has a phonecall session.
         If e.Data.GetDataPresent(GetType(VisualLine)) Then
             Dim line As VisualLine = CType(e.Data.GetData(GetType(VisualLine)), VisualLine)
             If line.VirtualLine.HasControlableSession Then
@@ -580,7 +580,7 @@ Public Class FormCallDetails : Inherits DockContent
             End If
         ElseIf e.Data.GetDataPresent(GetType(VisualDevice.CallOnDevice)) Then
             Dim call1 As VisualDevice.CallOnDevice = CType(e.Data.GetData(GetType(VisualDevice.CallOnDevice)), VisualDevice.CallOnDevice)
-            SetCall(call1.Phonecall.Phonecall, call1.Phonecall, True, False, False)
+            If call1.Phonecall IsNot Nothing Then SetCall(call1.Phonecall.Phonecall, call1.Phonecall, True, False, False)
         End If
     End Sub
 
@@ -598,7 +598,7 @@ Public Class FormCallDetails : Inherits DockContent
             End If
         ElseIf e.Data.GetDataPresent(GetType(VisualDevice.CallOnDevice)) Then
             Dim call1 As VisualDevice.CallOnDevice = CType(e.Data.GetData(GetType(VisualDevice.CallOnDevice)), VisualDevice.CallOnDevice)
-            Return DragDropEffects.Move
+            Return If(call1.Phonecall Is Nothing, DragDropEffects.None, DragDropEffects.Move)
         Else
             Return DragDropEffects.None
         End If
