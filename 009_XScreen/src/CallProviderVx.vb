@@ -438,10 +438,13 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
         Dim deviceNumber As Integer
 
-        ' Numbers start at 1 and follow the current count, so index 0 stays with the master
-        ' device. The lock keeps two buddies from getting the same number.
+        ' Numbers start at 1 and follow the current count, skipping a number still in use, so
+        ' index 0 stays with the master device. The lock keeps two buddies from getting the same number.
         SyncLock _DevicesByIndex
             deviceNumber = _DevicesByIndex.Count + 1
+            Do While _DevicesByIndex.ContainsKey(deviceNumber)
+                deviceNumber += 1
+            Loop
             _Devices.Add(device.GUID, device)
             _DevicesByIndex.Add(deviceNumber, device)
             device.DeviceNumber = deviceNumber
