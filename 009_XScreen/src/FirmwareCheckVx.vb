@@ -36,7 +36,7 @@ Public Class FirmwareCheckVx
                 Dim verNo() As String = version.Split("."c)
                 ' Only major and minor are used, so "2", "3" and "4\"" give 2.3. The quoted third
                 ' part is discarded.
-                Dim ver As Decimal = Decimal.Parse(String.Format("{0}.{1}", verNo(0), verNo(1)))
+                Dim ver As Decimal = Decimal.Parse(String.Format("{0}.{1}", verNo(0), verNo(1)), Globalization.CultureInfo.InvariantCulture)
                 ' The minimum accepted version is 1.1.
                 Return ver >= 1.1
             End If
