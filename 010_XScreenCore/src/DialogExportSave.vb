@@ -16,6 +16,12 @@ Public Class DialogExportSave
     End Sub
 
     Private Sub txtTitle_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtTitle.TextChanged
+        ' Characters not allowed in Windows file names are also removed when pasted.
+        If txtTitle.Text.IndexOfAny("\/:*?""<>|".ToCharArray()) >= 0 Then
+            txtTitle.Text = String.Join("", txtTitle.Text.Split("\/:*?""<>|".ToCharArray()))
+            txtTitle.SelectionStart = txtTitle.Text.Length
+            Return
+        End If
         OK_Button.Enabled = txtTitle.Text.Trim.Length > 0
     End Sub
 
