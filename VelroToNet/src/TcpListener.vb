@@ -17,6 +17,12 @@ Public Class TcpListener
         Try
             client = listener.EndAcceptTcpClient(result)
             listener.BeginAcceptTcpClient(AddressOf Accepted, listener)
+        Catch ex As Sockets.SocketException
+            Try
+                listener.BeginAcceptTcpClient(AddressOf Accepted, listener)
+            Catch
+            End Try
+            Return
         Catch ex As Exception
             Return ' closed
         End Try
