@@ -314,6 +314,8 @@ Public Class DataTests
         Assert.Equal("", Data.Locations.GetInternationalLocation("99123", True))
         Assert.Equal("4144", Data.Locations.LookupLocationInformation("Switzerland", "CH", "", "zur")("AreaCode"))
         Assert.Equal("44161", Data.Locations.LookupLocationInformation("", "", "manchester", "")("AreaCode"))
+        ' A local number gets the country and area code, not the international prefix.
+        Assert.Equal(Data.Locations.GetInternationalAreaCode(Data.Locations.CountryCode, Data.Locations.LongDistanceCode, Data.Locations.AreaCode) & "7946000", Data.Locations.GetInternationalNumber("7946000"))
 
         ' A file of the same version is not imported again.
         File.WriteAllLines(bin, {"VERSION" & vbTab & "9.1.0" & vbTab, "41" & vbTab & "Schweiz" & vbTab})

@@ -103,6 +103,14 @@ Public Class NxTests
             End Sub)
     End Sub
 
+    ''' <summary>Firmware versions compare as numbers: 1.10 is new enough, 1.5 is not.</summary>
+    <Fact>
+    Public Sub FirmwareCheck_ComparesMajorAndMinorAsNumbers()
+        Dim check As New FirmwareCheckNx()
+        Assert.True(check.CheckFirmwareVersion("Nx12 V1.10.0, NX" & vbCrLf))
+        Assert.False(check.CheckFirmwareVersion("Nx12 V1.5.0, NX" & vbCrLf))
+    End Sub
+
     <Fact>
     Public Sub Call_RingsAndIsAnsweredHeldAndDropped()
         WithNx("Anna",

@@ -343,13 +343,14 @@ Public Class UiJobsTests
             End Sub)
     End Sub
 
-    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK, the XScreen page's numbers and the call group as the program had them.</summary>
+    ''' <summary>The settings dialog: values changed on several pages are in the ini after OK, the XScreen page's numbers, an Element channel 2 above 100 and the call group as the program had them.</summary>
     <Fact>
     Public Sub Settings_PagesSaveToTheIni()
         OnUi(
             Sub()
                 SetIni("xscreen", "dialprefixcharlength", "4")
                 SetIni("xscreen", "postlinebuttonpause", "300")
+                SetIni("element", "channel2", "101")
                 Using dialog As New DialogSettings(), answer As New OnDialog(
                         Sub(f)
                             If Not TypeOf f Is DialogSettings Then f.Close() : Return
@@ -371,10 +372,22 @@ Public Class UiJobsTests
                 End Using
                 For Each saved In {({"smtp", "server", "mail.studio.example.org"}), ({"Chat", "ChatCountdownAutoInterval", "7"}),
                                    ({"webviewer", "defaulturl", "http://127.0.0.1:8019/news.html"}), ({"imageviewer", "imagefile", "/tmp/studio.png"}),
-                                   ({"imageviewer", "displaytype", "2"}), ({"xscreen", "dialprefixcharlength", "4"}), ({"xscreen", "postlinebuttonpause", "300"}),
+                                   ({"imageviewer", "displaytype", "2"}), ({"xscreen", "dialprefixcharlength", "4"}), ({"xscreen", "postlinebuttonpause", "300"}), ({"element", "channel2", "101"}),
                                    ({"data", "SoloGroup", Data.CoreDataProvider.DataGroup})}   ' the group the program works in, with none set
                     Assert.Equal(saved(2), VelroTo.Common.Settings.IniFile.GetIniSetting(TestApplicationType.IniFile, saved(0), saved(1), ""))
                 Next
+            End Sub)
+    End Sub
+
+    ''' <summary>A withheld-number entry is taken out of the caller's number; the empty entry a trailing "|" leaves is ignored.</summary>
+    <Fact>
+    Public Sub CallerId_WithheldExceptionsWithATrailingPipe()
+        OnUi(
+            Sub()
+                SetIni("regional", "CLIWithheldExceptions", "0800|")
+                Dim session As New TestSession()
+                session.SetCLI("sip:08001234567@host")
+                Assert.Equal("1234567", session.GetCLI())
             End Sub)
     End Sub
 
