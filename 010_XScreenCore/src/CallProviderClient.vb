@@ -638,6 +638,7 @@ Public MustInherit Class CallProviderClient
             End While
         Catch ex As Exception
             'The thread usually dies here every time we end a call at 12:00 AM
+            Log.General.WriteError(ex.ToString)
         End Try
 
     End Sub
@@ -646,7 +647,7 @@ Public MustInherit Class CallProviderClient
         Try
             Dim data As Object
             Using stream As New MemoryStream(bytes)
-                Dim formatter As New BinaryFormatter()
+                Dim formatter As New BinaryFormatter() With {.Binder = New CommandSerializationBinder()}
                 data = formatter.Deserialize(stream, Nothing)
             End Using
 

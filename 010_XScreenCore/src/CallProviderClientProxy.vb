@@ -207,7 +207,7 @@ SignalWaiting:
                 Log.General.WriteLine("{0} - Signal received", ToString)
             End While
         Catch e As Exception
-
+            Log.General.WriteError(e.ToString())
         Finally
             _SignalMessageWaiting.Close()
         End Try
@@ -219,7 +219,7 @@ SignalWaiting:
             Dim received As Object
 
             Using mstream As New MemoryStream(bytes)
-                Dim bf As New BinaryFormatter
+                Dim bf As New BinaryFormatter With {.Binder = New CommandSerializationBinder()}
 
                 received = bf.Deserialize(mstream, Nothing)
             End Using
