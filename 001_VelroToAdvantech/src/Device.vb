@@ -63,18 +63,19 @@ Public Class Device
 
         VelroTo.Common.Log.General.WriteLine(String.Format("{0} - {1} {2}", ToString(), Devices.bytesToString(features.szDriverName), Devices.bytesToString(features.szDriverVer)))
 
-        ' VB "/" divides as floating point and the Integer assignment rounds to even, so 32
-        ' channels give 4 ports, 12 channels give 2 and 20 channels give 2.
-        TotalOutputChannels = features.usMaxDOChl / 8
+        ' A port holds 8 channels, and a part-filled port is counted, so 32 channels give 4
+        ' ports, 12 channels give 2 and 20 channels give 3.
+        TotalOutputChannels = (features.usMaxDOChl + 7) \ 8
         _inputs = New List(Of Boolean)
         For i As Integer = 1 To features.usMaxDIChl
             _inputs.Add(False)
         Next
 
 
-        TotalInputChannels = features.usMaxDIChl / 8
+        TotalInputChannels = (features.usMaxDIChl + 7) \ 8
         _outputs = New List(Of Boolean)
-        For i As Integer = 1 To features.usMaxDOChl
+        ' One entry for every line of every port, as SetOutputState writes whole ports.
+        For i As Integer = 1 To TotalOutputChannels * 8
             _outputs.Add(False)
         Next
 
@@ -123,8 +124,7 @@ Public Class Device
                               closed As Boolean)
 
         ' Example: index 13 gives port 1, and the byte is rebuilt from cached outputs 8 to 15. The
-        ' other seven lines on the port are written with their cached values. _outputs must hold
-        ' at least port*8+8 entries.
+        ' other seven lines on the port are written with their cached values.
         _outputs(index) = closed
 
         Dim channel As Integer
@@ -350,7 +350,9 @@ Public Class Device
                              ByVal closed As Boolean)
 
         ' Raises only on a change, on the calling thread (usually the watch thread). Handler
-        ' exceptions are logged and swallowed so the loop continues.
+        ' exceptions are logged and swallowed so the loop continues. Bits of the last port past
+        ' the channel count are no inputs.
+        If index >= _inputs.Count Then Return
         If _inputs(index) <> closed Then
             _inputs(index) = closed
             Common.Log.General.WriteLine("{0} - input {1} changed to {2}", ToString(), index, closed)

@@ -112,7 +112,7 @@ Namespace Global.VelroTo.Advantech
             If c Is Nothing Then Return ErrHandle
             If p.Size < Marshal.SizeOf(GetType(DEVFEATURES)) Then Return ErrBuffer
             Dim f As New DEVFEATURES With {.szDriverVer = New Byte(7) {}, .szDriverName = New Byte(15) {},
-                .usMaxDIChl = CUShort(c.Inputs.Length * 8), .usMaxDOChl = CUShort(c.Outputs.Length * 8)}
+                .usMaxDIChl = CUShort(c.InputChannels), .usMaxDOChl = CUShort(c.OutputChannels)}
             Text.Encoding.ASCII.GetBytes("1.0", 0, 3, f.szDriverVer, 0)
             Text.Encoding.ASCII.GetBytes("FakeCard", 0, 8, f.szDriverName, 0)
             Marshal.StructureToPtr(f, p.Buffer, False)

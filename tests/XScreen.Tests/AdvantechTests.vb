@@ -2,7 +2,7 @@ Imports System.Threading
 Imports AdvantechStandIn
 Imports VelroTo.Advantech
 
-' 001 VelroTo.Advantech on the Advantech stand-in (stubs/Advantech: fake cards 0 and 1).
+' 001 VelroTo.Advantech on the Advantech stand-in (stubs/Advantech: fake cards 0 to 2).
 Public Class AdvantechTests
 
     <Fact>
@@ -27,6 +27,18 @@ Public Class AdvantechTests
         FakeCard.SetInput(1, 10, False)
         Assert.Equal(10, received.Index)
         Assert.True(received.Closed)
+
+        raised.Reset()
+        Using device As New Device(2, "card 2")   ' 20 inputs: the last port is part-filled
+            AddHandler device.InputStateChanged, Sub(s, e)
+                                                     received = e
+                                                     raised.Set()
+                                                 End Sub
+            FakeCard.SetInput(2, 18, True)
+            Assert.True(raised.Wait(5000))
+        End Using
+        FakeCard.SetInput(2, 18, False)
+        Assert.Equal(18, received.Index)
     End Sub
 
     <Fact>
@@ -37,6 +49,10 @@ Public Class AdvantechTests
             Assert.Equal(&H21, CInt(FakeCard.Find(0).Outputs(1)))
             device.SetOutputState(8, False)
             Assert.Equal(&H20, CInt(FakeCard.Find(0).Outputs(1)))
+        End Using
+        Using device As New Device(2, "card 2")   ' 20 outputs: the last port is part-filled
+            device.SetOutputState(19, True)
+            Assert.Equal(&H8, CInt(FakeCard.Find(2).Outputs(2)))
         End Using
     End Sub
 
