@@ -128,6 +128,14 @@ Public Class LivewireAdvertismentClient
             End Try
         Catch ex As ObjectDisposedException
             'ObjectDisposedException - when the udpClient is closed during BeginReceive
+        Catch ex As SocketException
+            ' A failed receive, such as a reset after a unicast request to an unreachable
+            ' terminal, leaves the socket open, so receiving goes on.
+            Log.WriteError(ex.ToString)
+            Try
+                CType(ar.AsyncState, UdpClient).BeginReceive(AddressOf _ReceiveProc, ar.AsyncState)
+            Catch exClosed As ObjectDisposedException
+            End Try
         Catch ex As Exception
             Log.WriteError(ex.ToString)
         End Try
@@ -184,7 +192,8 @@ Public Class LivewireAdvertismentClient
                         ' the most recent entry, not from the first one.
                         terminal.MessageTime = Now
 
-                        terminal.MessagePackets.Add(kvp.Key, kvp.Value)
+                        ' A key repeated by the next advertisement replaces the one buffered.
+                        terminal.MessagePackets(kvp.Key) = kvp.Value
                     End If
                 Else
                     'Unknown key - should be "TERM" handled already
@@ -430,9 +439,10 @@ Public Class LivewireAdvertismentClient
 
         Try
             Dim sb As New StringBuilder
-            Dim aTerminals(_Terminals.Count - 1) As LivewireTerminal
+            Dim aTerminals() As LivewireTerminal
 
             SyncLock _TerminalsLock
+                ReDim aTerminals(_Terminals.Count - 1)
                 _Terminals.Values.CopyTo(aTerminals, 0)
 
                 ' The terminals are copied into an array first, so removing lapsed ones does
@@ -454,11 +464,12 @@ Public Class LivewireAdvertismentClient
 
         Try
             Dim sb As New StringBuilder
-            Dim aTerminals(_Terminals.Count - 1) As LivewireTerminal
+            Dim aTerminals() As LivewireTerminal
 
             Dim sources As New SortedList(Of String, LivewireSource)
 
             SyncLock _TerminalsLock
+                ReDim aTerminals(_Terminals.Count - 1)
                 _Terminals.Values.CopyTo(aTerminals, 0)
 
                 For Each oTerminal In aTerminals

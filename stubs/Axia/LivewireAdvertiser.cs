@@ -45,24 +45,35 @@ namespace AxiaStandIn
 
         public int Port => ((IPEndPoint)_udp.Client.LocalEndPoint).Port;
 
-        public void SendFull()
+        /// <summary>A full advert of ADVV version; given channels, only their Snnn blocks go, as one packet of an advert split over several.</summary>
+        public void SendFull(uint version = 1, params int[] channels)
         {
             var entries = new List<object> { "ADVT", (byte)1, "PVER", (ushort)2 };
             int i = 0;
-            foreach (var s in _sources)
-                entries.AddRange(new object[] { string.Format("S{0:000}", ++i), Msg("INDI",
-                    "PSNM", Terminated(s.Value, 16), "PSID", (uint)s.Key, "FAST", (byte)1,
-                    "FSID", StreamAddress(s.Key), "BSID", 0u) });
-            entries.AddRange(new object[] { "TERM", Msg("INDI", Term().Concat(new object[] { "ATRN", Terminated(_name, 32) }).ToArray()) });
+            lock (_sources)
+                foreach (var s in _sources)
+                {
+                    i++;
+                    if (channels.Length > 0 && !channels.Contains(s.Key)) continue;
+                    entries.AddRange(new object[] { string.Format("S{0:000}", i), Msg("INDI",
+                        "PSNM", Terminated(s.Value, 16), "PSID", (uint)s.Key, "FAST", (byte)1,
+                        "FSID", StreamAddress(s.Key), "BSID", 0u) });
+                }
+            entries.AddRange(new object[] { "TERM", Msg("INDI", Term(version).Concat(new object[] { "ATRN", Terminated(_name, 32) }).ToArray()) });
             Send(Msg("NEST", entries.ToArray()), _to);
+        }
+
+        public void Rename(int channel, string name)
+        {
+            lock (_sources) _sources[channel] = name;
         }
 
         public void SendShort() => Send(Msg("NEST", "ADVT", (byte)2, "PVER", (ushort)2, "TERM", Msg("INDI", Term())), _to);
 
-        object[] Term()
+        object[] Term(uint version = 1)
         {
             var ip = ((IPEndPoint)_udp.Client.LocalEndPoint).Address.GetAddressBytes();
-            return new object[] { "HWID", (ushort)(ip[2] << 8 | ip[3]), "ADVV", 1u, "INIP", BigEndian(ip),
+            return new object[] { "HWID", (ushort)(ip[2] << 8 | ip[3]), "ADVV", version, "INIP", BigEndian(ip),
                 "UDPC", (ushort)Port, "NUMS", (ushort)_sources.Count };
         }
 

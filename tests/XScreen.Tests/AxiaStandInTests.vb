@@ -53,13 +53,19 @@ Public Class AxiaStandInTests
         Using client As LivewireAdvertismentClient = Licensed(Function() New LivewireAdvertismentClient(LivewireAdvertismentClient.MulticastAddress))
             Dim changed As New ManualResetEventSlim()
             AddHandler client.SourceAllocationChanged, Sub(s, e) changed.Set()
-            Using New LivewireAdvertiser(IPAddress.Loopback, 0, "Studio", New Dictionary(Of Integer, String) From {{101, "Caller 1"}, {102, "Caller 2"}})
+            Using node As New LivewireAdvertiser(IPAddress.Loopback, 0, "Studio", New Dictionary(Of Integer, String) From {{101, "Caller 1"}, {102, "Caller 2"}})
                 Assert.True(changed.Wait(5000))
+                Dim terminal As VelroTo.Axia.LivewireTerminal = client.Terminals.Values.Single()
+                Assert.Equal("Studio", terminal.TerminalName)
+                Assert.Equal({"101 Caller 1 239.192.0.101", "102 Caller 2 239.192.0.102"},
+                             terminal.Sources.Values.Select(Function(src) $"{src.PrimarySourceId} {src.SourceName} {src.SourceAddress}").OrderBy(Function(x) x).ToArray())
+
+                ' A new version split over two packets, the second lost: the next whole advert still applies.
+                node.Rename(101, "Caller 1b")
+                node.SendFull(2, 101)
+                node.SendFull(2)
+                Assert.True(SpinWait.SpinUntil(Function() terminal.Sources.Values.Any(Function(src) src.SourceName = "Caller 1b"), 5000))
             End Using
-            Dim terminal As VelroTo.Axia.LivewireTerminal = client.Terminals.Values.Single()
-            Assert.Equal("Studio", terminal.TerminalName)
-            Assert.Equal({"101 Caller 1 239.192.0.101", "102 Caller 2 239.192.0.102"},
-                         terminal.Sources.Values.Select(Function(src) $"{src.PrimarySourceId} {src.SourceName} {src.SourceAddress}").OrderBy(Function(x) x).ToArray())
         End Using
     End Sub
 
