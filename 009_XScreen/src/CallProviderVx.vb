@@ -672,10 +672,10 @@ Public Class CallProviderVx : Inherits CallProviderServer
         If device.IsVSet Then
             For Each pcs In device.PhonecallSessions.Values
                 Dim vxCs As PhonecallSessionVx = pcs
-                Dim cmdType = LineCommandType.OnLock
+                Dim cmdType = LineCommandType.OnUnLock
 
                 If lockState Then
-                    cmdType = LineCommandType.OnUnLock
+                    cmdType = LineCommandType.OnLock
 
                 End If
                 vSetHook.ConnectedClient(device.DeviceIPAddress).LineCommand(cmdType, GetLineByLineNumber(vxCs.LineNumber))

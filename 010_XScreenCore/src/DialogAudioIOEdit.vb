@@ -36,6 +36,7 @@ Public Class DialogAudioIOEdit
             Dim parameters As MohParameters = getMohParameters(deviceNumber)
             inputDevice = parameters.WaveIn
             inputChannel = parameters.WaveInChannel
+            inputType = parameters.InputType
             levelIn = parameters.InputLevel
         Else
             Dim parameters As DeviceParameters = getDeviceParameters(deviceNumber)
@@ -43,6 +44,8 @@ Public Class DialogAudioIOEdit
             inputChannel = parameters.WaveInChannel
             outputDevice = parameters.WaveOut
             outputChannel = parameters.WaveOutChannel
+            inputType = parameters.InputType
+            levelIn = parameters.InputLevel
         End If
 
         ' If the stored device or channel is no longer listed, the combo is left with no
@@ -67,8 +70,9 @@ Public Class DialogAudioIOEdit
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
 
-        Dim level As Single
-        Dim inputMode As Integer
+        ' The stored input mode and level are written back unchanged.
+        Dim level As Single = levelIn
+        Dim inputMode As Integer = inputType
 
         Try
             If ComboBoxInput.SelectedItem Is Nothing Then

@@ -390,9 +390,9 @@ Public NotInheritable Class Globals
 
         Dim outputPlatform As String = Nothing
         Dim tb As String = IniFile.GetIniSetting(SettingsInifile, "audio", "input" & itemKey, "")
-        ' A literal passed to a ByRef parameter receives a temporary copy, so inputType, platform
-        ' and level are discarded here. Only the device and channel reach result.
-        GetWaveDeviceParameters(tb, 0, "", result.WaveIn, result.WaveInChannel, 0)
+        ' A literal passed to a ByRef parameter receives a temporary copy, so the platform is
+        ' discarded here.
+        GetWaveDeviceParameters(tb, result.InputType, "", result.WaveIn, result.WaveInChannel, result.InputLevel)
         tb = IniFile.GetIniSetting(SettingsInifile, "audio", "output" & itemKey, "")
         ' The parsed platform lands in outputPlatform, not in result.
         GetWaveDeviceParameters(tb, 0, outputPlatform, result.WaveOut, result.WaveOutChannel, 0)

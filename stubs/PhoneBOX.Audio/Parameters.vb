@@ -2,13 +2,15 @@
 ' program reads from its ini, and the music-on-hold source that reports a missing input.
 Imports PhoneBOX.Audio.MediaSuite
 
-''' <summary>A device's sound-card input and output ("In - name"/"Out - name", Livewire names or addresses) and 0-based channels.</summary>
+''' <summary>A device's sound-card input and output ("In - name"/"Out - name", Livewire names or addresses), 0-based channels, and the input's mode and level.</summary>
 Public Class DeviceParameters
     Public Delegate Function GetDeviceParameters(itemKey As String) As DeviceParameters
     Public Property WaveIn As String
     Public Property WaveInChannel As Integer
     Public Property WaveOut As String
     Public Property WaveOutChannel As Integer
+    Public Property InputType As Integer
+    Public Property InputLevel As Single
 End Class
 
 Public Class MohParameters

@@ -256,6 +256,16 @@ Public Class AudioJobsTests
             Assert.Contains("raddr=""::1""", onHandset)
             Assert.Contains("127.0.0.63", onHandset)
 
+            ' In conference mode the vSet's lines are locked while it answers another, and unlocked after.
+            device.SetConferenceModeWithoutForwarding(True)
+            master.Vx.Execute("ring studio.line#3 number=""5555678"", caller_id=""Joe""")
+            Dim line3 = master.Server.CallProvider.Lines.Values.Single(Function(l) l.LineNumber = 3)
+            SpinWait.SpinUntil(Function() line3.HasSession, 5000)
+            master.Server.CallProvider.Answer(line3.GUID, device.GUID, New IPEndPoint(IPAddress.Loopback, 0), New IPEndPoint(IPAddress.Loopback, 0))
+            readUntil("line#3 state=ON_HANDSET")
+            readUntil("line#2 state=")   ' the last command for line 2 comes after the take
+            Assert.False(master.Vx.Model.Studios(0).GetLine(2).Locked)
+
             vset.Close()   ' the handset goes away, and is taken again when it comes back
             Using again As New TcpClient(New IPEndPoint(IPAddress.Parse("127.0.0.63"), 0))
                 Assert.True(SpinWait.SpinUntil(Function() states.Count = 2, 5000))
@@ -412,6 +422,25 @@ Public Class AudioJobsTests
             Assert.Equal(0, Data.Call.GetCallRecord(oldCall).Rows.Count)
             Assert.DoesNotContain(recordings(0), Data.Recording.GetRecordingGuidsByRecordingTime(Now).Rows.Cast(Of DataRow)().Select(Function(r) CType(r(0), Guid)))
         End Using
+    End Sub
+
+    ''' <summary>Audio settings: a line's sound-card input edited in DialogAudioIOEdit is saved with its stored input mode and level.</summary>
+    <Fact>
+    Public Sub AudioIO_EditSavesTheChannelAndKeepsTheInputModeAndLevel()
+        TestSupport.Start()
+        IniFile.SaveIniSetting(Globals.SettingsInifile, "audio", "input1", """In - Card"",0,2,,""0.5"",")
+        Dim inputs As New Dictionary(Of String, AudioControl.WaveInDeviceInfo) From {{"In - Card", New AudioControl.WaveInDeviceInfo With {.Details = "Card", .Channels = 2}}}
+        Dim outputs As New Dictionary(Of String, AudioControl.WaveOutDeviceInfo) From {{"Out - Card", New AudioControl.WaveOutDeviceInfo With {.Details = "Card", .Channels = 2}}}
+        TestSupport.OnUiThread(
+            Sub()
+                Using edit As New DialogAudioIOEdit("1", False, AddressOf Globals.GetDeviceParameters, AddressOf Globals.GetMohParameters, inputs, outputs)
+                    edit.Show()
+                    CType(edit.Controls.Find("ComboBoxInput", True).Single(), ComboBox).SelectedIndex = 1
+                    CType(edit.Controls.Find("ComboBoxOutput", True).Single(), ComboBox).SelectedIndex = 0
+                    CType(edit.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
+                End Using
+            End Sub)
+        Assert.Equal("""In - Card"",1,2,,""0.5"",", IniFile.GetIniSetting(Globals.SettingsInifile, "audio", "input1", ""))
     End Sub
 
 End Class
