@@ -164,8 +164,9 @@ Public Class ClockDock
                 ClearCountdown()
             ElseIf e.Text.StartsWith("@", StringComparison.OrdinalIgnoreCase) Then
                 Dim localSpan As TimeSpan = TimeSpanFromText(CountdownTimeFromText(e.Text))
-                ' A zero span means the text did not parse, so the message is ignored.
-                If localSpan.TotalMilliseconds > 0 Then
+                ' A zero span means the text did not parse, and a day or more (a bare "2" parses as two
+                ' days) is no time of day, so the message is ignored.
+                If localSpan.TotalMilliseconds > 0 AndAlso localSpan.TotalDays < 1 Then
                     SetCountdown(localSpan, CountdownTitleFromText(e.Text))
                 End If
             End If
@@ -203,7 +204,9 @@ Public Class ClockDock
             End If
             index += 1
         End While
-        Return index
+        ' One past the first letter, or past the end when there is none, so the callers' "- 1"
+        ' keeps the whole time.
+        Return If(searching, index + 1, index)
     End Function
 
 

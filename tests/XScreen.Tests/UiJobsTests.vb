@@ -83,6 +83,13 @@ Public Class UiJobsTests
                     provider.OnChatReceived(New ChatEventArgs(Guid.NewGuid(), "buddy", "Buddy", "@" & Now.AddHours(2).ToString("HH:mm:ss") & " Travel"))
                     TestSupport.Pump()
                     Assert.Matches("^0[12]:\d\d:\d\d - Travel$", label.Text)
+                    ' A time with no title is read whole; a bare number (days) is no time of day.
+                    provider.OnChatReceived(New ChatEventArgs(Guid.NewGuid(), "buddy", "Buddy", "@" & Now.AddHours(2).ToString("HH:mm:ss")))
+                    TestSupport.Pump()
+                    Assert.Matches("^0[12]:\d\d:\d\d - $", label.Text)
+                    provider.OnChatReceived(New ChatEventArgs(Guid.NewGuid(), "buddy", "Buddy", "@2 Sport"))
+                    TestSupport.Pump()
+                    Assert.DoesNotContain("Sport", label.Text)
                 End Using
             End Sub)
     End Sub
