@@ -37,7 +37,7 @@ HandleLine(virtualLine, True)
 ' Calls already present when hooking are counted, so the ringing contacts start in the right
 ' state.
 If (virtualLine.PhonecallSession IsNot Nothing) Then _
-CheckLineStates(virtualLine.PhonecallSession)
+CheckLineStates(Nothing)
 Next
 Dim virtualDevice As VirtualDevice
 For Each virtualDevice In _

@@ -84,6 +84,13 @@ Public Class GpioTests
             _Line.RemoveSession()
             Assert.Equal(0, CInt(outputs(0)))
         End Using
+
+        _Provider.Lines.Add(_Line.GUID, _Line)
+        _Line.AddSession(New TestSession(False))
+        Using gpio As IDisposable = Hook("AdvantechGPIRemoteInterface", 1, "card 1")   ' hooked while the line rings
+            Assert.Equal(&H10, CInt(outputs(0)))
+            _Line.RemoveSession()
+        End Using
     End Sub
 
     <Fact>
