@@ -264,8 +264,11 @@ Public Class DialogExport
                                 s_temp.Append(",")
                             End If
                             ' DBNull values come out as empty fields, since their ToString is an
-                            ' empty string.
-                            s_temp.Append(row.Item(columnName).ToString)
+                            ' empty string. A value holding a comma, a quote or a line break is
+                            ' quoted, with its quotes doubled.
+                            Dim value As String = row.Item(columnName).ToString
+                            If value.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then value = """" & value.Replace("""", """""") & """"
+                            s_temp.Append(value)
                         Next
                         o.WriteLine(s_temp.ToString)
                         s_temp = New System.Text.StringBuilder
@@ -300,8 +303,8 @@ Public Class DialogExport
             End If
         Next
 
-        'set the result of the background worker
-        e.Result = "Export Complete"
+        'set the result of the background worker, unless a table failed
+        If e.Result Is Nothing Then e.Result = "Export Complete"
 
     End Sub
 
@@ -312,7 +315,8 @@ Public Class DialogExport
     End Sub
 
     Private Sub ExportBackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles ExportBackgroundWorker.RunWorkerCompleted
-        Me.labelExportProgress.Text = CStr(e.Result)
+        ' A table that could not be opened or loaded ends the work with e.Error.
+        Me.labelExportProgress.Text = If(e.Error IsNot Nothing, e.Error.Message, CStr(e.Result))
         ' The bar is set to 100 even when no rows were written.
         Me.ExportProgressBar.Value = 100
         Me.Enabled = True

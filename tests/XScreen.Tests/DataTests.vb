@@ -263,7 +263,7 @@ Public Class DataTests
         Directory.CreateDirectory(VelroTo.Common.Log.CommonApplicationData)
         VelroTo.Common.Settings.IniFile.SaveIniSetting(TestApplicationType.IniFile, "export", "directory", folder)
         Dim number As String = NewNumber(), profile As String = "calls " & number
-        AddCall(number, Now, "Exported " & number)
+        AddCall(number, Now, "Exported, " & number)
         Data.Alert.UpdateAlertLevel(number, PhonecallRecord.AlertType.Banned)
         Dim node = Function(tree As TreeView, path As String) tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(n.Nodes.Cast(Of TreeNode)())).Single(Function(n) n.FullPath = path)
         TestSupport.OnUiThread(
@@ -294,9 +294,29 @@ Public Class DataTests
             End Sub)
         Dim calls As String() = File.ReadAllLines(Path.Combine(folder, "Call.csv"))
         Assert.Equal("Number,Name", calls(0))
-        Assert.Contains(number & ",Exported " & number, calls)
+        Assert.Contains(number & ",""Exported, " & number & """", calls)   ' a comma quotes the value
         Assert.Contains(number & ",2", File.ReadAllLines(Path.Combine(folder, "Alert.csv")))
         Assert.False(File.Exists(Path.Combine(folder, "Directory.csv")))
+
+        ' A column that fails part way, then a file that can't be opened, is reported, not "Export Complete".
+        Directory.CreateDirectory(Path.Combine(folder, "Directory.csv"))
+        TestSupport.OnUiThread(
+            Sub()
+                Using export As New DialogExport()
+                    export.Show()
+                    Dim tree = Find(Of TreeView)(export, "ExportTreeView")
+                    Find(Of ComboBox)(export, "cboSavedExport").SelectedItem = profile
+                    Run(export, "buttonExportLoad_Click")
+                    node(tree, "Call\Name").Text = "Missing"
+                    Threading.SynchronizationContext.SetSynchronizationContext(New ThisThread())
+                    For Each table In {"Call", "Directory"}
+                        node(tree, table).Checked = True
+                        Run(export, "btnExport_Click")
+                        WaitFor(Function() export.Enabled)
+                        Assert.NotEqual("Export Complete", Find(Of Label)(export, "labelExportProgress").Text)
+                    Next
+                End Using
+            End Sub)
         File.Delete(Path.Combine(VelroTo.Common.Log.CommonApplicationData, profile & ".soloExport"))
     End Sub
 
