@@ -661,7 +661,8 @@ Public Class CallProviderVx : Inherits CallProviderServer
     ''' <summary>
     ''' Does nothing unless the device is in conference mode. Callers lock with True before taking,
     ''' answering or dialling, and unlock with False after. If the action throws, the unlock call is
-    ''' never made. Each session must be a PhonecallSessionVx, or the cast throws.
+    ''' never made. Each session must be a PhonecallSessionVx, or the cast throws. The sessions are
+    ''' copied first, as a VX event can add one to the device meanwhile.
     ''' </summary>
     Private Sub LockConferenceDeviceLines(ByVal device As VirtualDevice, ByVal lockState As Boolean)
 
@@ -670,7 +671,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
         End If
 
         If device.IsVSet Then
-            For Each pcs In device.PhonecallSessions.Values
+            For Each pcs In device.PhonecallSessions.Values.ToArray()
                 Dim vxCs As PhonecallSessionVx = pcs
                 Dim cmdType = LineCommandType.OnUnLock
 
@@ -684,7 +685,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
         Else
             If device.Handset Then
 
-                For Each pcs In device.PhonecallSessions.Values
+                For Each pcs In device.PhonecallSessions.Values.ToArray()
 
                     Dim vxCs As PhonecallSessionVx = pcs
                     FindVoipByDevice(device).VxStudio.LockLine(vxCs.LineNumber, lockState)
@@ -692,7 +693,7 @@ Public Class CallProviderVx : Inherits CallProviderServer
 
             Else
 
-                For Each pcs In device.PhonecallSessions.Values
+                For Each pcs In device.PhonecallSessions.Values.ToArray()
                     Dim vxCs As PhonecallSessionVx = pcs
                     _VxStudio.LockLine(vxCs.LineNumber, lockState)
                 Next
