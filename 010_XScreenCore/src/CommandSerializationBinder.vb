@@ -22,7 +22,7 @@ Friend Class CommandSerializationBinder
         If type.IsGenericType AndAlso Not type.IsGenericTypeDefinition Then
             Return IsAllowed(type.GetGenericTypeDefinition()) AndAlso type.GetGenericArguments().All(AddressOf IsAllowed)
         End If
-        ' The comparers that a Dictionary writes with its entries.
+        ' Own types, plain framework types, and the equality comparers that a Dictionary writes with its entries.
         Return type.IsPrimitive OrElse type.IsEnum OrElse _FrameworkTypes.Contains(type) OrElse _OwnAssemblies.Contains(type.Assembly.GetName().Name) OrElse
             (type.Assembly Is GetType(Object).Assembly AndAlso type.Namespace = "System.Collections.Generic" AndAlso type.Name.EndsWith("EqualityComparer`1"))
     End Function
