@@ -269,6 +269,8 @@ Public Class BuddyTests
                 master.Vx.Execute("ring studio.line#2 number=""5551234"", caller_id=""Jane""")
                 Eventually("ringing", Function() master.LineState(2))
                 Send(remote, 4, deviceGuid("B"), lineGuid("2"))   ' Answer
+                ' The VX's answer event passes the line through held before the call is put on its device.
+                Eventually(True, Function() master.Provider.Devices(New Guid(deviceGuid("B"))).HasSession(master.Provider.Lines(New Guid(lineGuid("2"))).PhonecallSession.GUID))
                 Eventually("active", Function() master.LineState(2))
                 Send(remote, 1, lineGuid("2"))   ' Hold
                 Eventually("held", Function() master.LineState(2))
